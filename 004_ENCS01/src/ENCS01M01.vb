@@ -1,0 +1,29 @@
+Imports ADODB
+
+Module ENCS01M01
+
+    Private m_objADOCn As ADODB.Connection
+
+    Public Function GetADODBPath() As String
+        Dim m_strConnect As String = String.Empty
+        Dim strCdName As String = String.Empty
+
+        m_strConnect = "DSN=N_ValderiaDB"
+
+        m_objADOCn = New ADODB.Connection
+        m_objADOCn.Open(m_strConnect, "", "", -1)
+        ' Every occurrence of the DSN name is removed from DefaultDatabase before its folder part
+        ' is taken.
+        strCdName = m_objADOCn.DefaultDatabase.Replace("N_ValderiaDB", "")
+
+        If strCdName <> String.Empty Then
+            If System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(strCdName)) Then
+                Return System.IO.Path.GetDirectoryName(strCdName)
+            End If
+        End If
+
+        ' Empty when the name is empty or its folder does not exist.
+        Return String.Empty
+    End Function
+
+End Module

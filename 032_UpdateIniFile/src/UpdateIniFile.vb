@@ -1,0 +1,21 @@
+Module UpdateIniFile
+    Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" Alias "WritePrivateProfileStringA" (ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+
+    Function Main(ByVal cmdArgs() As String) As Integer
+        Try
+            ' The count includes this process, so one more means another copy runs.
+            If Process.GetProcessesByName(Process.GetCurrentProcess.ProcessName).Length - 1 > 0 Then End
+            If cmdArgs.Length <> 4 Then End
+            If IO.File.Exists(cmdArgs(0)) = False Then End
+            If String.IsNullOrEmpty(cmdArgs(3).Trim) Then
+                ' Null key deletes the whole section; whitespace-only values count as blank.
+                WritePrivateProfileString(cmdArgs(1), vbNullString, vbNullString, cmdArgs(0))
+            Else
+                WritePrivateProfileString(cmdArgs(1), cmdArgs(2), cmdArgs(3), cmdArgs(0))
+            End If
+            Return 0
+        Catch ex As Exception
+            Return -1
+        End Try
+    End Function
+End Module
