@@ -1,0 +1,18 @@
+#!/bin/bash
+# スイートの起動スクリプト: ./run.sh PROGRAM [args]
+# out/PROGRAM.exe を Mono で起動する (Shift_JIS ロケール、MONO_IOMAP、ODBCSYSINI、ディスプレイが無ければ xvfb-run)。
+ROOT="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
+if ! locale -a 2>/dev/null | grep -qi '^ja_JP\.sjis$'; then
+  localedef -f SHIFT_JIS -i ja_JP ja_JP.SJIS >/dev/null 2>&1
+fi
+export LANG=ja_JP.SJIS
+export MONO_IOMAP=all
+export ODBCSYSINI="$ROOT/stubs/odbc"
+export LD_LIBRARY_PATH="$ROOT/out${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+export PATH="$ROOT/stubs/bin:$PATH"
+NAME="$1"; shift
+[ -n "$NAME" ] || { echo "usage: ./run.sh PROGRAM [args]" >&2; exit 2; }
+if [ -z "$DISPLAY" ]; then
+  exec xvfb-run -a mono "$ROOT/out/$NAME.exe" "$@"
+fi
+exec mono "$ROOT/out/$NAME.exe" "$@"

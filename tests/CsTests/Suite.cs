@@ -1,0 +1,51 @@
+using System;
+using System.Diagnostics;
+using System.IO;
+using System.Text;
+using Xunit;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+/// <summary>
+/// Test helpers: runs a program of out/ the way run.sh does, and lays fresh databases and folders.
+/// </summary>
+public static class Suite
+{
+    public static readonly Encoding Sjis = Encoding.GetEncoding(932);
+
+    /// <summary>out/ (where the test assembly itself is built).</summary>
+    public static string Out => Path.GetDirectoryName(typeof(Suite).Assembly.Location);
+
+    public static string Root => Path.GetDirectoryName(Out);
+
+    /// <summary>Runs out/NAME.exe under Mono with run.sh's environment; returns the exit code.</summary>
+    public static int Run(string name, params string[] args)
+    {
+        var psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Out, name + ".exe") + "\" " + string.Join(" ", Array.ConvertAll(args, a => "\"" + a + "\"")))
+        {
+            UseShellExecute = false,
+            RedirectStandardOutput = true,
+            RedirectStandardError = true,
+            WorkingDirectory = Out,
+        };
+        psi.EnvironmentVariables["LANG"] = "ja_JP.SJIS";
+        psi.EnvironmentVariables["MONO_IOMAP"] = "all";
+        psi.EnvironmentVariables["ODBCSYSINI"] = Path.Combine(Root, "stubs", "odbc");
+        psi.EnvironmentVariables["LD_LIBRARY_PATH"] = Out;
+        using (var p = Process.Start(psi))
+        {
+            p.StandardOutput.ReadToEnd();
+            p.StandardError.ReadToEnd();
+            if (!p.WaitForExit(120000)) { p.Kill(); throw new TimeoutException(name); }
+            return p.ExitCode;
+        }
+    }
+
+    /// <summary>A new empty folder under the system temp folder.</summary>
+    public static string TempDir()
+    {
+        var d = Path.Combine(Path.GetTempPath(), "enterprise-tests", Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(d);
+        return d;
+    }
+}
