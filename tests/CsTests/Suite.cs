@@ -41,6 +41,34 @@ public static class Suite
         }
     }
 
+    /// <summary>Lays out/NAME.mdb anew from db/NAME.sql (a fresh database for one test).</summary>
+    public static void FreshDb(string name)
+    {
+        var mdb = Path.Combine(Out, name + ".mdb");
+        File.Delete(mdb);
+        var psi = new ProcessStartInfo("sqlite3", "\"" + mdb + "\"") { UseShellExecute = false, RedirectStandardInput = true };
+        using (var p = Process.Start(psi))
+        {
+            p.StandardInput.Write(File.ReadAllText(Path.Combine(Root, "db", name + ".sql")));
+            p.StandardInput.Close();
+            p.WaitForExit();
+        }
+    }
+
+    /// <summary>Runs one query on out/NAME.mdb with the sqlite3 shell; rows as lines, columns joined by '|'.</summary>
+    public static string[] Query(string name, string sql)
+    {
+        var psi = new ProcessStartInfo("sqlite3", "\"" + Path.Combine(Out, name + ".mdb") + "\"") { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+        using (var p = Process.Start(psi))
+        {
+            p.StandardInput.Write(sql);
+            p.StandardInput.Close();
+            var text = p.StandardOutput.ReadToEnd();
+            p.WaitForExit();
+            return text.Split(new[] { '\n' }, StringSplitOptions.RemoveEmptyEntries);
+        }
+    }
+
     /// <summary>A new empty folder under the system temp folder.</summary>
     public static string TempDir()
     {
