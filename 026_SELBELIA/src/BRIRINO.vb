@@ -1,6 +1,7 @@
 Imports System.IO
 Imports Microsoft.Win32
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 
 Partial Public Class AccessData
 
@@ -57,7 +58,7 @@ Module BRIRINO
     Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" _
        (ByVal lpApplicationName As String,
         ByVal lpKeyName As String,
-        ByVal lpString As String,
+        <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String,
         ByVal lpFileName As String) As Integer
 
     ''' <summary>

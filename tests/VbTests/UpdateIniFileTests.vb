@@ -1,0 +1,43 @@
+''' <summary>
+''' UpdateIniFile (032): ./run.sh UpdateIniFile INI SECTION KEY VALUE
+''' </summary>
+Public Class UpdateIniFileTests
+
+    Private Shared Function NewIni(ByVal text As String) As String
+        Dim ini As String = Path.Combine(Suite.TempDir(), "a.ini")
+        File.WriteAllText(ini, text)
+        Return ini
+    End Function
+
+    <Fact>
+    Public Sub WritesTheKeyAndExitsZero()
+        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf)
+        Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "s", "k", "9"))
+        Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "T", "B", "3"))
+        Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "U", "C", "4"))
+        Assert.Equal("[S]" & vbCrLf & "K=9" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf & "B=3" & vbCrLf & "[U]" & vbCrLf & "C=4" & vbCrLf, File.ReadAllText(ini))
+    End Sub
+
+    <Fact>
+    Public Sub BlankValueDeletesTheSection()
+        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf)
+        Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "S", "K", " "))
+        Assert.Equal("[T]" & vbCrLf & "A=2" & vbCrLf, File.ReadAllText(ini))
+    End Sub
+
+    <Fact>
+    Public Sub MissingFileChangesNothing()
+        Dim ini As String = Path.Combine(Suite.TempDir(), "none.ini")
+        Suite.Run("UpdateIniFile", ini, "S", "K", "1")
+        Assert.False(File.Exists(ini))
+    End Sub
+
+    <Fact>
+    Public Sub JapaneseValueReadsBackUnchanged()
+        ' 値のバイトは Mono が渡したまま (UTF-8) 書かれる
+        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf)
+        Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "S", "K", "令和元年"))
+        Assert.Equal("[S]" & vbCrLf & "K=令和元年" & vbCrLf, File.ReadAllText(ini, Text.Encoding.UTF8))
+    End Sub
+
+End Class
