@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 Module NEL30_DATABASE
-    Private m_AdoCn As OleDbConnection = Nothing   'Class_Connection
-    Private s_Command As New OleDbCommand
-    Private sys_Adapter As New OleDbDataAdapter
+    Private m_AdoCn As OdbcConnection = Nothing   'Class_Connection
+    Private s_Command As New OdbcCommand
+    Private sys_Adapter As New OdbcDataAdapter
     Private m_bleOpenFlag As Boolean = False    'DB接続するかどうかフラグ
     Private m_strConectInfo As String          'DB接続文字列
 
@@ -29,7 +29,7 @@ Module NEL30_DATABASE
         End If
 
         'データベース接続
-        m_AdoCn = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Application.StartupPath & "\PrintCsv.mdb;Jet OLEDB:Database Password=password")
+        m_AdoCn = New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & Application.StartupPath & "\PrintCsv.mdb;PWD=password")
         m_AdoCn.Open()
 
         ' Set only after Open succeeds, so a failed open leaves the module unconnected and the
@@ -65,7 +65,7 @@ DB_OPEN_ERR:
             GoTo REQUEST_QUERY_ERR
         End If
 
-        sys_Adapter.SelectCommand = New OleDbCommand
+        sys_Adapter.SelectCommand = New OdbcCommand
         sys_Adapter.SelectCommand.CommandType = CommandType.Text
         sys_Adapter.SelectCommand.CommandText = strQuery
         sys_Adapter.SelectCommand.Connection = m_AdoCn

@@ -1,0 +1,75 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+Imports System.Text
+
+''' <summary>
+''' A8A/BHA 明細書一覧の印刷。NAC41 がデータファイルを渡し、0（正常）か -1（異常）を受け取る。
+''' </summary>
+Public Class NEL20_CLASS
+
+    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (ByVal XMLFile As String, ByVal CSVFile As String, ByVal PrintMode As Integer, ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
+
+    ''' <summary>
+    ''' 明細書印刷メイン処理：内容データ（レコード種別"2"）を読み、PCA8A1 で印刷用中間CSVを作り、テンプレートと共に印刷する
+    ''' </summary>
+    Public Function PrintCsv(ByVal strCsvFilePath As String,
+                             ByVal lngPrintMode As Integer,
+                             ByVal strPrintName As Object) As Integer
+
+        Dim strAppPath As String = System.Windows.Forms.Application.StartupPath
+        Dim arrCsvData(-1) As Array
+        Dim intFileNo As Integer
+        Dim strOneLine As String
+        Dim intErrCode As Integer
+        Dim strErrorMessage As New StringBuilder(1024)
+
+        On Error GoTo ERR_PrintCsv
+
+        If Not File.Exists(strCsvFilePath) Then
+            MsgBox("NEL20E0001:指定したCSVファイル「" & strCsvFilePath & "」が存在しません。", MsgBoxStyle.Critical, "明細書印刷システムエラー")
+            Return -1
+        End If
+
+        '前回の印刷用中間ファイルを削除
+        If File.Exists(strAppPath & NEL20_CSV_FILE) Then
+            File.Delete(strAppPath & NEL20_CSV_FILE)
+        End If
+
+        'コード変換情報の取得
+        If CCA_CodeChange_Information() = False Then
+            Return -1
+        End If
+
+        '内容データを項目に分けて格納
+        intFileNo = FreeFile()
+        FileOpen(intFileNo, strCsvFilePath, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
+        Do Until EOF(intFileNo)
+            strOneLine = LineInput(intFileNo)
+            If Split(strOneLine, ",")(0) = "2" Then
+                ReDim Preserve arrCsvData(UBound(arrCsvData) + 1)
+                arrCsvData(UBound(arrCsvData)) = Split(Replace(strOneLine, """", ""), ",")
+            End If
+        Loop
+        FileClose(intFileNo)
+
+        If FuncPCA8A1(arrCsvData) = False Then
+            Return -1
+        End If
+
+        '印刷、プレビュー処理
+        If ReportPrint(strAppPath & "\System\PrintCsvXml\PCA8A1.xml", strAppPath & NEL20_CSV_FILE, lngPrintMode, strPrintName, intErrCode, strErrorMessage) <> 0 Then
+            MsgBox("NEL20E9000:例外。" & vbCrLf & "Err.Number=" & intErrCode & vbCrLf & "Err.Description=" & strErrorMessage.ToString(), MsgBoxStyle.Critical, "明細書印刷システム")
+            Return -1
+        End If
+        Return 0
+
+ERR_PrintCsv:
+        FileClose(intFileNo)
+        MsgBox("NEL20E9000:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description,
+               MsgBoxStyle.Critical, "明細書印刷システムエラー")
+        Return -1
+    End Function
+
+End Class
