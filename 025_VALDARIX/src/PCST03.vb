@@ -26,6 +26,7 @@ Module PCST03
     Private Const E751 As String = "E751"       '取り込み項目名
     Private Const J611 As String = "J611"       '帳票＿帳票No
     Private Const b As String = "0301"          '取り込みデータ区分
+    Private Const dblQuote As String = """"     '二重引用符
 
     Private g_strPageName As String             '帳票名称
 

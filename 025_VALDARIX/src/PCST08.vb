@@ -39,20 +39,20 @@ Module PCST08
             If Left(LTrim(strLeft), 1) <> "2" Then
                 Continue For
             End If
-            strKOKANSIKIBETU = TALVAVAN_Split(strLeft, 2)
+            strKOKANSIKIBETU = CCA_Split(strLeft, 2)
             If strKOKANSIKIBETU <> E751 Then
                 Continue For
             End If
-            strNYURYOKUSIKIBETU = TALVAVAN_Split(strLeft, 3)
+            strNYURYOKUSIKIBETU = CCA_Split(strLeft, 3)
             If strNYURYOKUSIKIBETU <> J611 Then
                 Continue For
             End If
-            strPCST08_F_D01 = TALVAVAN_Split(strLeft, 4)
+            strPCST08_F_D01 = CCA_Split(strLeft, 4)
             ' Only service type 0701 is kept.
-            If TALVAVAN_GetItem(strLeft, 9, True) <> "0701" Then
+            If CCA_GetItem(strLeft, 9, True) <> "0701" Then
                 Continue For
             End If
-            strTEKIYO = TALVAVAN_Split(strLeft, 5)
+            strTEKIYO = CCA_Split(strLeft, 5)
             ' The flush must run before GetHeadInfo below, because Change pages the buffered group
             ' with the current g_strHead. The new "01" record then replaces it for the next group.
             If ((g_lngD1NW > g_lngD1BG) Or (g_lngD2NW > g_lngD2BG)) And (strPCST08_F_D01 = "01") Then
@@ -80,21 +80,21 @@ Module PCST08
                     boolFlg = True
                 End If
             End If
-            strText = TALVAVAN_ChangeLineFirst(strPCST08_F_D01, strLeft)
+            strText = CCA_ChangeLineFirst(strPCST08_F_D01, strLeft)
             Call InSertDataToArr(strPCST08_F_D01, strText)
         Next
         ' Flushes the last group. When no record matched, nothing is paged.
         If ((g_lngD1NW > g_lngD1BG) Or (g_lngD2NW > g_lngD2BG)) Then
             Call Change()
         End If
-        If TALVAVAN_RecordChanage(g_strInputCsv, 0, REPORTID) = False Then
+        If CCA_RecordChanage(g_strInputCsv, 0, REPORTID) = False Then
             FuncPCST08 = False
             g_strCsvD1 = Nothing
             g_strCsvD2 = Nothing
             g_strInputCsv = Nothing
             Exit Function
         End If
-        If TALVAVAN_AppendCSV(g_strInputCsv, 0) = False Then
+        If CCA_AppendCSV(g_strInputCsv, 0) = False Then
             FuncPCST08 = False
             g_strCsvD1 = Nothing
             g_strCsvD2 = Nothing
@@ -138,7 +138,7 @@ ErrorProc:
         Dim strGETNM01 As String
         Dim strHead As String
         ' Era year, then month and day without zero padding, for example "...6月3日作成".
-        strDate = TALVAVAN_GetWaNendo(CStr(Year(Now))) & Month(Now) &
+        strDate = CCA_GetWaNendo(CStr(Year(Now))) & Month(Now) &
                   "月" & Day(Now) & "日作成"
         strKEYNM1 = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
         strGETNM01 = GetPageInfo(strKEYNM1, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0701")
@@ -146,9 +146,9 @@ ErrorProc:
             Return (Nothing)
         Else
             ' Side effect: this sets the XML file name used in the XML_ID line.
-            strXMLNM = TALVAVAN_EditMojiForCSV_Proc1(TALVAVAN_Split(strGETNM01, 1))
-            strGETNM01 = TALVAVAN_EditMojiForCSV_Proc1(TALVAVAN_Split(strGETNM01, 0))
-            strHead = "H1,""" & strGETNM01 & """,""" & TALVAVAN_EditMojiForCSV_Proc1(strDate) & """"
+            strXMLNM = CCA_EditMojiForCSV_Proc1(CCA_Split(strGETNM01, 1))
+            strGETNM01 = CCA_EditMojiForCSV_Proc1(CCA_Split(strGETNM01, 0))
+            strHead = "H1,""" & strGETNM01 & """,""" & CCA_EditMojiForCSV_Proc1(strDate) & """"
             Return strHead
         End If
     End Function
@@ -261,12 +261,12 @@ Bv:
     ''' </summary>
     Private Function ChangePage(strText As String) As Boolean
         Dim strNyuRyokuR, strSabuR, strSiR, strSiyeR, strSyouR, strNenGatuR As String
-        strNyuRyokuR = TALVAVAN_Split(strText, 2)
-        strSabuR = TALVAVAN_Split(strText, 4)
-        strSiR = TALVAVAN_Split(strText, 5)
-        strSiyeR = TALVAVAN_Split(strText, 6)
-        strSyouR = TALVAVAN_Split(strText, 7)
-        strNenGatuR = TALVAVAN_Split(strText, 8)
+        strNyuRyokuR = CCA_Split(strText, 2)
+        strSabuR = CCA_Split(strText, 4)
+        strSiR = CCA_Split(strText, 5)
+        strSiyeR = CCA_Split(strText, 6)
+        strSyouR = CCA_Split(strText, 7)
+        strNenGatuR = CCA_Split(strText, 8)
         If (g_strNyuRyoku = "") And (g_strSabu = "") And (g_strSi = "") And
             (g_strSiye = "") And (g_strSyou = "") And (g_strNenGatu = "") Then
             g_strNyuRyoku = strNyuRyokuR

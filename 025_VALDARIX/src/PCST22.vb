@@ -81,22 +81,22 @@ Module PCST22
             End If
 
             Dim strRepoID As String
-            strRepoID = TALVAVAN_Split(strLine, 2)
+            strRepoID = CCA_Split(strLine, 2)
             If strRepoID <> B731 Then
                 Continue For
             End If
 
             Dim strSikibetu As String
-            strSikibetu = TALVAVAN_Split(strLine, 3)
+            strSikibetu = CCA_Split(strLine, 3)
             If strRepoID <> B731 Then
                 Continue For
             End If
 
             Dim strTenshu As String
-            strTenshu = TALVAVAN_Split(strLine, 4)
+            strTenshu = CCA_Split(strLine, 4)
 
             Dim nyuryoku As String
-            nyuryoku = TALVAVAN_GetItem(strLine, 9, True)
+            nyuryoku = CCA_GetItem(strLine, 9, True)
             If nyuryoku <> "0201" Then
                 Continue For
             End If
@@ -109,7 +109,7 @@ Module PCST22
 
 
                 Dim strRyakugo As String
-                strRyakugo = TALVAVAN_Split(strLine, 5)
+                strRyakugo = CCA_Split(strLine, 5)
                 'header固定項目を設定
                 g_strHead = GetHeadInfo(strRepoID, strSikibetu, strRyakugo)
 
@@ -133,7 +133,7 @@ Module PCST22
             End If
 
             Dim strText As String
-            strText = TALVAVAN_ChangeLineFirst(strTenshu, strLine)
+            strText = CCA_ChangeLineFirst(strTenshu, strLine)
 
             Call InSertDataToArr(strTenshu, strText)
         Next K
@@ -144,14 +144,14 @@ Module PCST22
 
         'g_strInputCsv CSV出力を制御するのに,判定が必要
         'TR11との比較なし
-        If Not TALVAVAN_RecordChanage(g_strInputCsv, 0, "PCST22") Then
+        If Not CCA_RecordChanage(g_strInputCsv, 0, "PCST22") Then
             Erase g_strCsvD1
             Erase g_strCsvD2
             Erase g_strInputCsv
             Return False
         End If
 
-        If Not TALVAVAN_AppendCSV(g_strInputCsv, 0) Then
+        If Not CCA_AppendCSV(g_strInputCsv, 0) Then
             Erase g_strCsvD1
             Erase g_strCsvD2
             Erase g_strInputCsv
@@ -220,7 +220,7 @@ ExitErr:
         Dim arrNyuryoku(4) As String
         Dim strChohyoTime As String
         '帳票タイムスタンプ
-        arrNyuryoku(0) = TALVAVAN_GetWaNendo(Year(Now))
+        arrNyuryoku(0) = CCA_GetWaNendo(Year(Now))
         arrNyuryoku(1) = Month(Now)
         arrNyuryoku(2) = "月"
         arrNyuryoku(3) = Day(Now)
@@ -240,12 +240,12 @@ ExitErr:
         End If
 
         ' Sets the XML file name and page name used by the XML_ID line and the page log.
-        g_strXmlNm = TALVAVAN_EditMojiForCSV_Proc1(TALVAVAN_Split(tmpStr, 1))
-        g_strPageName = TALVAVAN_EditMojiForCSV_Proc1(TALVAVAN_Split(tmpStr, 0))
+        g_strXmlNm = CCA_EditMojiForCSV_Proc1(CCA_Split(tmpStr, 1))
+        g_strPageName = CCA_EditMojiForCSV_Proc1(CCA_Split(tmpStr, 0))
         ' The header line is H1,"page name","timestamp"; page total and page number are added when
         ' the pages are built. The timestamp has no zero padding, e.g. the era year followed by
         ' "3月7日作成".
-        GetHeadInfo = "H1," & """" & g_strPageName & """," & """" & TALVAVAN_EditMojiForCSV_Proc1(strChohyoTime) & """"
+        GetHeadInfo = "H1," & """" & g_strPageName & """," & """" & CCA_EditMojiForCSV_Proc1(strChohyoTime) & """"
 
 
     End Function
@@ -398,17 +398,17 @@ ExitErr:
         Dim strNyuRyoku As String 'ttn_nyuryoku + ttn_nyuryokusikibetu + ttn_tekiyo
         Dim strNyuRyokuCheck As String
         ' The keys are fields 2 and 4 to 8 of a D2 row.
-        strNyuRyoku = TALVAVAN_Split(strText, 2)
-        strNyuRyokuCheck = TALVAVAN_Split(strText, 4)
+        strNyuRyoku = CCA_Split(strText, 2)
+        strNyuRyokuCheck = CCA_Split(strText, 4)
 
         Dim strKensaku_1 As String
         Dim strKensaku_2 As String
         Dim strKensaku_3 As String
         Dim strKensaku_4 As String
-        strKensaku_1 = TALVAVAN_Split(strText, 5)
-        strKensaku_2 = TALVAVAN_Split(strText, 6)
-        strKensaku_3 = TALVAVAN_Split(strText, 7)
-        strKensaku_4 = TALVAVAN_Split(strText, 8)
+        strKensaku_1 = CCA_Split(strText, 5)
+        strKensaku_2 = CCA_Split(strText, 6)
+        strKensaku_3 = CCA_Split(strText, 7)
+        strKensaku_4 = CCA_Split(strText, 8)
 
         ' Blank keys mean a fresh group: take this row's keys and report no break.
         If g_strNyuRyoku = "" And g_strSabu = "" And g_strSi = "" And g_strSiye = "" And g_strSyou = "" And g_strNenGatu = "" Then

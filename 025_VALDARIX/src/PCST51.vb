@@ -137,7 +137,7 @@ Module PCST51
         End If
 
         ' The page count is logged only after the file has been written.
-        PrintLogPage(ModuleID:="PCST51", ModuleNm:=g_strPCST51Nm, PageCount:=CStr(g_lngPageCount))
+        PrintLogPage("PCST51", g_strPCST51Nm, CStr(g_lngPageCount))
 
         'UPGRADE_NOTE: オブジェクト g_strCsvD1 をクリーンアップ できません。 詳細については、 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6"' をクリックしてください。
         g_strCsvD1 = Nothing
@@ -159,7 +159,7 @@ ErrorSB:
         g_strInputCsv = Nothing
 
         MsgBox("NEL10E9999:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description, MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, "明細書印刷システムエラー")
-        PrintLogEndErr(Process:="ＣＳＶファイルへインポート処理", ErrID:="NEL10E9999", ErrMsg:=Err.Description)
+        PrintLogEndErr("ＣＳＶファイルへインポート処理", "NEL10E9999", Err.Description)
         Return False
 
     End Function

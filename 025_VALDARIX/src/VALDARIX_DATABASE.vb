@@ -7,9 +7,9 @@ Option Explicit On
 ''' </summary>
 Module VALDARIX_DATABASE
 
-    Private m_AdoCn As OleDb.OleDbConnection = Nothing              'ＤＢオブジェクト（クラス内でのみ）
-    Private s_Command As New OleDb.OleDbCommand                     'Ｗｅｂサービス用コマンドオブジェクト
-    Private sys_Adapter As New OleDb.OleDbDataAdapter
+    Private m_AdoCn As Odbc.OdbcConnection = Nothing              'ＤＢオブジェクト（クラス内でのみ）
+    Private s_Command As New Odbc.OdbcCommand                     'Ｗｅｂサービス用コマンドオブジェクト
+    Private sys_Adapter As New Odbc.OdbcDataAdapter
     Private m_bleOpenFlag As Boolean = False                        'DB接続状況（Ｏｐｅｎした場合Ｔｒｕｅ，ＣｌｏｓｅしてＦａｌｓｅ）
     Private m_strConectInfo As String                               '接続キーワード（ユーザＩＤ，パスワード，ドライバ固有情報）
 
@@ -43,9 +43,9 @@ Module VALDARIX_DATABASE
             Return True
         End If
 
-        ' The database file must sit beside the executable, and the Jet 4.0 provider loads only in
-        ' a 32-bit process.
-        m_AdoCn = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Application.StartupPath & "\PrintCsv.mdb;Jet OLEDB:Database Password=" & "password")
+        ' The database file must sit beside the executable, and it is opened through the Access
+        ' ODBC driver.
+        m_AdoCn = New Odbc.OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & Application.StartupPath & "\PrintCsv.mdb;PWD=" & "password")
         m_AdoCn.Open()
         m_bleOpenFlag = True
 
@@ -101,7 +101,7 @@ OPENDB_ERR:
             Return True
         End If
 
-        sys_Adapter.SelectCommand = New OleDb.OleDbCommand
+        sys_Adapter.SelectCommand = New Odbc.OdbcCommand
         sys_Adapter.SelectCommand.CommandType = CommandType.Text
         sys_Adapter.SelectCommand.CommandText = strQuery
         sys_Adapter.SelectCommand.Connection = m_AdoCn

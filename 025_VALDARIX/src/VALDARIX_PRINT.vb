@@ -9,7 +9,7 @@ Module VALDARIX_PRINT
     ''' Return value 0 means success. ErrMassage is filled by the native library, so the caller must
     ''' pass a StringBuilder with enough capacity.
     ''' </summary>
-    Public Declare Function ReportPrintXcp Lib "ReportPrinter.dll" (ByVal CapXMLFile As String, ByVal PrintMode As Integer, ByVal PrintName As String,
+    Public Declare Function ReportPrintXcp Lib "ReportPrinter.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal CapXMLFile As String, ByVal PrintMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal PrintName As String,
                                                                     ByRef ErrCode As Integer, ByVal ErrMassage As StringBuilder) As Integer
 
     ''' <summary>
