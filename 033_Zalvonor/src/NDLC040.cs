@@ -90,8 +90,8 @@ namespace Zalvonor
                 System.IO.BinaryReader objReadInBin = new System.IO.BinaryReader(objFileStreamOrg);
 
                 // 先頭からやります
-                NDLG040.DefInstance.axCrypt1.OpenRC4(str_Password, neoCRYPTLib.RC4HashALG.netHashMD5, true);
-                NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.netHashSHA1);
+                NDLG040.DefInstance.axCrypt1.OpenRC4(str_Password, neoCRYPTLib.RC4HashALG.RC4HashMD5, true);
+                NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.HashSHA);
 
                 // 256バイト ずつ処理する
                 for (lngReadPos = (long)(0); (lngReadPos < lngfileLenTmp); lngReadPos += (long)(SELTETIA_READ_SIZE))
@@ -218,8 +218,8 @@ namespace Zalvonor
                 System.IO.BinaryReader objReadInBin = new System.IO.BinaryReader(objFileStreamOrg);
 
                 // 先頭からやります
-                NDLG040.DefInstance.axCrypt1.OpenRC4(str_Password, neoCRYPTLib.RC4HashALG.netHashMD5, true);
-                NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.netHashSHA1);
+                NDLG040.DefInstance.axCrypt1.OpenRC4(str_Password, neoCRYPTLib.RC4HashALG.RC4HashMD5, true);
+                NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.HashSHA);
 
                 // 256バイト ずつ処理する
                 for (lngReadPos = (long)(0); (lngReadPos < lngfileLenTmp); lngReadPos += (long)(bytInData.Length))
