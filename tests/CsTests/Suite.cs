@@ -49,7 +49,9 @@ public static class Suite
         var psi = new ProcessStartInfo("sqlite3", "\"" + mdb + "\"") { UseShellExecute = false, RedirectStandardInput = true };
         using (var p = Process.Start(psi))
         {
-            p.StandardInput.Write(File.ReadAllText(Path.Combine(Root, "db", name + ".sql")));
+            // The sqlite3 shell takes UTF-8, whatever the locale's code page.
+            var sql = File.ReadAllBytes(Path.Combine(Root, "db", name + ".sql"));
+            p.StandardInput.BaseStream.Write(sql, 0, sql.Length);
             p.StandardInput.Close();
             p.WaitForExit();
         }
@@ -58,10 +60,11 @@ public static class Suite
     /// <summary>Runs one query on out/NAME.mdb with the sqlite3 shell; rows as lines, columns joined by '|'.</summary>
     public static string[] Query(string name, string sql)
     {
-        var psi = new ProcessStartInfo("sqlite3", "\"" + Path.Combine(Out, name + ".mdb") + "\"") { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true };
+        var psi = new ProcessStartInfo("sqlite3", "\"" + Path.Combine(Out, name + ".mdb") + "\"") { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true, StandardOutputEncoding = Encoding.UTF8 };
         using (var p = Process.Start(psi))
         {
-            p.StandardInput.Write(sql);
+            var bytes = Encoding.UTF8.GetBytes(sql);
+            p.StandardInput.BaseStream.Write(bytes, 0, bytes.Length);
             p.StandardInput.Close();
             var text = p.StandardOutput.ReadToEnd();
             p.WaitForExit();
