@@ -212,12 +212,12 @@ Err_Renamed:
             con.Open()
 
             ' Column schema of the ODBC data source, read through a separate OdbcConnection on the
-            ' same DSN. The restriction array is catalog, schema, table and column, so only this
-            ' table's columns are returned.
+            ' same DSN. Only this table's columns are returned, in the rows of catalog, schema,
+            ' table and column.
             Dim table = New DataTable
 
             '//テーブルのスキーマ情報を取得する。この場合列（フィールド）スキーマ
-            table = con.GetSchema("Columns", New String() {Nothing, Nothing, "N9004_TEISEITBL", Nothing})
+            table = GetColumnsSchema(con, "N9004_TEISEITBL")
 
             '//列名に指定の物が含まれていない場合
             bNotFound = True
@@ -308,7 +308,7 @@ Err_Renamed:
             Dim table = New DataTable
 
             '//テーブルのスキーマ情報を取得する。この場合列（フィールド）スキーマ
-            table = con.GetSchema("Columns", New String() {Nothing, Nothing, "N9011_HIHGSIDOTBL", Nothing})
+            table = GetColumnsSchema(con, "N9011_HIHGSIDOTBL")
 
             '//列名に指定の物が含まれていない場合
             bNotFound = True
@@ -392,7 +392,7 @@ Err_Renamed:
             Dim table = New DataTable
 
             '//テーブルのスキーマ情報を取得する。この場合列（フィールド）スキーマ
-            table = con.GetSchema("Columns", New String() {Nothing, Nothing, "N9012_HIHGSTSTBL", Nothing})
+            table = GetColumnsSchema(con, "N9012_HIHGSTSTBL")
 
             '//列名に指定の物が含まれていない場合
             bNotFound = True
@@ -454,6 +454,18 @@ Err_Renamed:
         End
 
         Return False
+    End Function
+
+    ''' <summary>
+    ''' 表の列スキーマ (OdbcConnection.GetSchema("Columns") と同じ並び: カタログ, スキーマ, 表名, 列名)。
+    ''' Mono の System.Data は ODBC のスキーマ情報を持たず GetSchema が使えないため、データベース (SQLite) の pragma_table_info から読む。
+    ''' </summary>
+    Private Function GetColumnsSchema(ByVal con As OdbcConnection, ByVal strTableName As String) As DataTable
+        Dim cmd As New OdbcCommand("SELECT NULL, NULL, ?, name FROM pragma_table_info(?)", con)
+        cmd.Parameters.AddWithValue("TABLE_NAME", strTableName)
+        cmd.Parameters.AddWithValue("TABLE_NAME2", strTableName)
+        GetColumnsSchema = New DataTable
+        Call New OdbcDataAdapter(cmd).Fill(GetColumnsSchema)
     End Function
 
     ''' <summary>
