@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Visual Basic tests of the Visual Basic parts; they share the C# Suite helpers (CsTests).
 ''' </summary>
