@@ -98,10 +98,12 @@ namespace SELBELIA80
                 {
                     odbcConn.Open();
                     OdbcCommand createCommand;
-                    // The "TABLES" schema collection lists every table the DSN exposes. The loop
+                    // The table list of the database behind the DSN (Mono's OdbcConnection has no
+                    // GetSchema metadata, so the list is read from the SQLite catalog). The loop
                     // stops at the first exact match, and the match is case sensitive because
                     // string.Equals compares ordinally.
-                    DataTable tableList = odbcConn.GetSchema("TABLES");
+                    DataTable tableList = new DataTable();
+                    new OdbcDataAdapter("SELECT name AS TABLE_NAME FROM sqlite_master WHERE type = 'table'", odbcConn).Fill(tableList);
                     for (int i = 0; i < tableList.Rows.Count; i++)
                     {
                         string tableName = tableList.Rows[i]["TABLE_NAME"].ToString();

@@ -12,7 +12,8 @@
  *    #yyyy/MM/dd HH:mm:ss# / #yyyy/MM/dd# の日付リテラル → 'yyyy-MM-dd HH:mm:ss'、
  *    SELECT DISTINCTROW → SELECT DISTINCT、ISNULL(x) → ((x) IS NULL)、LEFT(x, n) → SUBSTR(x, 1, n)、
  *    ALTER TABLE t ADD a ..., b ... → 列ごとの ALTER TABLE t ADD (SQLExecDirect のとき)。
- *  - バインドされた日時パラメータは秒までの 'yyyy-MM-dd HH:mm:ss' の文字列で渡す (リテラルと同じ形)。
+ *  - 日時は 'yyyy-MM-dd HH:mm:ss' の文字列で格納する: バインドされた日時パラメータも、Jet と同じく
+ *    日時の列に渡る日付の文字列 ('yyyy/MM/dd' のリテラルや文字列パラメータ) も、この形にして渡す。
  *  - ワイド文字版 (…W) の関数: UTF-16 と UTF-8 を変換して SQLite ドライバの ANSI 版を呼ぶ。
  */
 #define _GNU_SOURCE
@@ -55,9 +56,10 @@ static void *sym(const char *name)
     return g_lib ? dlsym(g_lib, name) : NULL;
 }
 
-#define REAL(name, ret, params) static ret (*p_##name) params; \
-    if (!p_##name) p_##name = (ret (*) params)sym(#name); \
-    if (!p_##name) return SQL_ERROR
+#define REAL_OR(name, params, fail) static SQLRETURN (*p_##name) params; \
+    if (!p_##name) p_##name = (SQLRETURN (*) params)sym(#name); \
+    if (!p_##name) return fail
+#define REAL(name, ret, params) REAL_OR(name, params, SQL_ERROR)
 
 #define FWD(name, params, args) \
     SQLRETURN SQL_API name params { REAL(name, SQLRETURN, params); return p_##name args; }
@@ -98,7 +100,7 @@ static void drop_conn(SQLHDBC hdbc)
     pthread_mutex_unlock(&g_mtx);
 }
 
-static void drop_ts(SQLHSTMT hstmt, SQLUSMALLINT num);
+static void drop_stmt(SQLHSTMT hstmt, int whole);
 
 /* ---- UTF-16 (SQLWCHAR) と UTF-8 ---- */
 
@@ -452,7 +454,7 @@ SQLRETURN SQL_API SQLFreeHandle(SQLSMALLINT type, SQLHANDLE h)
 {
     REAL(SQLFreeHandle, SQLRETURN, (SQLSMALLINT, SQLHANDLE));
     if (type == SQL_HANDLE_DBC) drop_conn(h);
-    if (type == SQL_HANDLE_STMT) drop_ts(h, 0);
+    if (type == SQL_HANDLE_STMT) drop_stmt(h, 1);
     return p_SQLFreeHandle(type, h);
 }
 
@@ -465,81 +467,289 @@ SQLRETURN SQL_API SQLFreeConnect(SQLHDBC hdbc)
 
 /* ---- 文の実行 ---- */
 
-/* 日時パラメータ: SQLite ドライバは日時をミリ秒付きで文字列化するので、実行の直前に自分で
- * 'yyyy-MM-dd HH:mm:ss' (リテラルと同じ形) にして文字列として渡す */
-typedef struct tsparam {
-    SQLHSTMT hstmt; SQLUSMALLINT num; SQLSMALLINT ctype; SQLPOINTER value; SQLLEN *ind;
-    char buf[32]; SQLLEN len; struct tsparam *next;
-} tsparam;
-static tsparam *g_ts;
+/* 文ごとの情報: 接続と、バインドされたパラメータ。
+ * 日時パラメータ: SQLite ドライバは日時をミリ秒付きで文字列化するので、実行の直前に自分で
+ * 'yyyy-MM-dd HH:mm:ss' (リテラルと同じ形) にして文字列として渡す。
+ * 文字列パラメータ: 日時の列に渡る ? に Jet の日付の文字列 (yyyy/MM/dd [HH:mm:ss]) が来たら、
+ * Jet と同じく日時として同じ形にする。 */
+typedef struct param {
+    SQLUSMALLINT num; SQLSMALLINT io, ctype, sqltype; SQLULEN colsize; SQLSMALLINT digits;
+    SQLPOINTER value; SQLLEN buflen; SQLLEN *ind; char buf[32]; SQLLEN len; struct param *next;
+} param;
+typedef struct stmt { SQLHSTMT hstmt; SQLHDBC hdbc; unsigned char datepar[256]; param *params; struct stmt *next; } stmt;
+static stmt *g_stmts;
 
-static void drop_ts(SQLHSTMT hstmt, SQLUSMALLINT num)
+/* 呼び出し側で g_mtx を持つこと */
+static stmt *find_stmt(SQLHSTMT hstmt, int create)
 {
-    tsparam **pp = &g_ts, *t;
+    stmt *t;
+    for (t = g_stmts; t; t = t->next) if (t->hstmt == hstmt) return t;
+    if (!create) return NULL;
+    t = calloc(1, sizeof *t);
+    t->hstmt = hstmt; t->next = g_stmts; g_stmts = t;
+    return t;
+}
+
+static void add_stmt(SQLHDBC hdbc, SQLHSTMT hstmt)
+{
     pthread_mutex_lock(&g_mtx);
-    while ((t = *pp))
-        if (t->hstmt == hstmt && (!num || t->num == num)) { *pp = t->next; free(t); } else pp = &t->next;
+    find_stmt(hstmt, 1)->hdbc = hdbc;
     pthread_mutex_unlock(&g_mtx);
 }
 
-static void format_ts(SQLHSTMT hstmt)
+static void free_params(param *p) { while (p) { param *n = p->next; free(p); p = n; } }
+
+static void drop_stmt(SQLHSTMT hstmt, int whole)
 {
-    tsparam *t;
+    stmt **pp, *t;
     pthread_mutex_lock(&g_mtx);
-    for (t = g_ts; t; t = t->next) {
-        if (t->hstmt != hstmt) continue;
-        if (t->ind && *t->ind == SQL_NULL_DATA) { t->len = SQL_NULL_DATA; continue; }
-        if (t->ctype == SQL_C_TYPE_DATE || t->ctype == SQL_C_DATE) {
-            SQL_DATE_STRUCT *d = t->value;
-            snprintf(t->buf, sizeof t->buf, "%04d-%02d-%02d 00:00:00", d->year, d->month, d->day);
-        } else {
-            SQL_TIMESTAMP_STRUCT *d = t->value;
-            snprintf(t->buf, sizeof t->buf, "%04d-%02d-%02d %02d:%02d:%02d", d->year, d->month, d->day, d->hour, d->minute, d->second);
+    for (pp = &g_stmts; (t = *pp); pp = &t->next)
+        if (t->hstmt == hstmt) {
+            free_params(t->params); t->params = NULL;
+            if (whole) { *pp = t->next; free(t); }
+            break;
         }
-        t->len = SQL_NTS;
-    }
     pthread_mutex_unlock(&g_mtx);
+}
+
+/* 'yyyy/MM/dd [HH:mm[:ss]]' (区切りは / か -) を 'yyyy-MM-dd HH:mm:ss' に。読めなければ 0 */
+static int jet_date_text(const char *s, size_t n, char *out, size_t size)
+{
+    int v[6] = {0, 0, 0, 0, 0, 0}, k;
+    size_t i = 0;
+    for (k = 0; k < 6; k++) {
+        size_t st;
+        while (i < n && s[i] == ' ') i++;
+        if (k == 3 && i >= n) break;
+        st = i;
+        while (i < n && isdigit((unsigned char)s[i])) v[k] = v[k] * 10 + (s[i++] - '0');
+        if (i == st || (k == 0 && i - st != 4)) return 0;
+        if (k == 5 || i >= n) { k++; break; }
+        if (k < 2 ? (s[i] != '/' && s[i] != '-') : k == 2 ? s[i] != ' ' : s[i] != ':') return 0;
+        i++;
+    }
+    while (i < n && s[i] == ' ') i++;
+    if (i != n || k < 3 || k == 4 || v[1] < 1 || v[1] > 12 || v[2] < 1 || v[2] > 31) return 0;
+    snprintf(out, size, "%04d-%02d-%02d %02d:%02d:%02d", v[0], v[1], v[2], v[3], v[4], v[5]);
+    return 1;
+}
+
+static void bind_params(stmt *t)
+{
+    param *p;
+    REAL_OR(SQLBindParameter, (SQLHSTMT, SQLUSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLULEN, SQLSMALLINT, SQLPOINTER, SQLLEN, SQLLEN *), );
+    for (p = t->params; p; p = p->next) {
+        int date = p->ctype == SQL_C_TIMESTAMP || p->ctype == SQL_C_TYPE_TIMESTAMP || p->ctype == SQL_C_DATE || p->ctype == SQL_C_TYPE_DATE;
+        if (p->ind && *p->ind == SQL_NULL_DATA) { p->len = SQL_NULL_DATA; continue; }
+        if (p->ctype == SQL_C_DATE || p->ctype == SQL_C_TYPE_DATE) {
+            SQL_DATE_STRUCT *d = p->value;
+            snprintf(p->buf, sizeof p->buf, "%04d-%02d-%02d 00:00:00", d->year, d->month, d->day);
+        } else if (date) {
+            SQL_TIMESTAMP_STRUCT *d = p->value;
+            snprintf(p->buf, sizeof p->buf, "%04d-%02d-%02d %02d:%02d:%02d", d->year, d->month, d->day, d->hour, d->minute, d->second);
+        } else {
+            char *text = NULL;
+            if (p->num < sizeof t->datepar && t->datepar[p->num]) {
+                SQLLEN n = p->ind && *p->ind >= 0 ? *p->ind : SQL_NTS;
+                text = p->ctype == SQL_C_WCHAR ? w2u(p->value, n == SQL_NTS ? SQL_NTS : (SQLINTEGER)(n / sizeof(SQLWCHAR)))
+                     : n == SQL_NTS ? strdup(p->value) : strndup(p->value, n);
+            }
+            date = text && jet_date_text(text, strlen(text), p->buf, sizeof p->buf);
+            free(text);
+            if (!date) {
+                p_SQLBindParameter(t->hstmt, p->num, p->io, p->ctype, p->sqltype, p->colsize, p->digits, p->value, p->buflen, p->ind);
+                continue;
+            }
+        }
+        p->len = SQL_NTS;
+        p_SQLBindParameter(t->hstmt, p->num, p->io, SQL_C_CHAR, SQL_VARCHAR, 19, 0, p->buf, sizeof p->buf, &p->len);
+    }
 }
 
 SQLRETURN SQL_API SQLBindParameter(SQLHSTMT hstmt, SQLUSMALLINT num, SQLSMALLINT io, SQLSMALLINT ctype, SQLSMALLINT sqltype,
                                    SQLULEN colsize, SQLSMALLINT digits, SQLPOINTER value, SQLLEN buflen, SQLLEN *ind)
 {
     REAL(SQLBindParameter, SQLRETURN, (SQLHSTMT, SQLUSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLULEN, SQLSMALLINT, SQLPOINTER, SQLLEN, SQLLEN *));
-    drop_ts(hstmt, num);
-    if (io == SQL_PARAM_INPUT && value && (ctype == SQL_C_TIMESTAMP || ctype == SQL_C_TYPE_TIMESTAMP || ctype == SQL_C_DATE || ctype == SQL_C_TYPE_DATE)) {
-        tsparam *t = calloc(1, sizeof *t);
-        t->hstmt = hstmt; t->num = num; t->ctype = ctype; t->value = value; t->ind = ind;
-        pthread_mutex_lock(&g_mtx);
-        t->next = g_ts; g_ts = t;
-        pthread_mutex_unlock(&g_mtx);
-        return p_SQLBindParameter(hstmt, num, io, SQL_C_CHAR, SQL_VARCHAR, 19, 0, t->buf, sizeof t->buf, &t->len);
+    pthread_mutex_lock(&g_mtx);
+    {
+        stmt *t = find_stmt(hstmt, 1);
+        param **pp, *p;
+        for (pp = &t->params; (p = *pp); pp = &p->next)
+            if (p->num == num) { *pp = p->next; free(p); break; }
+        if (io == SQL_PARAM_INPUT && value && (ctype == SQL_C_TIMESTAMP || ctype == SQL_C_TYPE_TIMESTAMP || ctype == SQL_C_DATE
+                                               || ctype == SQL_C_TYPE_DATE || ctype == SQL_C_CHAR || ctype == SQL_C_WCHAR)) {
+            p = calloc(1, sizeof *p);
+            p->num = num; p->io = io; p->ctype = ctype; p->sqltype = sqltype; p->colsize = colsize; p->digits = digits;
+            p->value = value; p->buflen = buflen; p->ind = ind; p->next = t->params; t->params = p;
+        }
     }
+    pthread_mutex_unlock(&g_mtx);
     return p_SQLBindParameter(hstmt, num, io, ctype, sqltype, colsize, digits, value, buflen, ind);
+}
+
+static void prepare_params(SQLHSTMT hstmt)
+{
+    stmt *t;
+    pthread_mutex_lock(&g_mtx);
+    if ((t = find_stmt(hstmt, 0))) bind_params(t);
+    pthread_mutex_unlock(&g_mtx);
+}
+
+/* ---- 日時の列に渡る値 (リテラルと ?) ---- */
+
+typedef struct { int kind; size_t start, end; const char *col; size_t collen; } valtok;   /* kind: '?' か '\'' */
+
+/* 値 (? と引用符の文字列) と、それが渡る列 (col = 値 / INSERT の列リスト) を拾う */
+static size_t scan_values(const char *s, valtok **out)
+{
+    size_t len = strlen(s), i = 0, n = 0, ncols = 0;
+    const char *cols[256]; size_t colslen[256];
+    int ptype = 0, pptype = 0, depth = 0, state = 0, idx = 0;   /* state: 1 INSERT, 2 列リスト, 3 VALUES 待ち, 4 VALUES */
+    const char *pid = NULL, *ppid = NULL; size_t pidlen = 0, ppidlen = 0;
+    *out = NULL;
+    while (i < len) {
+        int type; const char *id = NULL; size_t idlen = 0, st = i;
+        char c = s[i];
+        if (isspace((unsigned char)c)) { i++; continue; }
+        if (c == '\'' || c == '"') { i = skip_quoted(s, i, len); type = '\''; }
+        else if (c == '[') { i = skip_quoted(s, i, len); type = 'i'; id = s + st + 1; idlen = i - st - 2; }
+        else if (isword((unsigned char)c)) { while (i < len && isword((unsigned char)s[i])) i++; type = 'i'; id = s + st; idlen = i - st; }
+        else if (c == '?') { i++; type = '?'; }
+        else if (strchr("=<>!", c)) { while (i < len && strchr("=<>!", s[i])) i++; type = '='; }
+        else { i++; type = c; }
+        if (type == 'i' && !state && !strncasecmp(id, "INSERT", 6) && idlen == 6) state = 1;
+        else if (state == 1 && type == '(') { state = 2; ncols = 0; }
+        else if (state == 2 && type == 'i' && ncols < 256) { cols[ncols] = id; colslen[ncols++] = idlen; }
+        else if (state == 2 && type == ')') state = 3;
+        else if (state == 3 && type == '(') { state = 4; depth = 0; idx = 0; }
+        if (state == 4) {
+            if (type == '(') depth++;
+            else if (type == ')') depth--;
+            else if (type == ',' && depth == 1) idx++;
+        }
+        if (type == '?' || type == '\'') {
+            valtok v = { type, st, i, NULL, 0 };
+            if (ptype == '=' && pptype == 'i') { v.col = ppid; v.collen = ppidlen; }
+            else if (state == 4 && depth == 1 && (ptype == '(' || ptype == ',') && (size_t)idx < ncols) { v.col = cols[idx]; v.collen = colslen[idx]; }
+            *out = realloc(*out, (n + 1) * sizeof **out);
+            (*out)[n++] = v;
+        }
+        pptype = ptype; ppid = pid; ppidlen = pidlen;
+        ptype = type; pid = id; pidlen = idlen;
+    }
+    return n;
+}
+
+/* データベースの日時の列の名前 (",名前,名前," の形、大文字) */
+static char *date_columns(SQLHDBC hdbc)
+{
+    SQLHSTMT h;
+    sbuf b = {0};
+    char name[256];
+    SQLLEN n;
+    REAL_OR(SQLAllocHandle, (SQLSMALLINT, SQLHANDLE, SQLHANDLE *), NULL);
+    REAL_OR(SQLExecDirect, (SQLHSTMT, SQLCHAR *, SQLINTEGER), NULL);
+    REAL_OR(SQLFetch, (SQLHSTMT), NULL);
+    REAL_OR(SQLGetData, (SQLHSTMT, SQLUSMALLINT, SQLSMALLINT, SQLPOINTER, SQLLEN, SQLLEN *), NULL);
+    REAL_OR(SQLFreeHandle, (SQLSMALLINT, SQLHANDLE), NULL);
+    PUTS(&b, ",");
+    if (!SQL_SUCCEEDED(p_SQLAllocHandle(SQL_HANDLE_STMT, hdbc, &h))) return b.s;
+    if (SQL_SUCCEEDED(p_SQLExecDirect(h, (SQLCHAR *)"SELECT upper(p.name) FROM sqlite_master m, pragma_table_info(m.name) p "
+                                      "WHERE m.type = 'table' AND (upper(p.type) LIKE '%DATE%' OR upper(p.type) LIKE '%TIME%')", SQL_NTS)))
+        while (SQL_SUCCEEDED(p_SQLFetch(h)))
+            if (SQL_SUCCEEDED(p_SQLGetData(h, 1, SQL_C_CHAR, name, sizeof name, &n)) && n > 0) { PUTS(&b, name); PUTS(&b, ","); }
+    p_SQLFreeHandle(SQL_HANDLE_STMT, h);
+    return b.s;
+}
+
+static int in_list(const char *list, const char *col, size_t collen)
+{
+    char key[260];
+    size_t i;
+    if (!col || collen > 250) return 0;
+    key[0] = ',';
+    for (i = 0; i < collen; i++) key[i + 1] = toupper((unsigned char)col[i]);
+    key[collen + 1] = ',';
+    key[collen + 2] = 0;
+    return strstr(list, key) != NULL;
+}
+
+/* 日時の列に渡る日付の文字列リテラルを 'yyyy-MM-dd HH:mm:ss' にし、日時の列に渡る ? に印を付ける */
+static char *date_values(SQLHSTMT hstmt, char *sql)
+{
+    valtok *v;
+    size_t n = scan_values(sql, &v), k, any = 0, last = 0, pnum = 0;
+    stmt *t;
+    SQLHDBC hdbc;
+    char *list, iso[32];
+    sbuf b = {0};
+    pthread_mutex_lock(&g_mtx);
+    t = find_stmt(hstmt, 1);
+    memset(t->datepar, 0, sizeof t->datepar);
+    hdbc = t->hdbc;
+    pthread_mutex_unlock(&g_mtx);
+    for (k = 0; k < n; k++) any |= v[k].col != NULL;
+    if (!any || !hdbc) { free(v); return sql; }
+    if (!(list = date_columns(hdbc))) { free(v); return sql; }
+    put(&b, "", 0);
+    for (k = 0; k < n; k++) {
+        int date = in_list(list, v[k].col, v[k].collen);
+        if (v[k].kind == '?') {
+            pnum++;
+            if (date && pnum < sizeof t->datepar) { pthread_mutex_lock(&g_mtx); find_stmt(hstmt, 1)->datepar[pnum] = 1; pthread_mutex_unlock(&g_mtx); }
+        } else if (date && jet_date_text(sql + v[k].start + 1, v[k].end - v[k].start - 2, iso, sizeof iso)) {
+            put(&b, sql + last, v[k].start - last);
+            PUTS(&b, "'"); PUTS(&b, iso); PUTS(&b, "'");
+            last = v[k].end;
+        }
+    }
+    PUTS(&b, sql + last);
+    free(list);
+    free(v);
+    free(sql);
+    return b.s;
 }
 
 SQLRETURN SQL_API SQLExecute(SQLHSTMT hstmt)
 {
     REAL(SQLExecute, SQLRETURN, (SQLHSTMT));
-    format_ts(hstmt);
+    prepare_params(hstmt);
     return p_SQLExecute(hstmt);
 }
 
 SQLRETURN SQL_API SQLFreeStmt(SQLHSTMT hstmt, SQLUSMALLINT option)
 {
     REAL(SQLFreeStmt, SQLRETURN, (SQLHSTMT, SQLUSMALLINT));
-    if (option == SQL_RESET_PARAMS || option == SQL_DROP) drop_ts(hstmt, 0);
+    if (option == SQL_RESET_PARAMS || option == SQL_DROP) drop_stmt(hstmt, option == SQL_DROP);
     return p_SQLFreeStmt(hstmt, option);
 }
 
+SQLRETURN SQL_API SQLAllocHandle(SQLSMALLINT type, SQLHANDLE in, SQLHANDLE *out)
+{
+    SQLRETURN rc;
+    REAL(SQLAllocHandle, SQLRETURN, (SQLSMALLINT, SQLHANDLE, SQLHANDLE *));
+    rc = p_SQLAllocHandle(type, in, out);
+    if (SQL_SUCCEEDED(rc) && type == SQL_HANDLE_STMT) add_stmt(in, *out);
+    return rc;
+}
+
+SQLRETURN SQL_API SQLAllocStmt(SQLHDBC hdbc, SQLHSTMT *out)
+{
+    SQLRETURN rc;
+    REAL(SQLAllocStmt, SQLRETURN, (SQLHDBC, SQLHSTMT *));
+    rc = p_SQLAllocStmt(hdbc, out);
+    if (SQL_SUCCEEDED(rc)) add_stmt(hdbc, *out);
+    return rc;
+}
 
 SQLRETURN SQL_API SQLExecDirect(SQLHSTMT hstmt, SQLCHAR *sql, SQLINTEGER len)
 {
     char *in = len == SQL_NTS ? strdup((char *)sql) : strndup((char *)sql, len);
-    char *q = jet_rewrite(in), **parts = split_alter(q);
+    char *q = date_values(hstmt, jet_rewrite(in)), **parts = split_alter(q);
     SQLRETURN rc;
     REAL(SQLExecDirect, SQLRETURN, (SQLHSTMT, SQLCHAR *, SQLINTEGER));
     REAL(SQLFreeStmt, SQLRETURN, (SQLHSTMT, SQLUSMALLINT));
-    format_ts(hstmt);
+    prepare_params(hstmt);
     if (parts) {
         char **p;
         rc = SQL_SUCCESS;
@@ -570,7 +780,7 @@ SQLRETURN SQL_API SQLExecDirectW(SQLHSTMT hstmt, SQLWCHAR *sql, SQLINTEGER len)
 SQLRETURN SQL_API SQLPrepare(SQLHSTMT hstmt, SQLCHAR *sql, SQLINTEGER len)
 {
     char *in = len == SQL_NTS ? strdup((char *)sql) : strndup((char *)sql, len);
-    char *q = jet_rewrite(in);
+    char *q = date_values(hstmt, jet_rewrite(in));
     SQLRETURN rc;
     REAL(SQLPrepare, SQLRETURN, (SQLHSTMT, SQLCHAR *, SQLINTEGER));
     rc = p_SQLPrepare(hstmt, (SQLCHAR *)q, SQL_NTS);
@@ -873,10 +1083,8 @@ CATALOG_W(SQLColumnPrivileges, 4, (SQLHSTMT h, SQLWCHAR *c, SQLSMALLINT cl, SQLW
 
 /* ---- そのまま渡す関数 ---- */
 
-FWD(SQLAllocHandle, (SQLSMALLINT t, SQLHANDLE in, SQLHANDLE *out), (t, in, out))
 FWD(SQLAllocEnv, (SQLHENV *e), (e))
 FWD(SQLAllocConnect, (SQLHENV e, SQLHDBC *c), (e, c))
-FWD(SQLAllocStmt, (SQLHDBC c, SQLHSTMT *s), (c, s))
 FWD(SQLFreeEnv, (SQLHENV e), (e))
 FWD(SQLSetEnvAttr, (SQLHENV e, SQLINTEGER a, SQLPOINTER v, SQLINTEGER l), (e, a, v, l))
 FWD(SQLGetEnvAttr, (SQLHENV e, SQLINTEGER a, SQLPOINTER v, SQLINTEGER c, SQLINTEGER *l), (e, a, v, c, l))
