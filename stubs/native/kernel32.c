@@ -312,7 +312,9 @@ int WritePrivateProfileStringA(const char *app, const char *key, const char *val
     if (!app) return 1;            /* キャッシュの書き出しだけ: ここには何も無い */
     if (!file) return 0;
     if (!ini_load(file, &ini)) {
-        char *path = unix_path(file);
+        char *path;
+        if (!key || !val) return 1;    /* 消すものが無い */
+        path = unix_path(file);
         FILE *fp = fopen(path, "ab");  /* 無ければ作る */
         free(path);
         if (!fp) return 0;
