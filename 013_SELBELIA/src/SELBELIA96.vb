@@ -42,6 +42,7 @@ Module SELBELIA96
             End
         End If
 
+        On Error Resume Next
         m_objADOCn = New Connection
         m_objADOCn.Open(m_connString)
         If Err.Number Then

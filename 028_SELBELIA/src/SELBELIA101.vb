@@ -59,6 +59,7 @@ Module SELBELIA101
             End
         End If
 
+        On Error Resume Next
         '１－（２）ＤＢオープン処理
         'ＤＢインスタンス生成
         m_objADOCn = New ADODB.Connection
