@@ -18,6 +18,9 @@ public static class Suite
 
     public static string Root => Path.GetDirectoryName(Out);
 
+    /// <summary>Another ODBCSYSINI folder for Run (null: stubs/odbc), e.g. one without the DSNs.</summary>
+    public static string OdbcSysIni;
+
     /// <summary>Runs out/NAME.exe under Mono with run.sh's environment; returns the exit code.</summary>
     public static int Run(string name, params string[] args)
     {
@@ -30,7 +33,7 @@ public static class Suite
         };
         psi.EnvironmentVariables["LANG"] = "ja_JP.SJIS";
         psi.EnvironmentVariables["MONO_IOMAP"] = "all";
-        psi.EnvironmentVariables["ODBCSYSINI"] = Path.Combine(Root, "stubs", "odbc");
+        psi.EnvironmentVariables["ODBCSYSINI"] = OdbcSysIni ?? Path.Combine(Root, "stubs", "odbc");
         psi.EnvironmentVariables["LD_LIBRARY_PATH"] = Out;
         using (var p = Process.Start(psi))
         {
