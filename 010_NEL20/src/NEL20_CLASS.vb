@@ -2,6 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
+Imports System.Runtime.InteropServices
 Imports System.Text
 
 ''' <summary>
@@ -9,7 +10,7 @@ Imports System.Text
 ''' </summary>
 Public Class NEL20_CLASS
 
-    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (ByVal XMLFile As String, ByVal CSVFile As String, ByVal PrintMode As Integer, ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
+    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal XMLFile As String, <MarshalAs(UnmanagedType.LPStr)> ByVal CSVFile As String, ByVal PrintMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
 
     ''' <summary>
     ''' 明細書印刷メイン処理：内容データ（レコード種別"2"）を読み、PCA8A1 で印刷用中間CSVを作り、テンプレートと共に印刷する
@@ -20,7 +21,7 @@ Public Class NEL20_CLASS
 
         Dim strAppPath As String = System.Windows.Forms.Application.StartupPath
         Dim arrCsvData(-1) As Array
-        Dim intFileNo As Integer
+        Dim objStreamReader As StreamReader = Nothing
         Dim strOneLine As String
         Dim intErrCode As Integer
         Dim strErrorMessage As New StringBuilder(1024)
@@ -43,16 +44,15 @@ Public Class NEL20_CLASS
         End If
 
         '内容データを項目に分けて格納
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, strCsvFilePath, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
-        Do Until EOF(intFileNo)
-            strOneLine = LineInput(intFileNo)
+        objStreamReader = New StreamReader(strCsvFilePath, System.Text.Encoding.Default)
+        Do While objStreamReader.Peek() >= 0
+            strOneLine = objStreamReader.ReadLine()
             If Split(strOneLine, ",")(0) = "2" Then
                 ReDim Preserve arrCsvData(UBound(arrCsvData) + 1)
                 arrCsvData(UBound(arrCsvData)) = Split(Replace(strOneLine, """", ""), ",")
             End If
         Loop
-        FileClose(intFileNo)
+        objStreamReader.Close()
 
         If FuncPCA8A1(arrCsvData) = False Then
             Return -1
@@ -66,7 +66,9 @@ Public Class NEL20_CLASS
         Return 0
 
 ERR_PrintCsv:
-        FileClose(intFileNo)
+        If Not IsNothing(objStreamReader) Then
+            objStreamReader.Close()
+        End If
         MsgBox("NEL20E9000:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description,
                MsgBoxStyle.Critical, "明細書印刷システムエラー")
         Return -1

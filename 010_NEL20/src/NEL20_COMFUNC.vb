@@ -11,7 +11,7 @@ Module NEL20_COMFUNC
     ''' <summary>
     ''' サービス種類名称のコード番号（PrintCsv の VALDARIX_01_CODECHANGE）
     ''' </summary>
-    Const NEL20_CODENO_SERVICE As String = "NEL20C01"
+    Const NEL20_CODENO_SERVICE As String = "SV"
 
     ''' <summary>
     ''' 印刷用中間CSVファイル（起動フォルダ配下）
@@ -53,7 +53,7 @@ Module NEL20_COMFUNC
         On Error GoTo L0
 
         m_dtCodeChange = New DataTable
-        Using cn As New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & System.Windows.Forms.Application.StartupPath & "\PrintCsv.mdb")
+        Using cn As New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & System.Windows.Forms.Application.StartupPath & "\PrintCsv.mdb;PWD=password")
             Dim da As New OdbcDataAdapter("SELECT VALDARIX_01_CODEVAL, VALDARIX_01_NAIYO, VALDARIX_01_TEKIYOSTRYMD, VALDARIX_01_TEKIYOENDYMD FROM VALDARIX_01_CODECHANGE" &
                                           " WHERE VALDARIX_01_DELFLG=0 AND VALDARIX_01_CODENO='" & NEL20_CODENO_SERVICE & "' ORDER BY VALDARIX_01_TEKIYOSTRYMD", cn)
             da.Fill(m_dtCodeChange)
@@ -107,24 +107,19 @@ L0:
 
     '印刷用中間CSVファイルを出力（見出し2行と明細行）
     Public Function CCA_AppendCSV(ByVal strHead1 As String, ByVal strHead2 As String, ByVal strText() As String) As Boolean
-        Dim intFileNo As Integer
-
-        On Error GoTo L0
-
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, System.Windows.Forms.Application.StartupPath & NEL20_CSV_FILE, OpenMode.Append)
-        PrintLine(intFileNo, strHead1)
-        PrintLine(intFileNo, strHead2)
-        For i As Integer = 0 To UBound(strText)
-            PrintLine(intFileNo, strText(i))
-        Next
-        FileClose(intFileNo)
-        Return True
-
-L0:
-        FileClose(intFileNo)
-        MsgBox("NEL20E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, MsgBoxStyle.Critical, "明細書印刷システムエラー")
-        Return False
+        Try
+            Using objStreamWriter As New System.IO.StreamWriter(System.Windows.Forms.Application.StartupPath & NEL20_CSV_FILE, True, System.Text.Encoding.Default)
+                objStreamWriter.WriteLine(strHead1)
+                objStreamWriter.WriteLine(strHead2)
+                For i As Integer = 0 To UBound(strText)
+                    objStreamWriter.WriteLine(strText(i))
+                Next
+            End Using
+            Return True
+        Catch ex As Exception
+            MsgBox("NEL20E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, MsgBoxStyle.Critical, "明細書印刷システムエラー")
+            Return False
+        End Try
     End Function
 
 End Module

@@ -2,6 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
+Imports System.Runtime.InteropServices
 Imports System.Text
 
 ''' <summary>
@@ -9,7 +10,7 @@ Imports System.Text
 ''' </summary>
 Public Class NEL40_CLASS
 
-    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (ByVal XMLFile As String, ByVal CSVFile As String, ByVal PrintMode As Integer, ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
+    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal XMLFile As String, <MarshalAs(UnmanagedType.LPStr)> ByVal CSVFile As String, ByVal PrintMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
 
     ''' <summary>
     ''' 明細書印刷メイン処理：ヘッダのデータ種別と内容データ（レコード種別"2"）を読み、PCE721 で印刷用中間CSVを作り、テンプレートと共に印刷する
@@ -20,7 +21,7 @@ Public Class NEL40_CLASS
 
         Dim strAppPath As String = System.Windows.Forms.Application.StartupPath
         Dim arrCsvData(-1) As Array
-        Dim intFileNo As Integer
+        Dim objStreamReader As StreamReader = Nothing
         Dim strOneLine As String
         Dim intErrCode As Integer
         Dim strErrorMessage As New StringBuilder(1024)
@@ -43,10 +44,9 @@ Public Class NEL40_CLASS
         End If
 
         '内容データを項目に分けて格納
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, strCsvFilePath, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
-        Do Until EOF(intFileNo)
-            strOneLine = LineInput(intFileNo)
+        objStreamReader = New StreamReader(strCsvFilePath, System.Text.Encoding.Default)
+        Do While objStreamReader.Peek() >= 0
+            strOneLine = objStreamReader.ReadLine()
             'ヘッダレコードのデータ種別（見出し1行目に使う）
             If Split(strOneLine, ",")(0) = "1" Then
                 NEL40_COMFUNC.g_strDataSbt = Trim(Replace(Split(strOneLine, ",")(4), """", ""))
@@ -56,7 +56,7 @@ Public Class NEL40_CLASS
                 arrCsvData(UBound(arrCsvData)) = Split(Replace(strOneLine, """", ""), ",")
             End If
         Loop
-        FileClose(intFileNo)
+        objStreamReader.Close()
 
         If FuncPCE721(arrCsvData) = False Then
             Return -1
@@ -70,7 +70,9 @@ Public Class NEL40_CLASS
         Return 0
 
 ERR_PrintCsv:
-        FileClose(intFileNo)
+        If Not IsNothing(objStreamReader) Then
+            objStreamReader.Close()
+        End If
         MsgBox("NEL40E9000:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description,
                MsgBoxStyle.Critical, "明細書印刷システムエラー")
         Return -1

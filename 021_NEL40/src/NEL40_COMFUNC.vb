@@ -11,7 +11,7 @@ Module NEL40_COMFUNC
     ''' <summary>
     ''' サービス種類名称のコード番号（PrintCsv の VALDARIX_01_CODECHANGE）
     ''' </summary>
-    Const NEL40_CODENO_SERVICE As String = "NEL40C01"
+    Const NEL40_CODENO_SERVICE As String = "SV"
 
     ''' <summary>
     ''' 印刷用中間CSVファイル（起動フォルダ配下）
@@ -49,7 +49,7 @@ Module NEL40_COMFUNC
         On Error GoTo L0
 
         m_dtCodeChange = New DataTable
-        Using cn As New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & System.Windows.Forms.Application.StartupPath & "\PrintCsv.mdb")
+        Using cn As New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & System.Windows.Forms.Application.StartupPath & "\PrintCsv.mdb;PWD=password")
             Dim da As New OdbcDataAdapter("SELECT VALDARIX_01_CODEVAL, VALDARIX_01_NAIYO, VALDARIX_01_TEKIYOSTRYMD, VALDARIX_01_TEKIYOENDYMD FROM VALDARIX_01_CODECHANGE" &
                                           " WHERE VALDARIX_01_DELFLG=0 AND VALDARIX_01_CODENO='" & NEL40_CODENO_SERVICE & "' ORDER BY VALDARIX_01_TEKIYOSTRYMD", cn)
             da.Fill(m_dtCodeChange)
@@ -87,37 +87,32 @@ L0:
 
     '印刷用中間CSVファイルを出力（データ種別の H1、請求毎に H2 と明細行）
     Public Function CCA_AppendCSV(ByVal arr_stuPrintData() As PrintData) As Boolean
-        Dim intFileNo As Integer
         Dim strHead2 As String
 
-        On Error GoTo L0
-
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, System.Windows.Forms.Application.StartupPath & NEL40_CSV_FILE, OpenMode.Append)
-        PrintLine(intFileNo, PCE721.GetHeadInfo(g_strDataSbt))
-        For Each stuPrintData As PrintData In arr_stuPrintData
-            '基本情報レコードの無いものは出力しない
-            If Not IsNothing(stuPrintData.arr_strKiHonRecord) Then
-                strHead2 = PCE721.GetHeadTwoInfo(stuPrintData.arr_strKiHonRecord)
-                If IsNothing(strHead2) Then
-                    FileClose(intFileNo)
-                    Return False
-                End If
-                PrintLine(intFileNo, strHead2)
-                If Not IsNothing(stuPrintData.arr_stuSyuGuuKaiZenData) Then
-                    For Each strLine As String In stuPrintData.arr_stuSyuGuuKaiZenData
-                        PrintLine(intFileNo, strLine)
-                    Next
-                End If
-            End If
-        Next
-        FileClose(intFileNo)
-        Return True
-
-L0:
-        FileClose(intFileNo)
-        MsgBox("NEL40E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, MsgBoxStyle.Critical, "明細書印刷システムエラー")
-        Return False
+        Try
+            Using objStreamWriter As New System.IO.StreamWriter(System.Windows.Forms.Application.StartupPath & NEL40_CSV_FILE, True, System.Text.Encoding.Default)
+                objStreamWriter.WriteLine(PCE721.GetHeadInfo(g_strDataSbt))
+                For Each stuPrintData As PrintData In arr_stuPrintData
+                    '基本情報レコードの無いものは出力しない
+                    If Not IsNothing(stuPrintData.arr_strKiHonRecord) Then
+                        strHead2 = PCE721.GetHeadTwoInfo(stuPrintData.arr_strKiHonRecord)
+                        If IsNothing(strHead2) Then
+                            Return False
+                        End If
+                        objStreamWriter.WriteLine(strHead2)
+                        If Not IsNothing(stuPrintData.arr_stuSyuGuuKaiZenData) Then
+                            For Each strLine As String In stuPrintData.arr_stuSyuGuuKaiZenData
+                                objStreamWriter.WriteLine(strLine)
+                            Next
+                        End If
+                    End If
+                Next
+            End Using
+            Return True
+        Catch ex As Exception
+            MsgBox("NEL40E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, MsgBoxStyle.Critical, "明細書印刷システムエラー")
+            Return False
+        End Try
     End Function
 
 End Module

@@ -16,7 +16,7 @@ Public Class NEL30_CLASS
                              ByVal strPrintName As Object) As Integer
 
         Dim arrCsvData(-1) As Array
-        Dim intFileNo As Integer
+        Dim objStreamReader As StreamReader = Nothing
         Dim strOneLine As String
         Dim intErrCode As Integer
         Dim strErrMsg As String = ""
@@ -44,16 +44,15 @@ Public Class NEL30_CLASS
         NEL30_DATABASE.CloseDB()
 
         '内容データを項目に分けて格納
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, strCsvFilePath, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
-        Do Until EOF(intFileNo)
-            strOneLine = LineInput(intFileNo)
+        objStreamReader = New StreamReader(strCsvFilePath, System.Text.Encoding.Default)
+        Do While objStreamReader.Peek() >= 0
+            strOneLine = objStreamReader.ReadLine()
             If Split(strOneLine, ",")(0) = "2" Then
                 ReDim Preserve arrCsvData(UBound(arrCsvData) + 1)
                 arrCsvData(UBound(arrCsvData)) = Split(Replace(strOneLine, """", ""), ",")
             End If
         Loop
-        FileClose(intFileNo)
+        objStreamReader.Close()
 
         If FuncPCB721(arrCsvData) = False Then
             Return -1
@@ -67,7 +66,9 @@ Public Class NEL30_CLASS
         Return 0
 
 ERR_PrintCsv:
-        FileClose(intFileNo)
+        If Not IsNothing(objStreamReader) Then
+            objStreamReader.Close()
+        End If
         MsgBox("NEL30E9000:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description, vbCritical, "明細書印刷システムエラー")
         Return -1
     End Function

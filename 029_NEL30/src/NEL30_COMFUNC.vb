@@ -9,7 +9,7 @@ Module NEL30_COMFUNC
     ''' <summary>
     ''' サービス種類名称のコード番号（PrintCsv の VALDARIX_01_CODECHANGE）
     ''' </summary>
-    Const NEL30_CODENO_SERVICE As String = "NEL30C01"
+    Const NEL30_CODENO_SERVICE As String = "SV"
 
     ''' <summary>
     ''' 印刷用中間CSVファイル（起動フォルダ配下）
@@ -62,44 +62,39 @@ Module NEL30_COMFUNC
 
     '印刷用中間CSVファイルを出力（H1、請求毎に H2 と明細行 D1:支給量 D2:滞在費 D3:種別変更前単位数）
     Public Function CCA_AppendCSV(ByVal arr_stuPrintData() As PrintData) As Boolean
-        Dim intFileNo As Integer
         Dim strHead2 As String
 
-        On Error GoTo L0
-
-        intFileNo = FreeFile()
-        FileOpen(intFileNo, Application.StartupPath & NEL30_CSV_FILE, OpenMode.Append)
-        PrintLine(intFileNo, GetHeadInfo())
-        For Each stuPrintData As PrintData In arr_stuPrintData
-            '基本情報レコードの無いものは出力しない
-            If Not IsNothing(stuPrintData.arr_strKiHonRecord) Then
-                strHead2 = GetHeadTwoInfo(stuPrintData.arr_strKiHonRecord)
-                If IsNothing(strHead2) Then
-                    FileClose(intFileNo)
-                    Return False
-                End If
-                PrintLine(intFileNo, strHead2)
-                PrintMeisai(intFileNo, "D1", stuPrintData.arr_stuShiSeTuData)
-                PrintMeisai(intFileNo, "D2", stuPrintData.arr_stuShiKuHiData)
-                PrintMeisai(intFileNo, "D3", stuPrintData.arr_stuSyuGuuKaiZenData)
-            End If
-        Next
-        FileClose(intFileNo)
-        Return True
-
-L0:
-        FileClose(intFileNo)
-        MsgBox("NEL30E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, vbCritical, "明細書印刷システムエラー")
-        Return False
+        Try
+            Using objStreamWriter As New System.IO.StreamWriter(Application.StartupPath & NEL30_CSV_FILE, True, System.Text.Encoding.Default)
+                objStreamWriter.WriteLine(GetHeadInfo())
+                For Each stuPrintData As PrintData In arr_stuPrintData
+                    '基本情報レコードの無いものは出力しない
+                    If Not IsNothing(stuPrintData.arr_strKiHonRecord) Then
+                        strHead2 = GetHeadTwoInfo(stuPrintData.arr_strKiHonRecord)
+                        If IsNothing(strHead2) Then
+                            Return False
+                        End If
+                        objStreamWriter.WriteLine(strHead2)
+                        PrintMeisai(objStreamWriter, "D1", stuPrintData.arr_stuShiSeTuData)
+                        PrintMeisai(objStreamWriter, "D2", stuPrintData.arr_stuShiKuHiData)
+                        PrintMeisai(objStreamWriter, "D3", stuPrintData.arr_stuSyuGuuKaiZenData)
+                    End If
+                Next
+            End Using
+            Return True
+        Catch ex As Exception
+            MsgBox("NEL30E0007:印刷用中間ファイルの出力に失敗しました" & vbCrLf, vbCritical, "明細書印刷システムエラー")
+            Return False
+        End Try
     End Function
 
     '明細行の出力
-    Private Sub PrintMeisai(ByVal intFileNo As Integer, ByVal strKind As String, ByVal arr_stuMeisaiData() As MeisaiData)
+    Private Sub PrintMeisai(ByVal objStreamWriter As System.IO.StreamWriter, ByVal strKind As String, ByVal arr_stuMeisaiData() As MeisaiData)
         If IsNothing(arr_stuMeisaiData) Then
             Return
         End If
         For Each stuMeisaiData As MeisaiData In arr_stuMeisaiData
-            PrintLine(intFileNo, strKind & "," & stuMeisaiData.strServiceCode & "," & stuMeisaiData.strServiceSyurui & "," &
+            objStreamWriter.WriteLine(strKind & "," & stuMeisaiData.strServiceCode & "," & stuMeisaiData.strServiceSyurui & "," &
                       stuMeisaiData.strKenSuu & "," & stuMeisaiData.strTanISuu & "," & stuMeisaiData.strHiYouGouKei & "," &
                       stuMeisaiData.strKyuuFuHi & "," & stuMeisaiData.strTaiSaKuHi & "," & stuMeisaiData.strFuTanKuGaku & "," & stuMeisaiData.strJoSeiGaku)
         Next

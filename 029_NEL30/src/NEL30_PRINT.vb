@@ -1,8 +1,9 @@
 Option Strict Off
 Option Explicit On
+Imports System.Runtime.InteropServices
 Module NEL30_PRINT
 
-    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (ByVal XMLFile As String, ByVal CSVFile As String, ByVal PrintMode As Integer, ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
+    Declare Ansi Function ReportPrint Lib "ReportPrinter.dll" (<MarshalAs(UnmanagedType.LPStr)> ByVal XMLFile As String, <MarshalAs(UnmanagedType.LPStr)> ByVal CSVFile As String, ByVal PrintMode As Integer, <MarshalAs(UnmanagedType.LPStr)> ByVal PrintName As String, ByRef ErrCode As Integer, ByVal ErrMassage As System.Text.StringBuilder) As Integer
 
     Public Sub ReportPrintCSV(ByVal strXMLFile As String, ByVal strCSVFile As String, ByVal intPrintMode As Integer,
                                 ByVal strPrinterName As String, ByRef intErrCode As Integer, ByRef strErrMsg As String)
