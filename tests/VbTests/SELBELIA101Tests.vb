@@ -19,4 +19,10 @@ Public Class SELBELIA101Tests
                                               "FROM N1030_DATASBTTBL WHERE N1030_DATASBT IN ('B71', 'B7M', 'E13', 'E75') ORDER BY 1;"))
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheDsnWritesItsLog()
+        Dim rc As Integer
+        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA101", "SELBELIA101.log", rc))
+    End Sub
+
 End Class

@@ -14,4 +14,10 @@ Public Class SELBELIA81Tests
                      Suite.Query("N_DensoDB", "SELECT * FROM N1030_DATASBTTBL WHERE N1030_DATASBT = 'E7K';"))
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheDsnWritesItsLog()
+        Dim rc As Integer
+        Assert.Contains("異常終了：ODBCのDSN情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA81", "Err.log", rc))
+    End Sub
+
 End Class

@@ -39,4 +39,10 @@ Public Class SELBELIA83Tests
         Assert.Empty(Suite.Query("N_DensoDB", "SELECT name FROM sqlite_master WHERE name = 'N2030_PRTDATASBTTBL';"))
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheDsnWritesItsLog()
+        Dim rc As Integer
+        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA83", "Err.log", rc))
+    End Sub
+
 End Class

@@ -46,4 +46,10 @@ Public Class SELBELIA95Tests
         Assert.Equal(31, Columns("N9006_SGSARVIDOTBL").Length)
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheDsnWritesItsLog()
+        Dim rc As Integer
+        Assert.Contains("ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA95", "SELBELIA95.log", rc))
+    End Sub
+
 End Class

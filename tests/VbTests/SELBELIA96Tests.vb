@@ -35,4 +35,10 @@ Public Class SELBELIA96Tests
         Assert.Equal(10, Suite.Query("N_EntryDB", "SELECT name FROM pragma_table_info('N9004_TEISEITBL');").Length)
     End Sub
 
+    <Fact>
+    Public Sub WithoutTheDsnWritesItsLog()
+        Dim rc As Integer
+        Assert.Contains("ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA96", "Err.log", rc))
+    End Sub
+
 End Class
