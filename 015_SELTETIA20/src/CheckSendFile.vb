@@ -85,6 +85,8 @@ Imports System.Globalization
         Dim strRegDate As String
         Dim strUpdDate As String
     End Structure
+    Private gstrUserID As String     'ユーザーＩＤ（先頭 A/C：市町村、B：都道府県）
+    Private gintCheckFlg As Integer  '制御レコードのレイアウト（1：5J1/5J2、2：E1F/E2F、3：B1F/B2F）
     Private mCtrlRec As CTRL_REC
     Private mDataRec As DATA_REC
     Private mEndRec As END_REC

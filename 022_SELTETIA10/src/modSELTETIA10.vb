@@ -1,14 +1,14 @@
 Option Strict Off
 Option Explicit On
 
-Imports System.Data.OleDb
+Imports System.Data.Odbc
 
 ''' <summary>
 ''' Module-level state shared by the whole batch. gfncStartBat sets the application-relative paths
 ''' and the connection, so it must run before any query. Every routine here reports failure through
 ''' gsubErrProc.
 ''' </summary>
-Module modSELTETIA10
+Public Module modSELTETIA10
 	'   ===============================================================================
 	'   機能      : 医療費振療費明細書管理シテムの大域宣言エリア
 
@@ -38,9 +38,9 @@ Module modSELTETIA10
 	''' <summary>
 	''' One adapter serves every gfncQuery call, so queries must not run at the same time.
 	''' </summary>
-	Private sys_Adapter As New OleDbDataAdapter
+	Private sys_Adapter As New OdbcDataAdapter
 	'//②選択クエリー用のコマンドオブジェクトを生成
-	Private s_Command As New OleDbCommand
+	Private s_Command As New OdbcCommand
     Public gstrProvider As String
     Public gstrDataSource As String
 
@@ -50,7 +50,7 @@ Module modSELTETIA10
     Public gstrAppPath As String
 
     '//DBコネクト
-    Private gdbsConnection As OleDbConnection
+    Private gdbsConnection As OdbcConnection
     ''' <summary>
     ''' Only gsubErrProc sets this to True and only gfncStartBat clears it, so callers can poll it
     ''' after any step to stop the batch.
@@ -79,7 +79,7 @@ Module modSELTETIA10
         '//LogOut
         gsubOutLog(GC_LOG_INFO, "gfncStartBat", "開始しました。")
 
-        gdbsConnection = New OleDbConnection("Provider=" & gstrProvider & ";Data Source=" & gstrDataSource & "")
+        gdbsConnection = New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & gstrDataSource)
         gdbsConnection.Open()
 
         gfncStartBat = True
@@ -125,7 +125,7 @@ Err_P:
 		On Error GoTo Err_P
 
 		' A fresh command on each call keeps no text or parameters from the previous query.
-		sys_Adapter.SelectCommand = New OleDbCommand
+		sys_Adapter.SelectCommand = New OdbcCommand
 		
 		sys_Adapter.SelectCommand.CommandType = CommandType.Text
 		sys_Adapter.SelectCommand.CommandText = pSql
