@@ -10,6 +10,7 @@ export MONO_IOMAP=all
 export ODBCSYSINI="$ROOT/stubs/odbc"
 export LD_LIBRARY_PATH="$ROOT/out${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export PATH="$ROOT/stubs/bin:$PATH"
+"$ROOT/stubs/cups/printer.sh"
 NAME="$1"; shift
 [ -n "$NAME" ] || { echo "usage: ./run.sh PROGRAM [args]" >&2; exit 2; }
 if [ -z "$DISPLAY" ]; then
