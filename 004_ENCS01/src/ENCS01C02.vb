@@ -16,11 +16,11 @@ Public Class ENCS01C02
     End Function
 
     <DllImport("KERNEL32.DLL", CharSet:=CharSet.Auto)> _
-    Public Shared Function GetPrivateProfileString(ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Public Shared Function GetPrivateProfileString(ByVal lpAppName As String, ByVal lpKeyName As String, ByVal lpDefault As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     End Function
 
     <DllImport("KERNEL32.DLL", CharSet:=CharSet.Auto)> _
-    Public Shared Function GetPrivateProfileSection(ByVal lpAppName As String, ByVal lpReturnBuffer As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Public Shared Function GetPrivateProfileSection(ByVal lpAppName As String, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpReturnBuffer As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
     End Function
 
 
