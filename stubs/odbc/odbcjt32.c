@@ -905,7 +905,18 @@ SQLRETURN SQL_API SQLGetDiagRecW(SQLSMALLINT type, SQLHANDLE h, SQLSMALLINT rec,
     SQLSMALLINT n = 0;
     SQLRETURN rc;
     REAL(SQLGetDiagRec, SQLRETURN, (SQLSMALLINT, SQLHANDLE, SQLSMALLINT, SQLCHAR *, SQLINTEGER *, SQLCHAR *, SQLSMALLINT, SQLSMALLINT *));
-    rc = p_SQLGetDiagRec(type, h, rec, (SQLCHAR *)st, native, (SQLCHAR *)buf, sizeof buf, &n);
+    /* SQLite のドライバは読んだ診断を消すが、unixODBC は記録 1 を二度読む: 最後に読めた記録 1 を一度だけ返し直す */
+    static __thread SQLHANDLE last_h;
+    static __thread char last_st[8], last_buf[4096];
+    static __thread SQLINTEGER last_native;
+    SQLINTEGER nat = 0;
+    rc = p_SQLGetDiagRec(type, h, rec, (SQLCHAR *)st, &nat, (SQLCHAR *)buf, sizeof buf, &n);
+    if (rec == 1 && SQL_SUCCEEDED(rc)) {
+        last_h = h; last_native = nat; strcpy(last_st, st); strcpy(last_buf, buf);
+    } else if (rec == 1 && rc == SQL_NO_DATA && last_h == h && h) {
+        rc = SQL_SUCCESS; nat = last_native; strcpy(st, last_st); strcpy(buf, last_buf); last_h = NULL;
+    }
+    if (native) *native = nat;
     if (SQL_SUCCEEDED(rc) && state) u2w(st, state, 6);
     return out_w(rc, buf, msg, cap, len, sizeof *len, 0);
 }
