@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Runtime.InteropServices
 
-Module NACP41
+Public Module NACP41
 
     Public Const g_strTmpCsvFolder As String = "\List\Work"
     ''' <summary>

@@ -30,7 +30,7 @@ Module NAFP01
         '---------------------------------------------------------
         'INIファイルからSendConnectionの中身確認
         GetPrivateProfileString("main", "COUNT", "", str_sess, 1024, strIniFile.Clone)
-        valIniVal = NACP01.NullTrim(str_sess.ToString)
+        valIniVal = NACP41.NullTrim(str_sess.ToString)
 
         ' On a String, = Nothing is also true for "", so an empty or missing COUNT fails here.
         If valIniVal = Nothing Then
@@ -76,7 +76,7 @@ Module NAFP01
             GetPrivateProfileString(i, "DOKUJIINF", "", str_sess, 512, strIniFile.Clone)
             ' The section read above is named by the loop counter, converted to text as "1", "2"
             ' and so on. Sections must be numbered 1 to COUNT with no gaps.
-            wrkITM1 = NACP01.NullTrim(str_sess.ToString)
+            wrkITM1 = NACP41.NullTrim(str_sess.ToString)
 
             '取得NGならFALSE
             If wrkITM1 = Nothing Then
@@ -94,7 +94,7 @@ Module NAFP01
 
             '独自情報編集を取得
             GetPrivateProfileString(i, "DOKUJIINF_DETAIL", "", str_sess, 512, strIniFile.Clone)
-            wrkITM1_KEY = NACP01.NullTrim(str_sess.ToString)
+            wrkITM1_KEY = NACP41.NullTrim(str_sess.ToString)
 
             '取得NGならFALSE
             If wrkITM1_KEY = Nothing Then
@@ -111,7 +111,7 @@ Module NAFP01
 
             'パラメータ使用有無を取得
             GetPrivateProfileString(i, "PARAM_UMU", "", str_sess, 512, strIniFile.Clone)
-            wrkITM2 = NACP01.NullTrim(str_sess.ToString)
+            wrkITM2 = NACP41.NullTrim(str_sess.ToString)
 
             If wrkITM2 = Nothing Then
                 'NULLの場合0
@@ -133,7 +133,7 @@ Module NAFP01
 
             'ファイルサイズ制限を取得
             GetPrivateProfileString(i, "FILESIZE_LIMIT", "", str_sess, 512, strIniFile.Clone)
-            wrkITM3 = NACP01.NullTrim(str_sess.ToString)
+            wrkITM3 = NACP41.NullTrim(str_sess.ToString)
 
             If wrkITM3 = Nothing Then
                 'NULLの場合デフォルト1024
@@ -156,7 +156,7 @@ Module NAFP01
 
             'テンポラリファイル制限を取得
             GetPrivateProfileString(i, "TEMPUFILE_LIMIT", "", str_sess, 512, strIniFile.Clone)
-            wrkITM4 = NACP01.NullTrim(str_sess.ToString)
+            wrkITM4 = NACP41.NullTrim(str_sess.ToString)
 
             If wrkITM4 = Nothing Then
                 'NULLの場合デフォルト100
@@ -168,7 +168,7 @@ Module NAFP01
                 strErrMsg = "送信連絡情報設定ファイルを正常に取得できませんでした。"
                 Exit Function
             Else
-                If Val(wrkITM3) > 2147483647 Then
+                If Val(wrkITM4) > 2147483647 Then
                     IniFileRead = False
                     strErrMsg = "送信連絡情報設定ファイルを正常に取得できませんでした。"
                     Exit Function
@@ -177,7 +177,7 @@ Module NAFP01
 
             '返信要否を取得
             GetPrivateProfileString(i, "RESPONSEINF_UMU", "", str_sess, 512, strIniFile.Clone)
-            wrkITM5 = NACP01.NullTrim(str_sess.ToString)
+            wrkITM5 = NACP41.NullTrim(str_sess.ToString)
 
             '取得NGならFALSE
             If wrkITM5 = Nothing Then
