@@ -86,4 +86,103 @@ Public Class VALDARIXTests
         Assert.Contains("--- End ---", log)
     End Sub
 
+    ''' <summary>OrgFileSize (MB) より大きい入力は入力識別ごとの部品ファイルと ListFileSize ごとの区切りを通り、同じ頁になる</summary>
+    <Fact>
+    Public Sub SplitPathGivesTheSamePages()
+        Dim records As New List(Of String)
+        For doc As Integer = 1 To 16
+            records.AddRange(Yousiki1("202404", 32, New String("X"c, 2000)))
+        Next
+        Dim csv As String = WriteCsv(records)
+        Dim ini As String = Path.Combine(Suite.Out, "VALDARIX.ini")
+        Dim shipped As String = File.ReadAllText(ini)
+        Dim onePass As String() = Nothing, split As String() = Nothing
+        Try
+            Assert.Equal(0, Print(csv, "0", onePass))
+            File.WriteAllText(ini, "[Part Information]" & vbCrLf & "OrgFileSize=1" & vbCrLf & "SingleFileSize=1" & vbCrLf & "ListFileSize=1" & vbCrLf)
+            Assert.Equal(0, Print(csv, "0", split))
+        Finally
+            File.WriteAllText(ini, shipped)
+        End Try
+        Assert.Contains("明細書印刷処理システムP出力処理", File.ReadAllText(LogFile))
+        ' 区切りごとに XML_ID と終了レコード E が付く。頁の行は一括印刷と同じ
+        Assert.Equal(2, Array.FindAll(split, Function(l) l = "E").Length)
+        Dim pageLines As Func(Of String(), String()) = Function(a) Array.FindAll(a, Function(l) l.StartsWith("H1") OrElse l.StartsWith("D") OrElse l.StartsWith("T1"))
+        Assert.Equal(16 * 2 * 3 + 16 * 32, pageLines(onePass).Length)
+        Assert.Equal(pageLines(onePass), pageLines(split))
+    End Sub
+
+    ''' <summary>様式 1801 は適用年月 (項目 5) で帳票が決まる: 201203 までは PCST18、201204 からは PCST28</summary>
+    <Theory>
+    <InlineData("201203", "PCST18")>
+    <InlineData("201204", "PCST28")>
+    Public Sub Yousiki1801ChoosesTheReportByDate(ByVal ym As String, ByVal report As String)
+        Dim lines As String() = Nothing
+        ' 201204 までの様式の単位数 (D1 の項目 17-30 と 85、D2 の 17) は桁数変換で 10 倍される数値
+        Dim units As String() = Enumerable.Range(18, 14).Concat({86}).SelectMany(Function(k) {CStr(k), "1"}).ToArray()
+        Assert.Equal(0, Print(WriteCsv({Rec("E751", "J611", "01", ym, "1801", 147, units),
+                                        Rec("E751", "J611", "02", ym, "1801", 91, "13", "11", "18", "1")}), "0", lines))
+        Assert.Equal("XML_ID=""" & report & """ XML_File=""" & report & ".xml""", lines(0))
+    End Sub
+
+    ''' <summary>SETINFO の編集区分 (列 10+項目): 2 は 0 を空欄、3 は時刻、4・5・6 は小数、9 は数値、91 は 999 で頭打ち、
+    ''' "1,コード番号" は年月で有効なコード変換 (無ければ空)</summary>
+    <Fact>
+    Public Sub EditCodesFormatTheFields()
+        Dim lines As String() = Nothing
+        Dim edit As String() = {"20", "2", "21", "3", "22", "4", "23", "5", "24", "6", "25", "9", "26", "91", "27", "91", "28", "1,SV", "29", "1,SV"}
+        Dim sets As String = String.Join(", ", Enumerable.Range(0, edit.Length \ 2).Select(Function(i) "VALDARIX_02_HENSYU0" & edit(2 * i) & " = '" & edit(2 * i + 1) & "'"))
+        Assert.Equal(0, Print(WriteCsv({Rec("E751", "J611", "01", "202404", "0101", 147),
+                                        Rec("E751", "J611", "02", "202404", "0101", 91, "21", "0", "22", "930", "23", "12345", "24", "123", "25", "5",
+                                            "26", "007", "27", "998", "28", "999", "29", "24", "30", "99")}), "0", lines,
+                              "UPDATE VALDARIX_02_SETINFO SET " & sets & " WHERE VALDARIX_02_REPORTID = 'PCST01' AND VALDARIX_02_RECODESYUBETU = '02';"))
+        Dim d2 As String() = Array.Find(lines, Function(l) l.StartsWith("D2")).Split(","c)
+        Assert.Equal({"""""", """09:30""", """12.345""", """12.3""", """0.05""", """7""", """99.8""", """999""", """生活介護""", """"""},
+                     d2.Skip(20).Take(10).ToArray())
+    End Sub
+
+    ''' <summary>SETINFO に無いキーは -1、NEL10E9999 のメッセージとログ (呼び出し元と同じくプロセス内、tests/FormHost で)</summary>
+    <Fact>
+    Public Sub UnknownKeyGivesMinusOneAndItsMessage()
+        Suite.FreshDb("PrintCsv")
+        File.Delete(LogFile)
+        Dim result As String = Path.Combine(Suite.TempDir(), "result.txt")
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Suite.Out, "FormHost.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Suite.Out}
+        psi.EnvironmentVariables("LANG") = "ja_JP.SJIS"
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        psi.EnvironmentVariables("ODBCSYSINI") = Path.Combine(Suite.Root, "stubs", "odbc")
+        psi.EnvironmentVariables("LD_LIBRARY_PATH") = Suite.Out
+        psi.EnvironmentVariables("FORMHOST") = GetType(VALDARIXTests).FullName & ".UnknownKeyScenario"
+        psi.EnvironmentVariables("FORMHOST_OUT") = result
+        psi.EnvironmentVariables("FORMHOST_ARG") = WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)})
+        Using p As Process = Process.Start(psi)
+            If Not p.WaitForExit(120000) Then
+                p.Kill()
+                Throw New TimeoutException("UnknownKeyScenario")
+            End If
+        End Using
+        Assert.Equal("-1|NEL10E9999:例外。" & vbCrLf & "Err.Number = NEL10E9999" & vbCrLf & "Err.Description = 条件に合至するデータは存在しません。", File.ReadAllText(result))
+        Assert.Contains(",-- Error --,DB実行処理,NEL10E9999 条件に合至するデータは存在しません。", File.ReadAllText(LogFile))
+    End Sub
+
+    ''' <summary>FormHost のプロセスで: メッセージボックスを記録して閉じながら PrintCsv を呼び、"戻り値|メッセージ" を返す</summary>
+    Public Shared Function UnknownKeyScenario() As String
+        Dim printer As Object = Activator.CreateInstance(Assembly.LoadFrom(Path.Combine(Application.StartupPath, "VALDARIX.dll")).GetType("VALDARIX.VALDARIX_CLASS"))
+        Dim messages As New List(Of String)
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As Form In Application.OpenForms
+                                        If box.GetType().Name = "MessageBoxForm" Then
+                                            messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                                            box.Close()
+                                            Exit For
+                                        End If
+                                    Next
+                                End Sub
+        closer.Start()
+        Dim rc As Integer = CInt(printer.PrintCsv(Environment.GetEnvironmentVariable("FORMHOST_ARG"), 0, "VALDARIXTest"))
+        closer.Dispose()
+        Return rc & "|" & String.Join("|", messages)
+    End Function
+
 End Class
