@@ -4,7 +4,7 @@ using System.Globalization;
 using System.IO;
 using System.Windows.Forms;
 using System.Collections;
-using PUC71Com;
+using static PUC71.PUC71Com;
 
 namespace PUC71
 {
@@ -971,7 +971,7 @@ namespace PUC71
                                         //住所（カナ）
                                         if (mediastatus == false || int.Parse(stArray[2]) < int.Parse("594") || (int.Parse(stArray[2]) > int.Parse("685") && int.Parse(stArray[2]) != int.Parse("700")))
                                         {
-                                            if (PUC71ComUtil.BadStringCheck(words, 0, 0) != 0)
+                                            if (PUC71ComUtil.BadStringCheck(words, 0, 1) != 0)
                                             {
                                                 //エラー情報2の画面格納
                                                 ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "18", "433", stArray[15], "住所（カナ）", false);

@@ -4,7 +4,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Text;
 using System.Windows.Forms;
-using PUC71Com;
+using static PUC71.PUC71Com;
 using System.Globalization;
 
 namespace PUC71

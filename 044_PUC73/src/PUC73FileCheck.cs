@@ -6,7 +6,7 @@ using System.Collections;
 
 using System.Windows.Forms;
 
-using PUC73Com;
+using static PUC73.PUC73Com;
 
 
 using System.Text;

@@ -2,7 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Windows.Forms;
 using PUC73;
-using PUC73Com;
+using static PUC73.PUC73Com;
 using System.Collections;
 using System.Globalization;
 using System.IO;
