@@ -78,7 +78,7 @@ INSERT INTO D0040_ERROR VALUES ('009', 'エンドレコードがありません�
 INSERT INTO D0040_ERROR VALUES ('010', 'レコード番号が連続していません。');
 INSERT INTO D0040_ERROR VALUES ('011', 'レコード件数とデータレコードの件数が一致しません。');
 INSERT INTO D0040_ERROR VALUES ('012', 'データ種別と交換情報識別番号が一致しません。');
-INSERT INTO D0040_ERROR VALUES ('013', '市町村番号、事業所番号、都道府県番号のいずれか一つを設定してください。');
+INSERT INTO D0040_ERROR VALUES ('013', '市町村・事業所・都道府県番号は一つだけ設定してください。');
 INSERT INTO D0040_ERROR VALUES ('014', '設定できない値です。');
 INSERT INTO D0040_ERROR VALUES ('015', '日付が誤っています。');
 INSERT INTO D0040_ERROR VALUES ('016', '比較する項目の値より小さい値です。');
