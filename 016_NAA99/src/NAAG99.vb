@@ -323,12 +323,12 @@ Public Class NAAG99
                 ' ファイルパスを分解する
                 ReDim FileSpritData(FileSpritDataMax - 1)
                 ' Split returns a new array, so its length is the number of path segments, not
-                ' FileSpritDataMax. Indices count from the drive: with AppPath "C:\a\b",
-                ' "C:\a\b\System\MailData\S_Mail\x\Files\y.lzh" gives 5 = "S_Mail" and 7 =
+                ' FileSpritDataMax. Indices count from MailData, wherever the program is installed
+                ' and with either separator: "S_Mail\x\Files\y.lzh" gives 0 = "S_Mail" and 2 =
                 ' "Files".
-                FileSpritData = strLzhFile.Split("\")
+                FileSpritData = strLzhFile.Substring(Len(AppPath & "\System\MailData\")).Split("\"c, "/"c)
                 ' S_Mailの暗号化ファイルは拡張子をlzhから_lzhに変更する
-                If FileSpritData(5) = "S_Mail" And FileSpritData(7) = "Files" Then
+                If FileSpritData.Length > 2 AndAlso FileSpritData(0) = "S_Mail" AndAlso FileSpritData(2) = "Files" Then
                     Try
 
                         ' ChangeExtension adds the period, so "y.lzh" becomes "y._lzh". The rename

@@ -1780,10 +1780,12 @@ namespace CALNONOR
                         mArcFileList = (ArcFileList[])Utils.CopyArray(mArcFileList, new ArcFileList[i + 1]);
                         if (lzipcount.IsDirectory == false)
                         {
-                            // The path is set only when the name contains "/". Entries at the root
-                            // keep whatever value the reused slot already held.
+                            // A name with "/" is split into its folder part ending in \; an entry at
+                            // the root gets "\", as in the LZH list.
                             if ((Strings.InStr(lzipcount.FileName, "/") != 0))
                                 mArcFileList[i].strPath = GetPathName(lzipcount.FileName) + @"\";
+                            else
+                                mArcFileList[i].strPath = @"\";
                             mArcFileList[i].strName = GetFileName(lzipcount.FileName);
                             i += 1;
                         }
