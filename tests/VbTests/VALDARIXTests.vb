@@ -51,6 +51,26 @@ Public Class VALDARIXTests
         Return rc
     End Function
 
+    ''' <summary>各行の種別 (先頭の項目) を空白で繋ぐ</summary>
+    Private Shared Function Kinds(ByVal lines As String()) As String
+        Return String.Join(" ", Array.ConvertAll(lines, Function(l) l.Split(","c)(0)))
+    End Function
+
+    Private Shared Function Many(ByVal kind As String, ByVal count As Integer) As String
+        Return String.Join(" ", Enumerable.Repeat(kind, count))
+    End Function
+
+    ''' <summary>H1 行。作成日 (和暦年月日) は DATE に置き換える</summary>
+    Private Shared Function Heads(ByVal lines As String()) As String()
+        Return Array.ConvertAll(Array.FindAll(lines, Function(l) l.StartsWith("H1,")),
+                                Function(h) Text.RegularExpressions.Regex.Replace(h, ",""令和\d+年\d+月\d+日 ?作成"",", ",DATE,"))
+    End Function
+
+    ''' <summary>種別 kind の行の、種別より後ろ</summary>
+    Private Shared Function Rows(ByVal lines As String(), ByVal kind As String) As String()
+        Return Array.ConvertAll(Array.FindAll(lines, Function(l) l.StartsWith(kind & ",")), Function(l) l.Substring(kind.Length))
+    End Function
+
     <Theory>
     <InlineData("0", "print", "印刷")>
     <InlineData("1", "preview", "プレビュー")>
@@ -66,8 +86,7 @@ Public Class VALDARIXTests
 
         ' 31 行で改頁: H1 に総頁と頁、各頁に D1、最後の頁の D1 は T1 になる
         Assert.Equal("XML_ID=""PCST01"" XML_File=""PCST01.xml""", lines(0))
-        Dim kinds As String = String.Join(" ", Array.ConvertAll(lines, Function(l) l.Split(","c)(0)))
-        Assert.Equal("XML_ID=""PCST01"" XML_File=""PCST01.xml"" H1 D1 " & String.Join(" ", Enumerable.Repeat("D2", 31)) & " T1 H1 D1 D2 D2 T1 E", kinds)
+        Assert.Equal("XML_ID=""PCST01"" XML_File=""PCST01.xml"" H1 D1 " & Many("D2", 31) & " T1 H1 D1 D2 D2 T1 E", Kinds(lines))
         Assert.EndsWith(",2,1", Array.Find(lines, Function(l) l.StartsWith("H1")))
         Assert.EndsWith(",2,2", Array.FindLast(lines, Function(l) l.StartsWith("H1")))
         Assert.EndsWith(",""居宅介護""", Array.Find(lines, Function(l) l.StartsWith("D2")))
@@ -139,6 +158,60 @@ Public Class VALDARIXTests
         Dim d2 As String() = Array.Find(lines, Function(l) l.StartsWith("D2")).Split(","c)
         Assert.Equal({"""""", """09:30""", """12.345""", """12.3""", """0.05""", """7""", """99.8""", """999""", """生活介護""", """"""},
                      d2.Skip(20).Take(10).ToArray())
+    End Sub
+
+    ''' <summary>明細書 (PCSM02、J121): 1 頁に D2 は 4 行、D3 は 12 行まで、各頁に D1。レコード 01 で次の明細書になり頁を 1 から数える。
+    ''' H1 に変換項目 1-3 の名称、総頁、頁。頁の間は T1、明細書の最後は D1 の T1 行 (合計)、ログは全頁数</summary>
+    <Fact>
+    Public Sub PcsmPagesByLimitsPerSectionAndStatement()
+        Dim lines As String() = Nothing
+        Dim records As New List(Of String) From {Rec("E751", "J121", "01", "202404", "", 42, "8", "202404")}
+        records.AddRange(Enumerable.Repeat(Rec("E751", "J121", "02", "202404", "", 32), 5))
+        records.AddRange(Enumerable.Repeat(Rec("E751", "J121", "03", "202404", "", 32), 13))
+        records.AddRange({Rec("E751", "J121", "01", "202404", "", 42, "8", "202404", "10", "HANAKO"), Rec("E751", "J121", "05", "202404", "", 32)})
+        Assert.Equal(0, Print(WriteCsv(records), "0", lines))
+        Assert.Equal("XML_ID=""PCSM02"" XML_File=""PCSM02.xml"" H1 D1 " & Many("D2", 4) & " " & Many("D3", 12) & " T1 H1 D1 D2 D3 T1 H1 D1 D5 T1 E", Kinds(lines))
+        Dim head As String = "H1,""介護給付費・訓練等給付費等明細書"",DATE,""明細書"",""事業所"",""受給者"","
+        Assert.Equal({head & "2,1", head & "2,2", head & "1,1"}, Heads(lines))
+        Assert.Equal(Rows(lines, "D1").Distinct(), Rows(lines, "T1"))
+        Assert.Contains(",PCSM02,一次審査済明細書等情報介護給付費・訓練等給付費等明細書,3ページ出力しました。", File.ReadAllText(LogFile))
+    End Sub
+
+    ''' <summary>請求書 (PCSR02、K311/K321 の D2): 1 頁 17 行、受給者 (項目 6) が替わると次の頁。入力識別が替わると次の帳票の見出しで
+    ''' 頁を 1 から数え、ログは帳票ごと。H1 は帳票名、作成日、頁</summary>
+    <Fact>
+    Public Sub PcsrPagesBy17RowsRecipientAndReport()
+        Dim lines As String() = Nothing
+        Dim records As New List(Of String)(Enumerable.Repeat(Rec("B731", "K311", "02", "202404", "", 32), 18))
+        records.AddRange({Rec("B731", "K311", "02", "202404", "", 32, "6", "1310100002"), Rec("B731", "K321", "02", "202404", "", 32)})
+        Assert.Equal(0, Print(WriteCsv(records), "0", lines))
+        Assert.Equal("XML_ID=""PCSR02"" XML_File=""PCSR02.xml"" H1 " & Many("D2", 17) & " H1 D2 H1 D2 H1 D2 E", Kinds(lines))
+        Assert.Equal({"H1,""障害児通所給付費請求書"",DATE,1", "H1,""障害児通所給付費請求書"",DATE,2", "H1,""障害児通所給付費請求書"",DATE,3",
+                      "H1,""障害児入所給付費請求書"",DATE,1"}, Heads(lines))
+        Dim log As String = File.ReadAllText(LogFile)
+        Assert.Contains(",PCSR02,障害児通所給付費請求書,3ページ出力しました。", log)
+        Assert.Contains(",PCSR02,障害児入所給付費請求書,1ページ出力しました。", log)
+    End Sub
+
+    ''' <summary>実績記録票 (PCST21、B731/K611 様式 0101) は 1 頁 31 行、上限額管理結果票 (PCRK01、J411) は 15 行。受給者 (改頁キーの項目 8) が
+    ''' 替わると次の頁、レコード 01 ごとに頁を 1 から数える。H1 に帳票名 (PCRK01 は変換項目 1 の名称も)、総頁、頁。頁の間は T1、
+    ''' 最後は D1 の T1 行 (合計)、ログは全頁数</summary>
+    <Theory>
+    <InlineData("B731", "K611", "0101", 147, 91, 31, "PCST21", "児童発達支援サービス提供実績記録票（様式１）", "")>
+    <InlineData("E751", "J411", "", 42, 42, 15, "PCRK01", "利用者負担額上限額管理結果票", """上限額管理事業所"",")>
+    Public Sub PcstAndPcrkPageByRowsRecipientAndRecord01(ByVal kokan As String, ByVal nyuryoku As String, ByVal yousiki As String, ByVal n1 As Integer,
+                                                         ByVal n2 As Integer, ByVal perPage As Integer, ByVal report As String, ByVal name As String, ByVal field1 As String)
+        Dim lines As String() = Nothing
+        Dim records As New List(Of String) From {Rec(kokan, nyuryoku, "01", "202404", yousiki, n1)}
+        records.AddRange(Enumerable.Repeat(Rec(kokan, nyuryoku, "02", "202404", yousiki, n2), perPage + 1))
+        records.AddRange({Rec(kokan, nyuryoku, "02", "202404", yousiki, n2, "8", "XYZ"),
+                          Rec(kokan, nyuryoku, "01", "202404", yousiki, n1, "8", "XYZ"), Rec(kokan, nyuryoku, "02", "202404", yousiki, n2, "8", "XYZ")})
+        Assert.Equal(0, Print(WriteCsv(records), "0", lines))
+        Assert.Equal("XML_ID=""" & report & """ XML_File=""" & report & ".xml"" H1 D1 " & Many("D2", perPage) & " T1 H1 D1 D2 T1 H1 D1 D2 T1 H1 D1 D2 T1 E", Kinds(lines))
+        Dim head As String = "H1,""" & name & """,DATE," & field1
+        Assert.Equal({head & "3,1", head & "3,2", head & "3,3", head & "1,1"}, Heads(lines))
+        Assert.Equal(Rows(lines, "D1").Distinct(), Rows(lines, "T1"))
+        Assert.Contains("," & report & "," & name & ",4ページ出力しました。", File.ReadAllText(LogFile))
     End Sub
 
     ''' <summary>SETINFO に無いキーは -1、NEL10E9999 のメッセージとログ (呼び出し元と同じくプロセス内、tests/FormHost で)</summary>
