@@ -4,10 +4,11 @@ Module RecordConverter
     Dim defFileName As String           '定義ファイル
     Dim outFileName As String           '出力ファイル
     Dim errFileName As String           'エラーファイル
-    Dim inFileNum As Short              '区分用入力ファイル
-    Dim defFileNum As Short             '定義ファイル
-    Dim outFileNum As Short             '出力ファイル
-    Dim errFileNum As Short             'エラーファイル
+    ' ファイルはシステムのコードページ (Shift_JIS) で読み書きする (Mono の FileOpen は UTF-8 でしか読み書きしない)
+    Dim inFileNum As System.IO.StreamReader '区分用入力ファイル
+    Dim defFileNum As System.IO.StreamReader '定義ファイル
+    Dim outFileNum As System.IO.StreamWriter '出力ファイル
+    Dim errFileNum As System.IO.StreamWriter 'エラーファイル
 
     Dim SHUBETU As String			'種別
     Dim RENBAN As String			'連番
@@ -59,12 +60,9 @@ Module RecordConverter
 
     Sub PS_Z_CV_FILEOPEN()
 
-        inFileNum = FreeFile()
-        FileOpen(inFileNum, inFileName, OpenMode.Input)
-        outFileNum = FreeFile()
-        FileOpen(outFileNum, outFileName, OpenMode.Output)
-        errFileNum = FreeFile()
-        FileOpen(errFileNum, errFileName, OpenMode.Output)
+        inFileNum = New System.IO.StreamReader(inFileName, System.Text.Encoding.Default)
+        outFileNum = New System.IO.StreamWriter(outFileName, False, System.Text.Encoding.Default)
+        errFileNum = New System.IO.StreamWriter(errFileName, False, System.Text.Encoding.Default)
 
     End Sub
 
@@ -74,21 +72,20 @@ Module RecordConverter
         ' from a handler after a partial open.
         On Error Resume Next
 
-        FileClose(inFileNum)
-        FileClose(outFileNum)
-        FileClose(errFileNum)
+        inFileNum.Close()
+        outFileNum.Close()
+        errFileNum.Close()
 
     End Sub
 
     Sub PS_Z_CV_MAXCNT()
 
-        inFileNum = FreeFile()
-        FileOpen(inFileNum, inFileName, OpenMode.Input)
-        Do Until EOF(inFileNum)
-            Dummy = LineInput(inFileNum)
+        inFileNum = New System.IO.StreamReader(inFileName, System.Text.Encoding.Default)
+        Do Until inFileNum.EndOfStream
+            Dummy = inFileNum.ReadLine()
             imax = imax + 1
         Loop
-        FileClose(inFileNum)
+        inFileNum.Close()
 
     End Sub
 
@@ -148,7 +145,7 @@ Module RecordConverter
         PS_Z_CV_PTNREAD_CVDATA_RENGO()
 
         ' SHUBETU is only read in pattern 2, so the TR check applies only there.
-        Do While Not EOF(inFileNum) And SHUBETU <> "TR"
+        Do While Not inFileNum.EndOfStream And SHUBETU <> "TR"
 
             PS_Z_CV_INIT()
 
@@ -253,10 +250,15 @@ ErrorHandler:
 
         TEMPDATA = ""
         If ptn = 1 Then
-            RECDATA = LineInput(inFileNum)
+            RECDATA = inFileNum.ReadLine()
         Else
-            ' Only the first field is read, which leaves the file positioned at field 2.
-            Input(inFileNum, SHUBETU)
+            ' Only the first field is read (up to a comma or CR), which leaves the file
+            ' positioned at field 2.
+            MOJI = ChrW(inFileNum.Read())
+            Do Until MOJI = "," Or MOJI = vbCr
+                SHUBETU = SHUBETU & MOJI
+                MOJI = ChrW(inFileNum.Read())
+            Loop
         End If
 
     End Sub
@@ -270,60 +272,57 @@ ErrorHandler:
 
         cnt1 = 1
         defFileName = ConverterState.zzg_CvtdefPath + "rechd.def"
-        defFileNum = FreeFile()
-        FileOpen(defFileNum, defFileName, OpenMode.Input)
+        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
         defcode = 1
-        val = LineInput(defFileNum)
+        val = defFileNum.ReadLine()
         Arg = Split(val, ",")
         ' Field 4 of the first line is the item count, and exactly that many lines are read after
         ' it. Column 1 is the header, 2 the detail and 3 the trailer. RCNAME, RCTYPE and RCSIZE
         ' hold at most 20 items per column, so a larger count raises an index error.
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = LineInput(defFileNum)
+            val = defFileNum.ReadLine()
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        FileClose(defFileNum)
+        defFileNum.Close()
 
         cnt1 = cnt1 + 1
         defFileName = ConverterState.zzg_CvtdefPath + "recdt.def"
-        defFileNum = FreeFile()
-        FileOpen(defFileNum, defFileName, OpenMode.Input)
+        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
         defcode = 1
-        val = LineInput(defFileNum)
+        val = defFileNum.ReadLine()
         Arg = Split(val, ",")
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = LineInput(defFileNum)
+            val = defFileNum.ReadLine()
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        FileClose(defFileNum)
+        defFileNum.Close()
 
         cnt1 = cnt1 + 1
         defFileName = ConverterState.zzg_CvtdefPath + "reced.def"
-        defFileNum = FreeFile()
-        FileOpen(defFileNum, defFileName, OpenMode.Input)
+        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
         defcode = 1
-        val = LineInput(defFileNum)
+        val = defFileNum.ReadLine()
         Arg = Split(val, ",")
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = LineInput(defFileNum)
+            val = defFileNum.ReadLine()
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        FileClose(defFileNum)
+        defFileNum.Close()
 
     End Sub
 
@@ -338,16 +337,15 @@ ErrorHandler:
         ' 3 and the item count in field 4. Every later line up to end of file fills one item, at
         ' index 255 at most.
         defFileName = ConverterState.zzg_CvtdefPath & SIKIBETU & DATASBT & ".def"
-        defFileNum = FreeFile()
-        FileOpen(defFileNum, defFileName, OpenMode.Input)
-        val = LineInput(defFileNum)
+        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
+        val = defFileNum.ReadLine()
         Arg = Split(val, ",")
         msize = Arg(3)
         mcnt = Arg(4)
         defcode = 1
-        Do Until EOF(defFileNum)
+        Do Until defFileNum.EndOfStream
 
-            val = LineInput(defFileNum)
+            val = defFileNum.ReadLine()
             Arg = Split(val, ",")
             CVCNT(defcode) = Arg(0)
             CVNAME(defcode) = Arg(1)
@@ -356,7 +354,7 @@ ErrorHandler:
 
             defcode = defcode + 1
         Loop
-        FileClose(defFileNum)
+        defFileNum.Close()
 
     End Sub
 
@@ -371,7 +369,7 @@ ErrorHandler:
                 ' Fields 2 to 254 are split on commas until the line end is met, and later slots
                 ' stay empty from PS_Z_CV_INIT. Slot 255 takes the rest of the line unsplit.
                 If defcode = 255 Then
-                    CVDATA(defcode) = LineInput(inFileNum)
+                    CVDATA(defcode) = inFileNum.ReadLine()
                 Else
                     TEMPDATA = ""
                     PS_Z_CV_STRREAD()
@@ -646,7 +644,7 @@ reced:
 
     Public Sub PS_Z_CV_DATAWRITE()
 
-        PrintLine(outFileNum, OUTDATA)
+        outFileNum.Write(OUTDATA & vbCrLf)
 
     End Sub
 
@@ -654,7 +652,7 @@ reced:
     ''' Turns one comma-separated value into its fixed-length form by type: 1 zero-filled number, 2
     ''' signed zoned number, 3 narrow text, 4 kanji. Other types are only cut to size.
     ''' </summary>
-    Public Function PF_Z_CV_DATAEDIT_RECV(ByRef HDATA, ByRef HZOKUSEI, ByRef HKETA, ByRef HCNT)
+    Public Function PF_Z_CV_DATAEDIT_RECV(ByRef HDATA, ByRef HZOKUSEI, ByVal HKETA, ByRef HCNT)
 
         On Error GoTo ErrorHandler
 
@@ -664,7 +662,7 @@ reced:
 
         PRE_DATA = HDATA
         ' For type 4 the definition size is halved to get a character count, so a size of 20
-        ' allows 10 characters.
+        ' allows 10 characters. HKETA is a copy, so the definition table keeps its size.
         If HZOKUSEI = "4" Then HKETA = HKETA \ 2
         ' A longer value keeps only its leftmost HKETA characters. A minus sign counts toward that
         ' width.
@@ -766,8 +764,11 @@ reced:
                     End Select
                 End If
 
-                ' Type 2 returns here, so it is not padded to the field size and AFTER_DATA is not
-                ' set.
+                ' Type 2 is zero-filled on the left to the field size, as type 1 is, and returns
+                ' here, so AFTER_DATA is not set.
+                If Len(HDATA) < HKETA Then
+                    HDATA = New String("0", HKETA - Len(HDATA)) & HDATA
+                End If
                 Return HDATA
 
             Case "3"
@@ -943,19 +944,19 @@ ErrorHandler:
 
             Case "桁落ち"
                 errout = "桁落ち," & rdata & "," & errout & "," & ID & "," & PRE_DATA
-                PrintLine(errFileNum, errout)
+                errFileNum.Write(errout & vbCrLf)
                 errcnt = errcnt + 1
 
             Case "数値"
                 errout = "数値," & rdata & "," & errout & "," & ID & "," & PRE_DATA
-                PrintLine(errFileNum, errout)
+                errFileNum.Write(errout & vbCrLf)
                 errcnt = errcnt + 1
 
             Case "変換"
                 ' Both sides were trimmed, so a difference in padding alone is not logged.
                 If PRE_DATA <> AFTER_DATA Then
                     errout = "変換," & rdata & "," & errout & "," & ID & "," & PRE_DATA & "," & "→" & "," & AFTER_DATA
-                    PrintLine(errFileNum, errout)
+                    errFileNum.Write(errout & vbCrLf)
                     errcnt = errcnt + 1
                 End If
 
@@ -978,7 +979,7 @@ ErrorHandler:
     Sub PS_Z_CV_STRREAD()
 
         MOJI = ""
-        MOJI = InputString(inFileNum, 1)
+        MOJI = ChrW(inFileNum.Read())
         ' A comma here means an empty field. A CR or LF at the start of a field ends the record;
         ' this is also where the LF after a field that ended on CR is read.
         Select Case MOJI
@@ -1014,7 +1015,7 @@ ErrorHandler:
 
             MN = MOJI
             MOJI = ""
-            MOJI = InputString(inFileNum, 1)
+            MOJI = ChrW(inFileNum.Read())
 
             If MN <> """" Then
                 TEMPDATA = TEMPDATA + MN
@@ -1039,7 +1040,7 @@ ErrorHandler:
         ' Appends characters until a comma, CR or LF. The terminator is consumed and not stored.
         Do Until ENDKUGIRI = True
             TEMPDATA = TEMPDATA + MOJI
-            MOJI = InputString(inFileNum, 1)
+            MOJI = ChrW(inFileNum.Read())
             If MOJI = "," Or MOJI = vbLf Or MOJI = vbCr Then
                 ENDKUGIRI = True
             End If
