@@ -81,6 +81,8 @@ Public Class CsvFixConversionTests
     Public Sub NonNumericValueIsLoggedInCvErrLog()
         Dim records() As String = Padded(FixedRecords)
         records(1) = records(1).Replace("200001", "20X001")
+        ' run.sh と .ci/run のように NOTEPAD.EXE の代替部品を PATH に置く
+        Environment.SetEnvironmentVariable("PATH", Path.Combine(Suite.Root, "stubs", "bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
         WriteSjis("in.dat", records)
         Dim objConv As New CsvFixConversion.CsvFixConverter()
         Assert.Equal(-1, Conv(objConv, "1", "in.dat", "out.csv"))
