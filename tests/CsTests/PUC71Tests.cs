@@ -40,19 +40,8 @@ public static class Puc
     /// <summary>Runs scenario (Type.Method) in FormHost with args joined by '|'; returns what it returned.</summary>
     public static string[] Host(string scenario, params object[] args)
     {
-        string result = Path.Combine(Suite.TempDir(), "result.txt");
-        var psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Suite.Out, "FormHost.exe") + "\"") { UseShellExecute = false, WorkingDirectory = Suite.Out };
-        psi.EnvironmentVariables["LANG"] = "ja_JP.SJIS";
-        psi.EnvironmentVariables["MONO_IOMAP"] = "all";
-        psi.EnvironmentVariables["FORMHOST"] = scenario;
-        psi.EnvironmentVariables["FORMHOST_ASM"] = "CsTests.dll";
-        psi.EnvironmentVariables["FORMHOST_OUT"] = result;
-        psi.EnvironmentVariables["FORMHOST_ARG"] = string.Join("|", args);
-        using (var p = Process.Start(psi))
-        {
-            if (!p.WaitForExit(120000)) { p.Kill(); throw new TimeoutException(scenario); }
-        }
-        return System.IO.File.ReadAllText(result).Split('|');
+        int i = scenario.LastIndexOf('.');
+        return Suite.Host(typeof(Puc).Assembly.GetType(scenario.Substring(0, i)), scenario.Substring(i + 1), string.Join("|", args)).Split('|');
     }
 
     /// <summary>In FormHost: a timer that presses キャンセル on the progress dialog as soon as it shows.</summary>

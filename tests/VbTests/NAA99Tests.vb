@@ -40,21 +40,7 @@ Public Class NAA99Tests
 
     ''' <summary>FormHost で Scenario を動かし、その戻り値 (メッセージなど) を返す</summary>
     Private Shared Function Host(ByVal arg As String) As String
-        Dim result As String = Path.Combine(Suite.TempDir(), "result.txt")
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Suite.Out, "FormHost.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Suite.Out}
-        psi.EnvironmentVariables("LANG") = "ja_JP.SJIS"
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("LD_LIBRARY_PATH") = Suite.Out
-        psi.EnvironmentVariables("FORMHOST") = GetType(NAA99Tests).FullName & ".Scenario"
-        psi.EnvironmentVariables("FORMHOST_OUT") = result
-        psi.EnvironmentVariables("FORMHOST_ARG") = arg
-        Using p As Process = Process.Start(psi)
-            If Not p.WaitForExit(120000) Then
-                p.Kill()
-                Throw New TimeoutException(arg)
-            End If
-        End Using
-        Return File.ReadAllText(result)
+        Return Suite.Host(GetType(NAA99Tests), "Scenario", arg)
     End Function
 
     ''' <summary>MailData の下のファイル (MailData からの相対パス、/ 区切り、並べ替え済み)</summary>

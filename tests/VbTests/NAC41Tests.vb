@@ -53,22 +53,7 @@ Public Class NAC41Tests
 
     ''' <summary>FormHost で Scenario を動かし、その戻り値を返す (画面が End で終わったときは Nothing)</summary>
     Private Shared Function Host(ByVal scenario As String, ByVal arg As String) As String
-        Dim result As String = Path.Combine(Suite.TempDir(), "result.txt")
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Suite.Out, "FormHost.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Suite.Out}
-        psi.EnvironmentVariables("LANG") = "ja_JP.SJIS"
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("ODBCSYSINI") = Path.Combine(Suite.Root, "stubs", "odbc")
-        psi.EnvironmentVariables("LD_LIBRARY_PATH") = Suite.Out
-        psi.EnvironmentVariables("FORMHOST") = GetType(NAC41Tests).FullName & "." & scenario
-        psi.EnvironmentVariables("FORMHOST_OUT") = result
-        psi.EnvironmentVariables("FORMHOST_ARG") = arg
-        Using p As Process = Process.Start(psi)
-            If Not p.WaitForExit(120000) Then
-                p.Kill()
-                Throw New TimeoutException(scenario)
-            End If
-        End Using
-        Return If(File.Exists(result), File.ReadAllText(result), Nothing)
+        Return Suite.Host(GetType(NAC41Tests), scenario, arg)
     End Function
 
     ' ---- FormHost のプロセスで動く部分 ----

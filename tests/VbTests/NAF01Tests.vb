@@ -34,26 +34,17 @@ Public Class NAF01Tests
         Dim forms As Object = Asm.GetType("NAF01.My.MyProject").GetProperty("Forms", F).GetValue(Nothing)
         Dim frm As Form = CType(forms.GetType().GetProperty("NAFG01", F).GetValue(forms), Form)
         Dim messages As New List(Of String)
-        Dim closer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler closer.Tick, Sub()
-                                    For Each box As Form In Application.OpenForms
-                                        If box.GetType().Name = "MessageBoxForm" Then
-                                            messages.Add(CStr(box.GetType().GetField("msgbox_text", F).GetValue(box)))
-                                            box.Close()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
+        Dim closer As System.Windows.Forms.Timer = Nothing
         Try
             frm.Show()
             Dim args As Object() = {ini, ""}
             If Not CBool(Asm.GetType("NAF01.NAFP01").GetMethod("IniFileRead", F).Invoke(Nothing, args)) Then Return CStr(args(1))
             CType(frm.GetType().GetProperty("txtIniFile", F).GetValue(frm), TextBox).Text = ini
-            closer.Start()
+            closer = Suite.CloseMessageBoxes(messages)
             CType(frm.GetType().GetProperty("cmdGoRun", F).GetValue(frm), Button).PerformClick()
             Return String.Join("|", messages)
         Finally
-            closer.Dispose()
+            If closer IsNot Nothing Then closer.Dispose()
             frm.Close()
         End Try
     End Function

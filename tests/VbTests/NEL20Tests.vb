@@ -82,17 +82,7 @@ Public Class NEL20Tests
         Dim printer As Object = Activator.CreateInstance(Assembly.LoadFrom(Path.Combine(Suite.Out, part & ".dll")).GetType(part & "." & part & "_CLASS"))
         Dim missing As String = Path.Combine(Suite.TempDir(), "none.csv")
         Dim messages As New List(Of String)
-        Dim closer As New Timer With {.Interval = 200}
-        AddHandler closer.Tick, Sub()
-                                    For Each box As Form In Application.OpenForms
-                                        If box.GetType().Name = "MessageBoxForm" Then
-                                            messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                                            box.Close()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        closer.Start()
+        Dim closer As Timer = Suite.CloseMessageBoxes(messages)
         Try
             Assert.Equal(-1, CInt(printer.PrintCsv(missing, 0, "x")))
         Finally

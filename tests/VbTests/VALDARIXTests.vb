@@ -219,22 +219,8 @@ Public Class VALDARIXTests
     Public Sub UnknownKeyGivesMinusOneAndItsMessage()
         Suite.FreshDb("PrintCsv")
         File.Delete(LogFile)
-        Dim result As String = Path.Combine(Suite.TempDir(), "result.txt")
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Suite.Out, "FormHost.exe") & """") With {.UseShellExecute = False, .WorkingDirectory = Suite.Out}
-        psi.EnvironmentVariables("LANG") = "ja_JP.SJIS"
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        psi.EnvironmentVariables("ODBCSYSINI") = Path.Combine(Suite.Root, "stubs", "odbc")
-        psi.EnvironmentVariables("LD_LIBRARY_PATH") = Suite.Out
-        psi.EnvironmentVariables("FORMHOST") = GetType(VALDARIXTests).FullName & ".UnknownKeyScenario"
-        psi.EnvironmentVariables("FORMHOST_OUT") = result
-        psi.EnvironmentVariables("FORMHOST_ARG") = WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)})
-        Using p As Process = Process.Start(psi)
-            If Not p.WaitForExit(120000) Then
-                p.Kill()
-                Throw New TimeoutException("UnknownKeyScenario")
-            End If
-        End Using
-        Assert.Equal("-1|NEL10E9999:例外。" & vbCrLf & "Err.Number = NEL10E9999" & vbCrLf & "Err.Description = 条件に合至するデータは存在しません。", File.ReadAllText(result))
+        Dim result As String = Suite.Host(GetType(VALDARIXTests), "UnknownKeyScenario", WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)}))
+        Assert.Equal("-1|NEL10E9999:例外。" & vbCrLf & "Err.Number = NEL10E9999" & vbCrLf & "Err.Description = 条件に合至するデータは存在しません。", result)
         Assert.Contains(",-- Error --,DB実行処理,NEL10E9999 条件に合至するデータは存在しません。", File.ReadAllText(LogFile))
     End Sub
 
@@ -242,17 +228,7 @@ Public Class VALDARIXTests
     Public Shared Function UnknownKeyScenario() As String
         Dim printer As Object = Activator.CreateInstance(Assembly.LoadFrom(Path.Combine(Application.StartupPath, "VALDARIX.dll")).GetType("VALDARIX.VALDARIX_CLASS"))
         Dim messages As New List(Of String)
-        Dim closer As New Timer With {.Interval = 200}
-        AddHandler closer.Tick, Sub()
-                                    For Each box As Form In Application.OpenForms
-                                        If box.GetType().Name = "MessageBoxForm" Then
-                                            messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                                            box.Close()
-                                            Exit For
-                                        End If
-                                    Next
-                                End Sub
-        closer.Start()
+        Dim closer As Timer = Suite.CloseMessageBoxes(messages)
         Dim rc As Integer = CInt(printer.PrintCsv(Environment.GetEnvironmentVariable("FORMHOST_ARG"), 0, "VALDARIXTest"))
         closer.Dispose()
         Return rc & "|" & String.Join("|", messages)
