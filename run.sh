@@ -13,7 +13,14 @@ export PATH="$ROOT/stubs/bin:$PATH"
 "$ROOT/stubs/cups/printer.sh"
 NAME="$1"; shift
 [ -n "$NAME" ] || { echo "usage: ./run.sh PROGRAM [args]" >&2; exit 2; }
-if [ -z "$DISPLAY" ]; then
-  exec xvfb-run -a mono "$ROOT/out/$NAME.exe" "$@"
+# Windows で exe の名前がプロセス名になるように、Mono をプログラム名のリンク (out/.proc/NAME) で起動する。
+# プログラムの二重起動チェック (GetProcessesByName) はほかの Mono のプロセスをその名前で見る。
+MONO="$ROOT/out/.proc/$NAME"
+if [ ! -x "$MONO" ]; then
+  mkdir -p "$ROOT/out/.proc"
+  ln -f "$(readlink -f "$(command -v mono)")" "$MONO" 2>/dev/null || cp "$(readlink -f "$(command -v mono)")" "$MONO"
 fi
-exec mono "$ROOT/out/$NAME.exe" "$@"
+if [ -z "$DISPLAY" ]; then
+  exec xvfb-run -a "$MONO" "$ROOT/out/$NAME.exe" "$@"
+fi
+exec "$MONO" "$ROOT/out/$NAME.exe" "$@"
