@@ -4,11 +4,10 @@ Module RecordConverter
     Dim defFileName As String           '定義ファイル
     Dim outFileName As String           '出力ファイル
     Dim errFileName As String           'エラーファイル
-    ' ファイルはシステムのコードページ (Shift_JIS) で読み書きする (Mono の FileOpen は UTF-8 でしか読み書きしない)
-    Dim inFileNum As System.IO.StreamReader '区分用入力ファイル
-    Dim defFileNum As System.IO.StreamReader '定義ファイル
-    Dim outFileNum As System.IO.StreamWriter '出力ファイル
-    Dim errFileNum As System.IO.StreamWriter 'エラーファイル
+    Dim inFileNum As Short              '区分用入力ファイル
+    Dim defFileNum As Short             '定義ファイル
+    Dim outFileNum As Short             '出力ファイル
+    Dim errFileNum As Short             'エラーファイル
 
     Dim SHUBETU As String			'種別
     Dim RENBAN As String			'連番
@@ -60,9 +59,12 @@ Module RecordConverter
 
     Sub PS_Z_CV_FILEOPEN()
 
-        inFileNum = New System.IO.StreamReader(inFileName, System.Text.Encoding.Default)
-        outFileNum = New System.IO.StreamWriter(outFileName, False, System.Text.Encoding.Default)
-        errFileNum = New System.IO.StreamWriter(errFileName, False, System.Text.Encoding.Default)
+        inFileNum = FreeFile()
+        FileOpen(inFileNum, inFileName, OpenMode.Input)
+        outFileNum = FreeFile()
+        FileOpen(outFileNum, outFileName, OpenMode.Output)
+        errFileNum = FreeFile()
+        FileOpen(errFileNum, errFileName, OpenMode.Output)
 
     End Sub
 
@@ -72,20 +74,21 @@ Module RecordConverter
         ' from a handler after a partial open.
         On Error Resume Next
 
-        inFileNum.Close()
-        outFileNum.Close()
-        errFileNum.Close()
+        FileClose(inFileNum)
+        FileClose(outFileNum)
+        FileClose(errFileNum)
 
     End Sub
 
     Sub PS_Z_CV_MAXCNT()
 
-        inFileNum = New System.IO.StreamReader(inFileName, System.Text.Encoding.Default)
-        Do Until inFileNum.EndOfStream
-            Dummy = inFileNum.ReadLine()
+        inFileNum = FreeFile()
+        FileOpen(inFileNum, inFileName, OpenMode.Input)
+        Do Until EOF(inFileNum)
+            Dummy = LineInput(inFileNum)
             imax = imax + 1
         Loop
-        inFileNum.Close()
+        FileClose(inFileNum)
 
     End Sub
 
@@ -145,7 +148,7 @@ Module RecordConverter
         PS_Z_CV_PTNREAD_CVDATA_RENGO()
 
         ' SHUBETU is only read in pattern 2, so the TR check applies only there.
-        Do While Not inFileNum.EndOfStream And SHUBETU <> "TR"
+        Do While Not EOF(inFileNum) And SHUBETU <> "TR"
 
             PS_Z_CV_INIT()
 
@@ -250,15 +253,10 @@ ErrorHandler:
 
         TEMPDATA = ""
         If ptn = 1 Then
-            RECDATA = inFileNum.ReadLine()
+            RECDATA = LineInput(inFileNum)
         Else
-            ' Only the first field is read (up to a comma or CR), which leaves the file
-            ' positioned at field 2.
-            MOJI = ChrW(inFileNum.Read())
-            Do Until MOJI = "," Or MOJI = vbCr
-                SHUBETU = SHUBETU & MOJI
-                MOJI = ChrW(inFileNum.Read())
-            Loop
+            ' Only the first field is read, which leaves the file positioned at field 2.
+            Input(inFileNum, SHUBETU)
         End If
 
     End Sub
@@ -272,57 +270,60 @@ ErrorHandler:
 
         cnt1 = 1
         defFileName = ConverterState.zzg_CvtdefPath + "rechd.def"
-        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
+        defFileNum = FreeFile()
+        FileOpen(defFileNum, defFileName, OpenMode.Input)
         defcode = 1
-        val = defFileNum.ReadLine()
+        val = LineInput(defFileNum)
         Arg = Split(val, ",")
         ' Field 4 of the first line is the item count, and exactly that many lines are read after
         ' it. Column 1 is the header, 2 the detail and 3 the trailer. RCNAME, RCTYPE and RCSIZE
         ' hold at most 20 items per column, so a larger count raises an index error.
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = defFileNum.ReadLine()
+            val = LineInput(defFileNum)
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        defFileNum.Close()
+        FileClose(defFileNum)
 
         cnt1 = cnt1 + 1
         defFileName = ConverterState.zzg_CvtdefPath + "recdt.def"
-        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
+        defFileNum = FreeFile()
+        FileOpen(defFileNum, defFileName, OpenMode.Input)
         defcode = 1
-        val = defFileNum.ReadLine()
+        val = LineInput(defFileNum)
         Arg = Split(val, ",")
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = defFileNum.ReadLine()
+            val = LineInput(defFileNum)
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        defFileNum.Close()
+        FileClose(defFileNum)
 
         cnt1 = cnt1 + 1
         defFileName = ConverterState.zzg_CvtdefPath + "reced.def"
-        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
+        defFileNum = FreeFile()
+        FileOpen(defFileNum, defFileName, OpenMode.Input)
         defcode = 1
-        val = defFileNum.ReadLine()
+        val = LineInput(defFileNum)
         Arg = Split(val, ",")
         RCCNT(cnt1) = CInt(Arg(4))
         Do Until RCCNT(cnt1) < defcode
-            val = defFileNum.ReadLine()
+            val = LineInput(defFileNum)
             Arg = Split(val, ",")
             RCNAME(defcode, cnt1) = Arg(1)
             RCTYPE(defcode, cnt1) = CInt(Arg(2))
             RCSIZE(defcode, cnt1) = CInt(Arg(3))
             defcode = defcode + 1
         Loop
-        defFileNum.Close()
+        FileClose(defFileNum)
 
     End Sub
 
@@ -337,15 +338,16 @@ ErrorHandler:
         ' 3 and the item count in field 4. Every later line up to end of file fills one item, at
         ' index 255 at most.
         defFileName = ConverterState.zzg_CvtdefPath & SIKIBETU & DATASBT & ".def"
-        defFileNum = New System.IO.StreamReader(defFileName, System.Text.Encoding.Default)
-        val = defFileNum.ReadLine()
+        defFileNum = FreeFile()
+        FileOpen(defFileNum, defFileName, OpenMode.Input)
+        val = LineInput(defFileNum)
         Arg = Split(val, ",")
         msize = Arg(3)
         mcnt = Arg(4)
         defcode = 1
-        Do Until defFileNum.EndOfStream
+        Do Until EOF(defFileNum)
 
-            val = defFileNum.ReadLine()
+            val = LineInput(defFileNum)
             Arg = Split(val, ",")
             CVCNT(defcode) = Arg(0)
             CVNAME(defcode) = Arg(1)
@@ -354,7 +356,7 @@ ErrorHandler:
 
             defcode = defcode + 1
         Loop
-        defFileNum.Close()
+        FileClose(defFileNum)
 
     End Sub
 
@@ -369,7 +371,7 @@ ErrorHandler:
                 ' Fields 2 to 254 are split on commas until the line end is met, and later slots
                 ' stay empty from PS_Z_CV_INIT. Slot 255 takes the rest of the line unsplit.
                 If defcode = 255 Then
-                    CVDATA(defcode) = inFileNum.ReadLine()
+                    CVDATA(defcode) = LineInput(inFileNum)
                 Else
                     TEMPDATA = ""
                     PS_Z_CV_STRREAD()
@@ -644,7 +646,7 @@ reced:
 
     Public Sub PS_Z_CV_DATAWRITE()
 
-        outFileNum.Write(OUTDATA & vbCrLf)
+        PrintLine(outFileNum, OUTDATA)
 
     End Sub
 
@@ -944,19 +946,19 @@ ErrorHandler:
 
             Case "桁落ち"
                 errout = "桁落ち," & rdata & "," & errout & "," & ID & "," & PRE_DATA
-                errFileNum.Write(errout & vbCrLf)
+                PrintLine(errFileNum, errout)
                 errcnt = errcnt + 1
 
             Case "数値"
                 errout = "数値," & rdata & "," & errout & "," & ID & "," & PRE_DATA
-                errFileNum.Write(errout & vbCrLf)
+                PrintLine(errFileNum, errout)
                 errcnt = errcnt + 1
 
             Case "変換"
                 ' Both sides were trimmed, so a difference in padding alone is not logged.
                 If PRE_DATA <> AFTER_DATA Then
                     errout = "変換," & rdata & "," & errout & "," & ID & "," & PRE_DATA & "," & "→" & "," & AFTER_DATA
-                    errFileNum.Write(errout & vbCrLf)
+                    PrintLine(errFileNum, errout)
                     errcnt = errcnt + 1
                 End If
 
@@ -979,7 +981,7 @@ ErrorHandler:
     Sub PS_Z_CV_STRREAD()
 
         MOJI = ""
-        MOJI = ChrW(inFileNum.Read())
+        MOJI = InputString(inFileNum, 1)
         ' A comma here means an empty field. A CR or LF at the start of a field ends the record;
         ' this is also where the LF after a field that ended on CR is read.
         Select Case MOJI
@@ -1015,7 +1017,7 @@ ErrorHandler:
 
             MN = MOJI
             MOJI = ""
-            MOJI = ChrW(inFileNum.Read())
+            MOJI = InputString(inFileNum, 1)
 
             If MN <> """" Then
                 TEMPDATA = TEMPDATA + MN
@@ -1040,7 +1042,7 @@ ErrorHandler:
         ' Appends characters until a comma, CR or LF. The terminator is consumed and not stored.
         Do Until ENDKUGIRI = True
             TEMPDATA = TEMPDATA + MOJI
-            MOJI = ChrW(inFileNum.Read())
+            MOJI = InputString(inFileNum, 1)
             If MOJI = "," Or MOJI = vbLf Or MOJI = vbCr Then
                 ENDKUGIRI = True
             End If

@@ -1,4 +1,5 @@
 using System.IO;
+using System.Text;
 using Xunit;
 
 /// <summary>
@@ -25,8 +26,8 @@ public static class SetupBatch
         return Suite.Query(db, sql);
     }
 
-    /// <summary>Runs NAME where no DSN is defined; returns its exit code and the error file's text.</summary>
-    public static string RunWithoutDsn(string name, string errFile, out int exitCode)
+    /// <summary>Runs NAME where no DSN is defined; returns its exit code and the error file's text (UTF-8 unless an encoding is given).</summary>
+    public static string RunWithoutDsn(string name, string errFile, out int exitCode, Encoding encoding = null)
     {
         Suite.OdbcSysIni = Suite.TempDir();
         try
@@ -38,7 +39,7 @@ public static class SetupBatch
             Suite.OdbcSysIni = null;
         }
         var path = Path.Combine(Suite.Out, errFile);
-        var text = File.ReadAllText(path);
+        var text = File.ReadAllText(path, encoding ?? Encoding.UTF8);
         File.Delete(path);
         return text;
     }

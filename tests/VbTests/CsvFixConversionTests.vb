@@ -65,6 +65,21 @@ Public Class CsvFixConversionTests
     End Sub
 
     <Fact>
+    Public Sub CsvWithQuotedRecordTypesConvertsAndOneWithoutFinalCrLfEnds()
+        ' Input() はレコード種別を引用符なしで取る
+        Dim records() As String = Array.ConvertAll(CsvRecords, Function(r) """" & r.Substring(0, 1) & """" & r.Substring(1))
+        WriteSjis("in.csv", records)
+        WriteSjis("expected.dat", Padded(FixedRecords))
+        Dim objConv As New CsvFixConversion.CsvFixConverter()
+        Assert.Equal(0, Conv(objConv, "2", "in.csv", "out.dat"))
+        Assert.Equal(System.IO.File.ReadAllBytes(Path.Combine(m_Dir, "expected.dat")), System.IO.File.ReadAllBytes(Path.Combine(m_Dir, "out.dat")))
+        ' 最後の CRLF がないファイルは、トレーラーを読む途中でファイルの終わりを越える読み込みのエラーで終わる
+        System.IO.File.WriteAllText(Path.Combine(m_Dir, "in.csv"), String.Join(vbCrLf, CsvRecords), Suite.Sjis)
+        Assert.Equal(-1, Conv(objConv, "2", "in.csv", "out.dat"))
+        Assert.Equal(System.Linq.Enumerable.Take(Padded(FixedRecords), 3), System.IO.File.ReadAllLines(Path.Combine(m_Dir, "out.dat"), Suite.Sjis))
+    End Sub
+
+    <Fact>
     Public Sub WrongExtensionMissingInputOrDefinitionIsRefused()
         WriteSjis("in.csv", CsvRecords)
         Dim objConv As New CsvFixConversion.CsvFixConverter()

@@ -22,7 +22,7 @@ Public Class SELBELIA101Tests
     <Fact>
     Public Sub WithoutTheDsnWritesItsLog()
         Dim rc As Integer
-        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA101", "SELBELIA101.log", rc))
+        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA101", "SELBELIA101.log", rc, Suite.Sjis))
     End Sub
 
 End Class

@@ -17,7 +17,7 @@ Public Class SELBELIA81Tests
     <Fact>
     Public Sub WithoutTheDsnWritesItsLog()
         Dim rc As Integer
-        Assert.Contains("異常終了：ODBCのDSN情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA81", "Err.log", rc))
+        Assert.Contains("異常終了：ODBCのDSN情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA81", "Err.log", rc, Suite.Sjis))
     End Sub
 
 End Class

@@ -42,7 +42,7 @@ Public Class SELBELIA83Tests
     <Fact>
     Public Sub WithoutTheDsnWritesItsLog()
         Dim rc As Integer
-        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA83", "Err.log", rc))
+        Assert.Contains("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA83", "Err.log", rc, Suite.Sjis))
     End Sub
 
 End Class

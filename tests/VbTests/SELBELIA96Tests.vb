@@ -38,7 +38,7 @@ Public Class SELBELIA96Tests
     <Fact>
     Public Sub WithoutTheDsnWritesItsLog()
         Dim rc As Integer
-        Assert.Contains("ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA96", "Err.log", rc))
+        Assert.Contains("ＯＤＢＣのＤＳＮ情報が取得できません。", SetupBatch.RunWithoutDsn("SELBELIA96", "Err.log", rc, Suite.Sjis))
     End Sub
 
 End Class

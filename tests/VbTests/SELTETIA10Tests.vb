@@ -28,7 +28,7 @@ Public Class SELTETIA10Tests
     ''' <summary>エラーリストの D1 行の「値|項目名|エラー内容」。</summary>
     Friend Shared Function Errors(ByVal list As String) As String()
         Dim rows As New List(Of String)
-        For Each line As String In System.IO.File.ReadAllLines(list, Encoding.UTF8)
+        For Each line As String In System.IO.File.ReadAllLines(list, Suite.Sjis)
             If line.StartsWith("""D1"",") Then
                 Dim f() As String = line.Substring(6).Split({""","""}, StringSplitOptions.None)
                 rows.Add(f(1) & "|" & f(2) & "|" & f(3).TrimEnd(","c).TrimEnd(""""c))
@@ -38,7 +38,7 @@ Public Class SELTETIA10Tests
     End Function
 
     Friend Shared Function LogText(ByVal app As String) As String
-        Return System.IO.File.ReadAllText(Path.Combine(app.Replace("\", "/"), "System/Log", Date.Now.ToString("yyyyMMdd") & ".log"), Encoding.UTF8)
+        Return System.IO.File.ReadAllText(Path.Combine(app.Replace("\", "/"), "System/Log", Date.Now.ToString("yyyyMMdd") & ".log"), Suite.Sjis)
     End Function
 
     Private Const Ctrl As String = "1,1,0,1,522,,1234567890,,1,202404,"
@@ -79,7 +79,7 @@ Public Class SELTETIA10Tests
         Dim app As String = NewApp(), template As String = "", list As String = ""
         Assert.Equal(9, Check(app, template, list, lines.ToArray()))
         Assert.Equal("SELTETIA10.XML", template)
-        Dim text() As String = System.IO.File.ReadAllLines(list, Encoding.UTF8)
+        Dim text() As String = System.IO.File.ReadAllLines(list, Suite.Sjis)
         Assert.Equal("""M"",簡易チェックエラーリスト,""" & app & "\FileS\Work\IN.csv"",""" & list & """", text(0))
         Assert.StartsWith("""H1"",""522:事業所訂正連絡票情報"",""IN.csv"",""令和", text(1))
         Assert.EndsWith(""",1", text(1))

@@ -47,7 +47,7 @@ Public Class SELTETIA20Tests
         Dim app As String = SELTETIA10Tests.NewApp(), template As String = "", list As String = ""
         Assert.Equal(9, Check(app, "A0001123456", "E1F", template, list, lines.ToArray()))
         Assert.Equal("SELTETIA20.XML", template)
-        Dim text() As String = File.ReadAllLines(list, Encoding.UTF8)
+        Dim text() As String = File.ReadAllLines(list, Suite.Sjis)
         Assert.StartsWith("""H1"",""E1F:個人番号異動連絡票情報"",""IN.csv"",""令和", text(1))
         Assert.EndsWith(""",1", text(1))
         Assert.StartsWith("""D1"",""2"",""*****"",""個人番号"",""桁数が誤っています。""", text(2))

@@ -47,7 +47,7 @@ Public Class VALDARIXTests
         File.Delete(LogFile)
         Dim rc As Integer = Suite.Run("VALDARIXExample", csv, mode, "VALDARIXTest")
         Dim c As String = Path.Combine(Work, "VALDARIX_C.csv")
-        lines = If(File.Exists(c), File.ReadAllLines(c), Nothing)
+        lines = If(File.Exists(c), File.ReadAllLines(c, Suite.Sjis), Nothing)
         Return rc
     End Function
 
@@ -91,15 +91,15 @@ Public Class VALDARIXTests
         Assert.EndsWith(",2,2", Array.FindLast(lines, Function(l) l.StartsWith("H1")))
         Assert.EndsWith(",""居宅介護""", Array.Find(lines, Function(l) l.StartsWith("D2")))
 
-        Dim xml As String() = File.ReadAllLines(Path.Combine(Work, "VALDARIX_X.xml"))
+        Dim xml As String() = File.ReadAllLines(Path.Combine(Work, "VALDARIX_X.xml"), Suite.Sjis)
         Assert.StartsWith("<?xml", xml(0))
         Assert.Equal("<CapsuleXML>", xml(1))
         Assert.Equal(lines, xml.Skip(Array.IndexOf(xml, "</CapsuleXML>") + 1).ToArray())
         Dim spooled As String() = Directory.GetDirectories(spool, "VALDARIXTest_*_" & spoolKind)
         Assert.Single(spooled)
-        Assert.Equal(xml, File.ReadAllLines(Path.Combine(spooled(0), "VALDARIX_X.xml")))
+        Assert.Equal(xml, File.ReadAllLines(Path.Combine(spooled(0), "VALDARIX_X.xml"), Suite.Sjis))
 
-        Dim log As String = File.ReadAllText(LogFile)
+        Dim log As String = File.ReadAllText(LogFile, Suite.Sjis)
         Assert.Contains("印刷モード=" & modeName, log)
         Assert.Contains(",PCST01,居宅介護サービス提供実績記録票（様式１）,2ページ出力しました。", log)
         Assert.Contains("--- End ---", log)
@@ -123,7 +123,7 @@ Public Class VALDARIXTests
         Finally
             File.WriteAllText(ini, shipped)
         End Try
-        Assert.Contains("明細書印刷処理システムP出力処理", File.ReadAllText(LogFile))
+        Assert.Contains("明細書印刷処理システムP出力処理", File.ReadAllText(LogFile, Suite.Sjis))
         ' 区切りごとに XML_ID と終了レコード E が付く。頁の行は一括印刷と同じ
         Assert.Equal(2, Array.FindAll(split, Function(l) l = "E").Length)
         Dim pageLines As Func(Of String(), String()) = Function(a) Array.FindAll(a, Function(l) l.StartsWith("H1") OrElse l.StartsWith("D") OrElse l.StartsWith("T1"))
@@ -174,7 +174,7 @@ Public Class VALDARIXTests
         Dim head As String = "H1,""介護給付費・訓練等給付費等明細書"",DATE,""明細書"",""事業所"",""受給者"","
         Assert.Equal({head & "2,1", head & "2,2", head & "1,1"}, Heads(lines))
         Assert.Equal(Rows(lines, "D1").Distinct(), Rows(lines, "T1"))
-        Assert.Contains(",PCSM02,一次審査済明細書等情報介護給付費・訓練等給付費等明細書,3ページ出力しました。", File.ReadAllText(LogFile))
+        Assert.Contains(",PCSM02,一次審査済明細書等情報介護給付費・訓練等給付費等明細書,3ページ出力しました。", File.ReadAllText(LogFile, Suite.Sjis))
     End Sub
 
     ''' <summary>請求書 (PCSR02、K311/K321 の D2): 1 頁 17 行、受給者 (項目 6) が替わると次の頁。入力識別が替わると次の帳票の見出しで
@@ -188,7 +188,7 @@ Public Class VALDARIXTests
         Assert.Equal("XML_ID=""PCSR02"" XML_File=""PCSR02.xml"" H1 " & Many("D2", 17) & " H1 D2 H1 D2 H1 D2 E", Kinds(lines))
         Assert.Equal({"H1,""障害児通所給付費請求書"",DATE,1", "H1,""障害児通所給付費請求書"",DATE,2", "H1,""障害児通所給付費請求書"",DATE,3",
                       "H1,""障害児入所給付費請求書"",DATE,1"}, Heads(lines))
-        Dim log As String = File.ReadAllText(LogFile)
+        Dim log As String = File.ReadAllText(LogFile, Suite.Sjis)
         Assert.Contains(",PCSR02,障害児通所給付費請求書,3ページ出力しました。", log)
         Assert.Contains(",PCSR02,障害児入所給付費請求書,1ページ出力しました。", log)
     End Sub
@@ -211,7 +211,7 @@ Public Class VALDARIXTests
         Dim head As String = "H1,""" & name & """,DATE," & field1
         Assert.Equal({head & "3,1", head & "3,2", head & "3,3", head & "1,1"}, Heads(lines))
         Assert.Equal(Rows(lines, "D1").Distinct(), Rows(lines, "T1"))
-        Assert.Contains("," & report & "," & name & ",4ページ出力しました。", File.ReadAllText(LogFile))
+        Assert.Contains("," & report & "," & name & ",4ページ出力しました。", File.ReadAllText(LogFile, Suite.Sjis))
     End Sub
 
     ''' <summary>SETINFO に無いキーは -1、NEL10E9999 のメッセージとログ (呼び出し元と同じくプロセス内、tests/FormHost で)</summary>
@@ -221,7 +221,7 @@ Public Class VALDARIXTests
         File.Delete(LogFile)
         Dim result As String = Suite.Host(GetType(VALDARIXTests), "UnknownKeyScenario", WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)}))
         Assert.Equal("-1|NEL10E9999:例外。" & vbCrLf & "Err.Number = NEL10E9999" & vbCrLf & "Err.Description = 条件に合至するデータは存在しません。", result)
-        Assert.Contains(",-- Error --,DB実行処理,NEL10E9999 条件に合至するデータは存在しません。", File.ReadAllText(LogFile))
+        Assert.Contains(",-- Error --,DB実行処理,NEL10E9999 条件に合至するデータは存在しません。", File.ReadAllText(LogFile, Suite.Sjis))
     End Sub
 
     ''' <summary>FormHost のプロセスで: メッセージボックスを記録して閉じながら PrintCsv を呼び、"戻り値|メッセージ" を返す</summary>
