@@ -3,7 +3,10 @@
  *   INI: GetPrivateProfileStringA, WritePrivateProfileStringA, GetPrivateProfileSectionA, GetProfileStringA
  *   プロセス: OpenProcess, GetExitCodeProcess, CloseHandle, Sleep, SetCurrentDirectoryA
  * ファイル名の '\' は '/' にする (MONO_IOMAP はネイティブコードに届かない)。
- * セクション名とキー名は大文字小文字を区別せずに比べ、値のバイトは呼出し側が渡したまま書く。
+ * INI ファイルは Windows と同じくシステムのコードページ (CP932、Shift_JIS) で読み書きする。Mono は Declare の
+ * 文字列を UTF-8 で渡し UTF-8 で受け取るので、渡された文字列は CP932 にしてから比べて書き、ファイルから読んだ
+ * ものは UTF-8 にしてから呼出し側のバッファに写す (glibc の iconv)。返す長さは Windows と同じ CP932 のバイト数。
+ * セクション名とキー名は大文字小文字を区別せずに比べる (2 バイト文字はそのまま比べる)。
  * GetProfileStringA の win.ini は、このライブラリと同じフォルダ (out/) の win.ini。
  * ビルド: layout/Layout.csproj が out/libkernel32.so にする (KERNEL32.DLL 等の名前は <exe>.config の dllmap)。
  */
@@ -11,6 +14,7 @@
 #include <ctype.h>
 #include <dlfcn.h>
 #include <errno.h>
+#include <iconv.h>
 #include <signal.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -89,9 +93,64 @@ static void trim(const char **s, size_t *n)
     while (*n && isspace((unsigned char)(*s)[*n - 1])) (*n)--;
 }
 
+/* CP932 の 2 バイト文字の 1 バイト目 */
+static int sjis_lead(unsigned char c)
+{
+    return (c >= 0x81 && c <= 0x9F) || (c >= 0xE0 && c <= 0xFC);
+}
+
+/* iconv で n バイトを変換して out (size バイト) に入るだけ写し、写したバイト数を返す。変換できない文字は '?' */
+static size_t convert(const char *to, const char *from, const char *in, size_t n, char *out, size_t size)
+{
+    iconv_t cd = iconv_open(to, from);
+    char *ip = (char *)in, *op = out;
+    size_t il = n, ol = size;
+    if (cd == (iconv_t)-1) {
+        n = n < size ? n : size;
+        memcpy(out, in, n);
+        return n;
+    }
+    while (il > 0 && iconv(cd, &ip, &il, &op, &ol) == (size_t)-1 && errno != E2BIG && ol > 0) {
+        /* EILSEQ / EINVAL: その 1 文字を '?' にして先へ進む */
+        *op++ = '?'; ol--;
+        do { ip++; il--; } while (il > 0 && !strcmp(from, "UTF-8") && ((unsigned char)*ip & 0xC0) == 0x80);
+    }
+    iconv_close(cd);
+    return size - ol;
+}
+
+/* 呼出し側 (Mono) の UTF-8 の文字列を CP932 にする (NULL はそのまま) */
+static char *to_sjis(const char *s)
+{
+    size_t n, size;
+    char *r;
+    if (!s) return NULL;
+    n = strlen(s);
+    size = n * 2 + 1;
+    r = malloc(size);
+    r[convert("CP932", "UTF-8", s, n, r, size - 1)] = '\0';
+    return r;
+}
+
+/* CP932 の n バイト (NUL を含んでもよい) を UTF-8 にして buf (size バイト) に入るだけ写す */
+static size_t to_caller(char *buf, size_t size, const char *s, size_t n)
+{
+    return convert("UTF-8", "CP932", s, n, buf, size);
+}
+
 static int same_name(const char *a, size_t n, const char *name)
 {
-    return strlen(name) == n && strncasecmp(a, name, n) == 0;
+    size_t i;
+    if (strlen(name) != n) return 0;
+    for (i = 0; i < n; i++) {
+        if (sjis_lead((unsigned char)a[i]) && i + 1 < n) {
+            if (a[i] != name[i] || a[i + 1] != name[i + 1]) return 0;
+            i++;
+        } else if (tolower((unsigned char)a[i]) != tolower((unsigned char)name[i])) {
+            return 0;
+        }
+    }
+    return 1;
 }
 
 /* 行がセクション見出しなら名前を返す */
@@ -151,25 +210,37 @@ static long find_key(const ini_t *ini, size_t from, size_t to, const char *key)
     return -1;
 }
 
-/* 文字の途中で切らない長さ (Mono は UTF-8 で渡す) */
+/* CP932 の文字の途中で切らない max バイトまでの長さ */
 static size_t char_fit(const char *s, size_t n, size_t max)
 {
+    size_t i = 0, step;
     if (n <= max) return n;
-    while (max > 0 && ((unsigned char)s[max] & 0xC0) == 0x80) max--;
-    return max;
+    while (i < n) {
+        step = sjis_lead((unsigned char)s[i]) ? 2 : 1;
+        if (i + step > max) break;
+        i += step;
+    }
+    return i;
 }
 
-/* 値を buf に写す: 入り切らなければ nSize - 1 文字で切る */
+/* 値を buf に写す: 入り切らなければ nSize - 1 バイトで切る */
 static int copy_value(char *buf, int nSize, const char *s, size_t n)
 {
     n = char_fit(s, n, (size_t)nSize - 1);
-    memcpy(buf, s, n);
-    buf[n] = '\0';
+    buf[to_caller(buf, (size_t)nSize - 1, s, n)] = '\0';
     return (int)n;
 }
 
-/* NUL 区切りの一覧を写す: 入り切らなければ nSize - 2 を返す */
-typedef struct { char *buf; size_t size, used; int full; } list_t;
+/* NUL 区切りの一覧を CP932 で作り (入り切らなければ nSize - 2 を返す)、終わりに UTF-8 にして out に写す */
+typedef struct { char *buf; size_t size, used; int full; char *out; } list_t;
+
+static void list_init(list_t *o, char *out, size_t size)
+{
+    memset(o, 0, sizeof(*o));
+    o->buf = calloc(size, 1);
+    o->size = size;
+    o->out = out;
+}
 
 static void list_add(list_t *o, const char *s, size_t n, const char *s2, size_t n2)
 {
@@ -203,12 +274,16 @@ static void list_add(list_t *o, const char *s, size_t n, const char *s2, size_t 
 
 static int list_end(list_t *o)
 {
-    if (o->full) return (int)o->size - 2;
-    o->buf[o->used] = '\0';
-    return (int)o->used;
+    int r = o->full ? (int)o->size - 2 : (int)o->used;
+    size_t n;
+    if (!o->full) o->buf[o->used] = '\0';
+    n = to_caller(o->out, o->size, o->buf, o->full ? o->size : o->used + 1);
+    if (n == o->size) o->out[n - 1] = o->out[n - 2] = '\0';
+    free(o->buf);
+    return r;
 }
 
-int GetPrivateProfileStringA(const char *app, const char *key, const char *def, char *buf, int nSize, const char *file)
+static int get_string(const char *app, const char *key, const char *def, char *buf, int nSize, const char *file)
 {
     ini_t ini;
     size_t end, l, n, kn, vn;
@@ -220,8 +295,9 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
     loaded = file && ini_load(file, &ini);
     if (!app || !key) {
         /* セクション名 (app が NULL) かキー名 (key が NULL) の一覧 */
-        list_t o = { buf, (size_t)nSize, 0, 0 };
+        list_t o;
         if (nSize < 2) { buf[0] = '\0'; if (loaded) ini_free(&ini); return 0; }
+        list_init(&o, buf, (size_t)nSize);
         if (loaded) {
             if (!app) {
                 for (l = 0; l < ini.n; l++)
@@ -255,16 +331,25 @@ int GetPrivateProfileStringA(const char *app, const char *key, const char *def, 
     return copy_value(buf, nSize, s, n);
 }
 
-int GetPrivateProfileSectionA(const char *app, char *buf, int nSize, const char *file)
+int GetPrivateProfileStringA(const char *app, const char *key, const char *def, char *buf, int nSize, const char *file)
+{
+    char *a = to_sjis(app), *k = to_sjis(key), *d = to_sjis(def);
+    int r = get_string(a, k, d, buf, nSize, file);
+    free(a); free(k); free(d);
+    return r;
+}
+
+static int get_section(const char *app, char *buf, int nSize, const char *file)
 {
     ini_t ini;
     size_t end, l, kn, vn;
     long sec;
     const char *kp, *vp;
-    list_t o = { buf, (size_t)nSize, 0, 0 };
+    list_t o;
 
     if (!buf || nSize <= 0) return 0;
     if (nSize < 2) { buf[0] = '\0'; return 0; }
+    list_init(&o, buf, (size_t)nSize);
     if (app && file && ini_load(file, &ini)) {
         if ((sec = find_section(&ini, app, &end)) >= 0) {
             for (l = (size_t)sec + 1; l < end; l++) {
@@ -278,6 +363,14 @@ int GetPrivateProfileSectionA(const char *app, char *buf, int nSize, const char 
         ini_free(&ini);
     }
     return list_end(&o);
+}
+
+int GetPrivateProfileSectionA(const char *app, char *buf, int nSize, const char *file)
+{
+    char *a = to_sjis(app);
+    int r = get_section(a, buf, nSize, file);
+    free(a);
+    return r;
 }
 
 /* 書き戻し: 行 [0, at) + 差し込み + 行 [skip_to, n) */
@@ -300,7 +393,7 @@ static int ini_save(const char *file, const ini_t *ini, size_t at, const char *i
     return fclose(fp) == 0 && ok;
 }
 
-int WritePrivateProfileStringA(const char *app, const char *key, const char *val, const char *file)
+static int write_string(const char *app, const char *key, const char *val, const char *file)
 {
     ini_t ini;
     size_t end, l, kn, vn;
@@ -355,6 +448,14 @@ int WritePrivateProfileStringA(const char *app, const char *key, const char *val
     }
     free(ins);
     ini_free(&ini);
+    return r;
+}
+
+int WritePrivateProfileStringA(const char *app, const char *key, const char *val, const char *file)
+{
+    char *a = to_sjis(app), *k = to_sjis(key), *v = to_sjis(val);
+    int r = write_string(a, k, v, file);
+    free(a); free(k); free(v);
     return r;
 }
 

@@ -18,9 +18,9 @@ Public Class BRIRINOTests
         If withEntry Then Registry.ClassesRoot.CreateSubKey(KEY & "\" & ENTRY).Close()
         Try
             Directory.CreateDirectory("/NAA01")
-            File.WriteAllText(IniPath, "[Other Information]" & vbCrLf & "Nengou=1:明治/2:大正" & vbCrLf & "Ver=1" & vbCrLf)
+            File.WriteAllText(IniPath, "[Other Information]" & vbCrLf & "Nengou=1:明治/2:大正" & vbCrLf & "Ver=1" & vbCrLf, Suite.Sjis)
             Suite.Run("BRIRINO")
-            Return File.ReadAllText(IniPath, Text.Encoding.UTF8) & If(File.Exists(err), "ERR:" & File.ReadAllText(err), "")
+            Return File.ReadAllText(IniPath, Suite.Sjis) & If(File.Exists(err), "ERR:" & File.ReadAllText(err), "")
         Finally
             If withEntry Then Registry.ClassesRoot.DeleteSubKeyTree(KEY & "\" & ENTRY)
             If saved IsNot Nothing Then File.WriteAllBytes(IniPath, saved) Else File.Delete(IniPath)

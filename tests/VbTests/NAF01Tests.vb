@@ -13,14 +13,14 @@ Public Class NAF01Tests
     Private Shared ReadOnly Asm As Assembly = Assembly.LoadFrom(Path.Combine(Suite.Out, "NAF01.exe"))
     Private Const READ_NG As String = "送信連絡情報設定ファイルを正常に取得できませんでした。"
 
-    ''' <summary>[main] COUNT と [1]..[n] の節 (値は Shift_JIS でなく、スタンドインが渡す UTF-8 で書く)</summary>
+    ''' <summary>[main] COUNT と [1]..[n] の節 (Windows の INI と同じく Shift_JIS で書く)</summary>
     Private Shared Function IniFile(ByVal sections As String(), Optional ByVal count As Integer = -1) As String
         Dim sb As New StringBuilder("[main]" & vbCrLf & "COUNT=" & If(count < 0, sections.Length, count) & vbCrLf)
         For i As Integer = 0 To sections.Length - 1
             sb.Append("[" & (i + 1) & "]" & vbCrLf & sections(i))
         Next
         Dim ini As String = Path.Combine(Suite.TempDir(), "renraku.ini")
-        File.WriteAllText(ini, sb.ToString())
+        File.WriteAllText(ini, sb.ToString(), Suite.Sjis)
         Return ini
     End Function
 
@@ -65,15 +65,15 @@ Public Class NAF01Tests
         ' 独自情報名 30 文字 = Shift_JIS で 60 バイト (上限ちょうど)
         Dim longName As String = New String("名"c, 30)
         Dim ini As String = IniFile({Section("AB01", longName, "PARAM_UMU=1", "FILESIZE_LIMIT=2048", "TEMPUFILE_LIMIT=5"),
-                                     Section("CD02", "二番", "RESPONSEINF_UMU=1")})
+                                     Section("CD02", "介護保険連絡", "RESPONSEINF_UMU=1")})
 
         Assert.Equal("送信連絡情報設定処理は正常に完了しました。" & vbNewLine, Update(ini))
 
         Assert.Equal({"26|79|||||||",
                       "A1|" & Hex(longName) & "|Transmit AB01|1|1|2|0|5|2048000",
-                      "A2|" & Hex("二番") & "|Transmit CD02|1|0|2|1|100|1024000",
+                      "A2|" & Hex("介護保険連絡") & "|Transmit CD02|1|0|2|1|100|1024000",
                       "B1|" & Hex(longName & "_下り") & "|Transmit Contact|2|0|0|0|0|0",
-                      "B2|" & Hex("二番_下り") & "|Transmit Contact|2|0|0|0|0|0"}, Rows())
+                      "B2|" & Hex("介護保険連絡_下り") & "|Transmit Contact|2|0|0|0|0|0"}, Rows())
     End Sub
 
     <Theory>
@@ -86,7 +86,7 @@ Public Class NAF01Tests
     <InlineData("RESPONSEINF_UMU=0", "TEMPUFILE_LIMIT=2147483648" & vbCrLf & "RESPONSEINF_UMU=0")>
     Public Sub IniChecksRefuseTheFile(ByVal line As String, ByVal replacement As String)
         Dim ini As String = IniFile({Section("AB01", "x")})
-        File.WriteAllText(ini, File.ReadAllText(ini).Replace(line & vbCrLf, If(replacement = "", "", replacement & vbCrLf)))
+        File.WriteAllText(ini, File.ReadAllText(ini, Suite.Sjis).Replace(line & vbCrLf, If(replacement = "", "", replacement & vbCrLf)), Suite.Sjis)
         Suite.FreshDb("N_DensoDB")
         Assert.Equal(READ_NG, Update(ini))
         Assert.Empty(Rows())

@@ -8,12 +8,12 @@ Public Class NTUSUB_VERUPTests
     Private Const Rows As String = "SELECT N9010_EXEDLLNAME, N9010_VERSION, N9010_SEQ, N9010_APPNAME, N9010_RELEASEDATE, N9010_TEXT, N9010_SYSUSERID, N9010_SYSREGDATE FROM N9010_VERSIONTBL WHERE N9010_VERSION <> '4.8.0' ORDER BY 1, 3;"
 
     Private Shared Sub Run(ByVal count As String, ByVal entry2 As String)
-        ' kernel32 の代わりは INI を UTF-8 のまま返す
+        ' Windows の SetUp.ini と同じく Shift_JIS で書く
         File.WriteAllText(Ini, "[Option Information]" & vbCrLf & "UseOdbcDsn=N_DensoDB" & vbCrLf & "[VersionTBL Information]" & vbCrLf & "Count=" & count & vbCrLf &
                           "[EntryApp1]" & vbCrLf & "Name=NAA01.exe" & vbCrLf & "Version=4.9.0" & vbCrLf & "AppName=伝送通信ソフト" & vbCrLf & "ReleaseDate=2019/04/01" & vbCrLf &
                           "TextCount=2" & vbCrLf & "SysUserID=NAA01" & vbCrLf & "Text1=新元号対応" & vbCrLf & "Text2=軽微な修正" & vbCrLf &
                           "[EntryApp2]" & vbCrLf & "Name=NAC41.exe" & vbCrLf & "Version=2.0.0" & vbCrLf & "AppName=帳票印刷" & vbCrLf & "ReleaseDate=2019/05/01" & vbCrLf &
-                          entry2 & vbCrLf & "SysUserID=NAA01" & vbCrLf & "Text1=印刷対応" & vbCrLf)
+                          entry2 & vbCrLf & "SysUserID=NAA01" & vbCrLf & "Text1=印刷対応" & vbCrLf, Suite.Sjis)
         Try
             Suite.Run("NTUSUB_VERUP")
         Finally
@@ -39,7 +39,7 @@ Public Class NTUSUB_VERUPTests
     Public Sub AFailurePartWayRollsBackAndLeavesErrLog()
         Suite.FreshDb("N_DensoDB")
         Run("2", "TextCount=x")
-        Assert.StartsWith("異常終了：", File.ReadAllText(ErrLog))
+        Assert.StartsWith("異常終了：", File.ReadAllText(ErrLog, Suite.Sjis))
         File.Delete(ErrLog)
         Assert.Empty(Suite.Query("N_DensoDB", Rows))
     End Sub

@@ -34,10 +34,11 @@ Public Class UpdateIniFileTests
 
     <Fact>
     Public Sub JapaneseValueReadsBackUnchanged()
-        ' 値のバイトは Mono が渡したまま (UTF-8) 書かれる
-        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf)
+        ' Windows と同じく Shift_JIS の INI の中に Shift_JIS で書かれる
+        Dim ini As String = NewIni("")
+        File.WriteAllText(ini, "[S]" & vbCrLf & "名=平成" & vbCrLf & "K=1" & vbCrLf, Suite.Sjis)
         Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "S", "K", "令和元年"))
-        Assert.Equal("[S]" & vbCrLf & "K=令和元年" & vbCrLf, File.ReadAllText(ini, Text.Encoding.UTF8))
+        Assert.Equal("[S]" & vbCrLf & "名=平成" & vbCrLf & "K=令和元年" & vbCrLf, File.ReadAllText(ini, Suite.Sjis))
     End Sub
 
 End Class
