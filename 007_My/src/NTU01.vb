@@ -185,7 +185,7 @@ Module NTU01
 
         '起動に失敗した場合
         If Not blnRet Then
-            MsgBox("バッチ実行処理でエラーが発生しました。" & vbNewLine & " エラー原因を取り除き、再度実行してください。" & vbNewLine & " Code=" & Err.Number & vbNewLine & " Reason=" & Err.Description, MsgBoxStyle.Critical, g_strMsgTitol)
+            MsgBox("バッチ実行処理でエラーが発生しました。" & vbNewLine & " エラー原因を取り除き、再度実行してください。" & vbNewLine & " Code=" & lngCode & vbNewLine & " Reason=" & strErrMsg, MsgBoxStyle.Critical, g_strMsgTitol)
             Exit Sub
         End If
 
