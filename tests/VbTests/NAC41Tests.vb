@@ -26,7 +26,7 @@ Public Class NAC41Tests
         {"e73_kokuho_ken.csv", {"1,000001,E731,0000,E73,130001,20240501,00", "3,000002"}},
         {"b7a.csv", {"1,000001,B7A1,0000,B7A,131016,20240501,13", "3,000002"}},
         {"broken.csv", {"1,000001"}},
-        {"e75.csv", {"1,000001,E751,J611,E75,131016,20240501,13", E751("01", 147, 10, "TARO"), E751("02", 91, 13, "11"), "3,000004"}}}
+        {"e75.csv", {"1,000001,E751,J611,E75,131016,20240501,13", E751("01", 147, 10, "山田太郎"), E751("02", 91, 13, "11"), "3,000004"}}}
 
     ''' <summary>E75 (VALDARIX の様式１ E751/J611/0101) の内容データ: レコード種別、項目数、項目番号と値</summary>
     Private Shared Function E751(ByVal kind As String, ByVal n As Integer, ByVal k As Integer, ByVal value As String) As String
@@ -155,13 +155,13 @@ Public Class NAC41Tests
         Assert.Equal("" & vbLf & message, Host("PrintScenario", folder & "|1|" & keys))
     End Sub
 
-    ''' <summary>印刷: 作業ファイル Files\Work\NAC41.csv をデータ種別の部品に渡し、結果欄に ○、終了メッセージ、プリンタのスプールに帳票</summary>
+    ''' <summary>印刷: 作業ファイル Files\Work\NAC41.csv をデータ種別の部品に渡し、結果欄に ○、終了メッセージ、プリンタのスプールに帳票 (D1 にデータの氏名)</summary>
     <Theory>
-    <InlineData("e75.csv", "4,2,0", "VALDARIX_X.xml", "VALDARIX_X.xml")>
-    <InlineData("a8a.csv", "", "NEL20_C.csv", "PCA8A1.xml")>
-    <InlineData("b72.csv", "2,1,0", "NEL30_C.csv", "PCB721.xml")>
-    <InlineData("e72.csv", "", "NEL40_C.csv", "PCE721.xml")>
-    Public Sub PrintHandsTheFileToItsLibrary(ByVal file As String, ByVal keys As String, ByVal report As String, ByVal template As String)
+    <InlineData("e75.csv", "4,2,0", "VALDARIX_X.xml", "VALDARIX_X.xml", "山田太郎")>
+    <InlineData("a8a.csv", "", "NEL20_C.csv", "PCA8A1.xml", "ﾔﾏﾀﾞ ﾀﾛｳ")>
+    <InlineData("b72.csv", "2,1,0", "NEL30_C.csv", "PCB721.xml", "")>
+    <InlineData("e72.csv", "", "NEL40_C.csv", "PCE721.xml", "")>
+    Public Sub PrintHandsTheFileToItsLibrary(ByVal file As String, ByVal keys As String, ByVal report As String, ByVal template As String, ByVal name As String)
         Dim folder As String = Prepare(file)
         Dim spool As String = Path.Combine(Suite.Out, "Spool")
         If Directory.Exists(spool) Then
@@ -175,7 +175,7 @@ Public Class NAC41Tests
         Dim printed As String() = Directory.GetDirectories(spool, "FilePrinter_*_print")
         Assert.Single(printed)
         Assert.True(System.IO.File.Exists(Path.Combine(printed(0), template)))
-        Assert.Contains(System.IO.File.ReadAllLines(Path.Combine(printed(0), report), Suite.Sjis), Function(l) l.StartsWith("D1,"))
+        Assert.Contains(System.IO.File.ReadAllLines(Path.Combine(printed(0), report), Suite.Sjis), Function(l) l.StartsWith("D1,") AndAlso l.Contains(name))
     End Sub
 
 End Class

@@ -131,6 +131,24 @@ Public Class SELTETIA10Tests
     End Sub
 
     <Fact>
+    Public Sub JapaneseNamesOfAShiftJisFileAreCheckedByTheirBytes()
+        ' 氏名 (漢字、20 バイトまで) とカナ氏名 (半角、20 バイトまで) を事業所訂正連絡票の項目 10、11 にする
+        Suite.FreshDb("ErrChkS")
+        Suite.Query("ErrChkS", "INSERT INTO D0030_CHECK (KSKBTNO, RECSBT, ITEMPOS, YUKOSTRYMD, YUKOENDYMD, ITEMNM, KETACHKMIN, KETACHKMAX, ZOKUSEICHK) VALUES " &
+                    "('J511', '00', '10', '20000101', '', '氏名', '1', '20', 'KNJ'), ('J511', '00', '11', '20000101', '', 'カナ氏名', '1', '20', 'ANK');")
+        Dim app As String = NewApp(False), template As String = "", list As String = ""
+        System.IO.File.Copy(Path.Combine(Suite.Out, "ErrChkS.mdb"), Path.Combine(app.Replace("\", "/"), "ErrChkS.mdb"))
+        Assert.Equal(0, Check(app, template, list, Ctrl, Data & ",山田　太郎,ﾔﾏﾀﾞ ﾀﾛｳ", "3,3"))
+        Assert.Contains("対象ファイル：IN.csv （総件数：3、エラー件数：0）", LogText(app))
+
+        ' 11 文字の漢字は 22 バイトで桁数の誤り。リストは値を 20 バイト、行を 60 バイトまで (文字の途中では切らずに) 写す
+        Assert.Equal(9, Check(app, template, list, Ctrl, Data & ",山田　太郎左衛門之助丸,ﾔﾏﾀﾞ ﾀﾛｳ", "3,3"))
+        Assert.Equal({"山田　太郎左衛門之助|氏名|桁数が誤っています。"}, Errors(list))
+        Assert.DoesNotContain(CByte(0), System.IO.File.ReadAllBytes(list))
+        Assert.EndsWith(",""" & Data & ",山田　太郎左衛門""", System.IO.File.ReadAllLines(list, Suite.Sjis)(2))
+    End Sub
+
+    <Fact>
     Public Sub MissingDatabaseReturnsMinus1AndLogs()
         Dim app As String = NewApp(False), template As String = "", list As String = ""
         Assert.Equal(-1, Check(app, template, list, Ctrl, Data, "3,3"))

@@ -25,9 +25,9 @@ Public Class VALDARIXTests
         Return "2," & String.Join(",", Array.ConvertAll(f.Skip(1).ToArray(), Function(v) """" & v & """"))
     End Function
 
-    ''' <summary>様式１ (E751/J611/0101) の1件: D1 と、サービス種類 11 の D2 を count 行 (項目 14 に連番)</summary>
+    ''' <summary>様式１ (E751/J611/0101) の1件: 氏名とカナ氏名の D1 と、サービス種類 11 の D2 を count 行 (項目 14 に連番)</summary>
     Private Shared Function Yousiki1(ByVal ym As String, ByVal count As Integer, Optional ByVal pad As String = "") As List(Of String)
-        Dim lines As New List(Of String) From {Rec("E751", "J611", "01", ym, "0101", 147, "10", "TARO")}
+        Dim lines As New List(Of String) From {Rec("E751", "J611", "01", ym, "0101", 147, "10", "山田太郎", "11", "ﾔﾏﾀﾞ ﾀﾛｳ")}
         For i As Integer = 1 To count
             lines.Add(Rec("E751", "J611", "02", ym, "0101", 91, "13", "11", "14", CStr(i), "80", pad))
         Next
@@ -90,6 +90,7 @@ Public Class VALDARIXTests
         Assert.EndsWith(",2,1", Array.Find(lines, Function(l) l.StartsWith("H1")))
         Assert.EndsWith(",2,2", Array.FindLast(lines, Function(l) l.StartsWith("H1")))
         Assert.EndsWith(",""居宅介護""", Array.Find(lines, Function(l) l.StartsWith("D2")))
+        Assert.Contains(",""0101"",""山田太郎"",""ﾔﾏﾀﾞ ﾀﾛｳ"",", Array.Find(lines, Function(l) l.StartsWith("D1")))
 
         Dim xml As String() = File.ReadAllLines(Path.Combine(Work, "VALDARIX_X.xml"), Suite.Sjis)
         Assert.StartsWith("<?xml", xml(0))
@@ -128,6 +129,7 @@ Public Class VALDARIXTests
         Assert.Equal(2, Array.FindAll(split, Function(l) l = "E").Length)
         Dim pageLines As Func(Of String(), String()) = Function(a) Array.FindAll(a, Function(l) l.StartsWith("H1") OrElse l.StartsWith("D") OrElse l.StartsWith("T1"))
         Assert.Equal(16 * 2 * 3 + 16 * 32, pageLines(onePass).Length)
+        Assert.Contains(",""0101"",""山田太郎"",""ﾔﾏﾀﾞ ﾀﾛｳ"",", Array.Find(split, Function(l) l.StartsWith("D1")))
         Assert.Equal(pageLines(onePass), pageLines(split))
     End Sub
 
