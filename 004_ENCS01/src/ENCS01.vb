@@ -67,7 +67,7 @@ Public Class ENCS01
 
             Dim strOutPath As String = Path.Combine(outDirPath, Path.GetFileName(InFilePath))
             For Each row As DataRow In m_objIni.IniRead_Section(strIniPath, Specific).Rows
-                If NDLC050.DecryptProcAES(InFilePath, strOutPath, row("VALUE"), strErrMsg, strErrCode) = True Then
+                If NDLC050.DecryptProcAES(InFilePath, strOutPath, m_objIni.IniRead_Key(strIniPath, Specific, row("KEY")), strErrMsg, strErrCode) = True Then
                     Return New ResultCipher(strOutPath, 0, String.Empty, workDirPath)
                 End If
             Next

@@ -35,6 +35,26 @@ Public Class ENCS01Tests
     End Sub
 
     <Fact>
+    Public Sub JapaneseAndBase64PasswordsOfAShiftJisIniDecrypt()
+        ' 復号化は [SENDER02] のパスワードを順に試す: 日本語のパスワードと '=' を含むパスワード
+        Dim d As String = Suite.TempDir()
+        Dim src As String = Plain(d)
+        Dim saved As Byte() = File.ReadAllBytes(Ini)
+        File.WriteAllText(Ini, "[SENDER02]" & vbCrLf & "RECIPIENT01=伝送データの鍵" & vbCrLf & "RECIPIENT02=QUJDREVGRw==" & vbCrLf, Suite.Sjis)
+        Try
+            Dim com As New ENCS01.ENCS01_COM()
+            For Each recipient As String In {"RECIPIENT01", "RECIPIENT02"}
+                Dim enc As String = com.Encryotion(src, Directory.CreateDirectory(Path.Combine(d, "enc" & recipient)).FullName, d, "SENDER02", recipient).Split(","c)(0)
+                Dim decDir As String = Directory.CreateDirectory(Path.Combine(d, "dec" & recipient)).FullName
+                Assert.Equal(Path.Combine(decDir, "送付データ.txt") & ",0,," & d, com.Decryption(enc, decDir, d, "SENDER02"))
+                Assert.Equal(File.ReadAllBytes(src), File.ReadAllBytes(Path.Combine(decDir, "送付データ.txt")))
+            Next
+        Finally
+            File.WriteAllBytes(Ini, saved)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MissingSettingsKeyInputOrAWrongKeyGiveTheirCodeAndMessage()
         Dim d As String = Suite.TempDir()
         Dim src As String = Plain(d)
