@@ -88,7 +88,7 @@ Partial Class NAAG99
         Me.ProcessCount.Font = New System.Drawing.Font("MS UI Gothic", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
         Me.ProcessCount.Location = New System.Drawing.Point(271, 163)
         Me.ProcessCount.Name = "ProcessCount"
-        Me.ProcessCount.Size = New System.Drawing.Size(63, 16)
+        Me.ProcessCount.Size = New System.Drawing.Size(63, 20)
         Me.ProcessCount.TabIndex = 5
         Me.ProcessCount.Text = "###,##0"
         Me.ProcessCount.TextAlign = System.Drawing.ContentAlignment.TopRight
@@ -118,7 +118,7 @@ Partial Class NAAG99
         Me.AllFileCount.Font = New System.Drawing.Font("MS UI Gothic", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
         Me.AllFileCount.Location = New System.Drawing.Point(274, 116)
         Me.AllFileCount.Name = "AllFileCount"
-        Me.AllFileCount.Size = New System.Drawing.Size(60, 16)
+        Me.AllFileCount.Size = New System.Drawing.Size(60, 20)
         Me.AllFileCount.TabIndex = 8
         Me.AllFileCount.Text = "###,##0"
         Me.AllFileCount.TextAlign = System.Drawing.ContentAlignment.TopRight
