@@ -352,13 +352,17 @@ static int archive_has_all(const char *arc, files_t *f)
 /* u: 書庫 [基準フォルダ\] [ファイル...] (書庫名に拡張子が無ければ .lzh) */
 static int cmd_pack(const char *cmd, const char *arc_in, const char *base, char **specs, int nspec, int keep_path, int recurse, out_t *o)
 {
-    char arc[4096], cwd[4096];
+    char arc[4096], cwd[4096], bak[4096];
     const char *slash = strrchr(arc_in, '/');
     files_t f = {0};
-    int i, start, rc = 0;
+    int i, start, rc = 0, had_bak;
     if (arc_in[0] == '/' || !getcwd(cwd, sizeof(cwd))) snprintf(arc, sizeof(arc), "%s", arc_in);
     else snprintf(arc, sizeof(arc), "%s/%s", cwd, arc_in);
     if (!strchr(slash ? slash : arc_in, '.')) strncat(arc, ".lzh", sizeof(arc) - strlen(arc) - 1);
+    /* jlha は既存の書庫を更新するとき拡張子を .bak にした控えを残す。UnLHA32.DLL は残さない */
+    snprintf(bak, sizeof(bak), "%s", arc);
+    strcpy(strrchr(bak, '.'), ".bak");
+    had_bak = access(bak, F_OK) == 0;
     for (i = 0; i < nspec; i++) {
         int before = f.n;
         add_spec(&f, base, specs[i], keep_path, recurse);
@@ -375,6 +379,7 @@ static int cmd_pack(const char *cmd, const char *arc_in, const char *base, char 
         run_jlha(cmd, arc, f.dir[start], f.name + start, end - start, o);
         start = end;
     }
+    if (!had_bak) unlink(bak);
     if (rc == 0 && !archive_has_all(arc, &f)) rc = ERROR_CANNOT_WRITE;
     for (i = 0; i < f.n; i++) { free(f.dir[i]); free(f.name[i]); }
     free(f.dir);
