@@ -12,6 +12,12 @@ CREATE TABLE N1030_DATASBTTBL (
   N1030_SYSUPDDATE DATETIME,
   N1030_DUMMY VARCHAR(100)
 );
+-- NAC41 が帳票を印刷するデータ種別 (N1030_PRINTUSEKBN '2'): NEL20 の A8A/BHA、NEL30 の B72、NEL40 の E72/E73、VALDARIX の E75/B73
+INSERT INTO N1030_DATASBTTBL (N1030_DATASBT, N1030_DATASBTNM, N1030_PRINTUSEKBN) VALUES
+  ('A8A', '明細書一覧', '2'), ('BHA', '明細書一覧', '2'),
+  ('B72', '一次審査済障害児通所給付費・入所給付費等請求書情報', '2'),
+  ('E72', '一次審査済介護給付費・訓練等給付費等請求書情報', '2'), ('E73', '一次審査済特例介護給付費・特例訓練等給付費請求書情報', '2'),
+  ('E75', '一次審査済明細書等情報', '2'), ('B73', '一次審査済明細書等情報', '2');
 -- N1040 エラーコードテーブル
 CREATE TABLE N1040_ERRORCDTBL (
   N1040_NGERRORCD VARCHAR(6) NOT NULL PRIMARY KEY,

@@ -36,13 +36,12 @@ Public Class NAC41Tests
         Return String.Join(",", f)
     End Function
 
-    ''' <summary>N_Denso.ini に UsePrintSWS=1、N1030 の行、新しい PrintCsv、指定のファイルだけのフォルダ</summary>
+    ''' <summary>N_Denso.ini に UsePrintSWS=1、印刷しない B7A の N1030 の行 (印刷する種別の行は N_DensoDB にある)、新しい PrintCsv、指定のファイルだけのフォルダ</summary>
     Private Shared Function Prepare(ParamArray names As String()) As String
         File.WriteAllText(Path.Combine(Suite.Out, "N_Denso.ini"),
                           File.ReadAllText(Path.Combine(Suite.Root, "data", "N_Denso.ini")).Replace("[Option InformationS]" & vbCrLf, "[Option InformationS]" & vbCrLf & "UsePrintSWS=1" & vbCrLf))
         Suite.FreshDb("N_DensoDB")
-        Suite.Query("N_DensoDB", "INSERT INTO N1030_DATASBTTBL (N1030_DATASBT, N1030_DATASBTNM, N1030_PRINTUSEKBN) VALUES ('A8A', '明細書一覧', '2'), " &
-                                 "('B72', '請求書情報', '2'), ('E72', '請求書情報', '2'), ('E73', '特例請求書情報', '2'), ('B7A', '一次審査結果票', '0'), ('E75', '明細書等情報', '2');")
+        Suite.Query("N_DensoDB", "INSERT INTO N1030_DATASBTTBL (N1030_DATASBT, N1030_DATASBTNM, N1030_PRINTUSEKBN) VALUES ('B7A', '一次審査結果票', '0');")
         Suite.FreshDb("PrintCsv")
         Dim folder As String = Suite.TempDir()
         For Each name As String In names
@@ -138,8 +137,8 @@ Public Class NAC41Tests
         Assert.Equal({"a8a.csv,対象,A8A,明細書一覧",
                       "b7a.csv,対象外,B7A,一次審査結果票",
                       "broken.csv,対象外,,",
-                      "e73_kokuho_ken.csv,対象,E73,特例請求書情報",
-                      "e73_kokuho_shi.csv,対象外,E73,特例請求書情報"}, lines)
+                      "e73_kokuho_ken.csv,対象,E73,一次審査済特例介護給付費・特例訓練等給付費請求書情報",
+                      "e73_kokuho_shi.csv,対象外,E73,一次審査済特例介護給付費・特例訓練等給付費請求書情報"}, lines)
     End Sub
 
     ''' <summary>ソートするのキー: E75/B73 は4キー、B72/E72/E73 は2キー、A8A/BHA は不可。第１キーから順に、重複なし</summary>

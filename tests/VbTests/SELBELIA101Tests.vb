@@ -14,7 +14,7 @@ Public Class SELBELIA101Tests
         Assert.Equal({"B71|一次審査結果票情報|x.xls|1|1|9|OLD|2000-01-01 00:00:00|2018-03-31 00:00:00",
                       "B7M|審査対象明細表||2|0|0|NAA01|2018-03-31 00:00:00|2018-03-31 00:00:00",
                       "E13|受給者異動連絡票情報（モニタリング情報）||0|0|0|NAA01|2018-03-31 00:00:00|2018-03-31 00:00:00",
-                      "E75|一次審査済明細書等情報|||||||2018-03-31 00:00:00"},
+                      "E75|一次審査済明細書等情報||2|||||2018-03-31 00:00:00"},
                      Suite.Query("N_DensoDB", "SELECT N1030_DATASBT, N1030_DATASBTNM, N1030_EXCELTEMP, N1030_PRINTUSEKBN, N1030_CONVUSEKBN, N1030_RECSIZE, N1030_SYSUSERID, N1030_SYSREGDATE, N1030_SYSUPDDATE " &
                                               "FROM N1030_DATASBTTBL WHERE N1030_DATASBT IN ('B71', 'B7M', 'E13', 'E75') ORDER BY 1;"))
     End Sub
