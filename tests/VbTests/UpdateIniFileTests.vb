@@ -5,7 +5,7 @@ Public Class UpdateIniFileTests
 
     Private Shared Function NewIni(ByVal text As String) As String
         Dim ini As String = Path.Combine(Suite.TempDir(), "a.ini")
-        File.WriteAllText(ini, text)
+        File.WriteAllText(ini, text, Suite.Sjis)
         Return ini
     End Function
 
@@ -35,8 +35,7 @@ Public Class UpdateIniFileTests
     <Fact>
     Public Sub JapaneseValueReadsBackUnchanged()
         ' Windows と同じく Shift_JIS の INI の中に Shift_JIS で書かれる
-        Dim ini As String = NewIni("")
-        File.WriteAllText(ini, "[S]" & vbCrLf & "名=平成" & vbCrLf & "K=1" & vbCrLf, Suite.Sjis)
+        Dim ini As String = NewIni("[S]" & vbCrLf & "名=平成" & vbCrLf & "K=1" & vbCrLf)
         Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "S", "K", "令和元年"))
         Assert.Equal("[S]" & vbCrLf & "名=平成" & vbCrLf & "K=令和元年" & vbCrLf, File.ReadAllText(ini, Suite.Sjis))
     End Sub
