@@ -195,9 +195,9 @@ namespace PUC71
                     // the total page count worked out above.
                     for (int i = 0; i < rLstData.Count; i++)
                     {
-                        if (i > 8)
+                        if (i + 1 > 8)
                         {
-                            if (i % 8 == 1)
+                            if ((i + 1) % 8 == 1)
                             {
                                 writer.WriteLine(head1Msg);
                                 writer.WriteLine(head2Msg);

@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.Diagnostics;
 using System.Globalization;
 using System.IO;
@@ -136,6 +137,25 @@ public class PUC71Tests
         r = Run(Puc.File(Suite.TempDir(), "Z12", Date, Header, Trailer, Detail), out report);
         Assert.Equal("-1", r[0]);
         Assert.Contains(",\"602\",\"ソート順が不正です。\",", report.Single(l => l.StartsWith("\"T2\"")));
+    }
+
+    /// <summary>In FormHost: MakeReportFileXCP(report, ...) with a result list of count notice codes.</summary>
+    public static string ListScenario()
+    {
+        string[] a = Environment.GetEnvironmentVariable("FORMHOST_ARG").Split('|');
+        var list = new ArrayList(Enumerable.Range(1, int.Parse(a[1])).Select(n => new PUC71Com.getListData { TsuchiNaiyou = n.ToString("D2") }).ToArray());
+        var ctl = new PUC71Com.getControlData { FileNameType = "Z12", MunicipalityCD = "12345", MediaNo = "001", CreateDate = Date };
+        var hd = new PUC71Com.getHeaderData { MediaCD = "1", ErrCode = "", ErrCodeTsu = "", ErrCodeTsu2 = "" };
+        return new PUC71MakeReport().MakeReportFileXCP(a[0], ctl, hd, list, Shori, new Hashtable { { "1", "電送" } }, "", new PUC71Com.fileDbData { err100 = "" }).ToString();
+    }
+
+    [Fact]
+    public void ResultListStartsAPageEveryEightLines()
+    {
+        string xcp = Path.Combine(Suite.TempDir(), "REPORT.xcp");
+        Puc.Host("PUC71Tests.ListScenario", xcp, 17);
+        string[] pages = Puc.Report(xcp).Where(l => l.StartsWith("\"H1\"") || l.StartsWith("\"D1\"")).Select(l => l.Split(',')[1].Trim('"')).ToArray();
+        Assert.Equal(new[] { "介護年次", "01", "02", "03", "04", "05", "06", "07", "08", "介護年次", "09", "10", "11", "12", "13", "14", "15", "16", "介護年次", "17" }, pages);
     }
 
     [Fact]
