@@ -778,6 +778,7 @@ namespace PUC73
                                     // The range tests below evaluate int.Parse only when shimeiFlg
                                     // is true, so a non-numeric code cannot throw there.
                                     shimeiFlg = true;
+                                    iMFlag = false;
                                     // RecordTypeKoteisSort holds the previous record's type at
                                     // this point. A detail record must follow a header or another
                                     // detail record.
@@ -1341,9 +1342,9 @@ namespace PUC73
                                     if (wkMuni != 0)
                                     {
                                         // iMFlag marks a non-numeric dependant count, so the sum
-                                        // check below does not call int.Parse on it. It is set but
-                                        // never cleared within a run, so after one such record the
-                                        // sum check is skipped for all later records.
+                                        // check below does not call int.Parse on it. It is cleared
+                                        // at the start of each detail record, so the sum check is
+                                        // skipped only for the record that set it.
                                         iMFlag = true;
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "45", "482", str[37], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／控除対象配偶者扶養親族人数", false);
                                         if (str[22] != "2")

@@ -82,6 +82,15 @@ public class PUC73Tests
     }
 
     [Fact]
+    public void DependantTotalIsCheckedInEachRecordAfterANonNumericCount()
+    {
+        // 1: 控除対象配偶者扶養親族人数 "ab" (482, 483); 2: 表示２ 2 and 0 against 1 老人扶養親族 (497)
+        string second = Puc.Put(Puc.Put(Puc.Put(Detail, 21, "1234567891"), 398, "22"), 480, "01");
+        Run(Puc.File(Suite.TempDir(), "Z42", Date, Header, Puc.Put(Detail, 478, "ab"), second, Puc.Put(Trailer, 21, "000000002")), out string[] report);
+        Assert.Equal(new[] { "482", "483", "497" }, Puc.ItemErrors(report));
+    }
+
+    [Fact]
     public void CancelReturnsMinus8WithoutAReport()
     {
         string[] r = Run(Puc.File(Suite.TempDir(), "Z42", Date, Header, Detail, Trailer), out string[] report, cancel: "cancel");
