@@ -139,7 +139,7 @@ namespace PUC73 {
 
 					// 対象データ情報集計情報処理（明細部）
 					for (int i = 0; i < rLstData.Count; i++) {
-						if (i > 8 && i % 8 == 1) {
+						if (i > 0 && i % 8 == 0) {
 							fr.WriteLine(frPage);
 							fr.WriteLine(hedBuf);
 						}

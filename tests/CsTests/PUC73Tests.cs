@@ -1,4 +1,5 @@
 using System;
+using System.Collections;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -88,6 +89,25 @@ public class PUC73Tests
         string second = Puc.Put(Puc.Put(Puc.Put(Detail, 21, "1234567891"), 398, "22"), 480, "01");
         Run(Puc.File(Suite.TempDir(), "Z42", Date, Header, Puc.Put(Detail, 478, "ab"), second, Puc.Put(Trailer, 21, "000000002")), out string[] report);
         Assert.Equal(new[] { "482", "483", "497" }, Puc.ItemErrors(report));
+    }
+
+    /// <summary>In FormHost: MakeReportFileXCP(report, ...) with a result list of count notice codes.</summary>
+    public static string ListScenario()
+    {
+        string[] a = Environment.GetEnvironmentVariable("FORMHOST_ARG").Split('|');
+        var list = new ArrayList(Enumerable.Range(1, int.Parse(a[1])).Select(n => new PUC73Com.getListData { TsuchiNaiyou = n.ToString("D2") }).ToArray());
+        var ctl = new PUC73Com.getControlData { FileNameType = "Z42", MunicipalityCD = "12345", MediaNo = "001", CreateDate = Date };
+        var hd = new PUC73Com.getHeaderData { MediaCD = "1", ErrCode = "", ErrCodeTsu = "", ErrCodeTsu2 = "" };
+        return new PUC73MakeReport().MakeReportFileXCP(a[0], ctl, hd, list, DateTime.Today, new Hashtable { { "1", "電送" } }, "", new PUC73Com.fileDbData { err100 = "" }).ToString();
+    }
+
+    [Fact]
+    public void ResultListStartsAPageEveryEightLines()
+    {
+        string xcp = Path.Combine(Suite.TempDir(), "REPORT.xcp");
+        Puc.Host("PUC73Tests.ListScenario", xcp, 17);
+        string[] pages = Puc.Report(xcp).Where(l => l.StartsWith("\"H1\"") || l.StartsWith("\"D1\"")).Select(l => l.Split(',')[1].Trim('"')).ToArray();
+        Assert.Equal(new[] { "支援給付金", "01", "02", "03", "04", "05", "06", "07", "08", "支援給付金", "09", "10", "11", "12", "13", "14", "15", "16", "支援給付金", "17" }, pages);
     }
 
     [Fact]
