@@ -1010,11 +1010,11 @@ namespace CALNONOR
                     //strExtractDirはﾌｵﾙﾀﾞのつもりで渡される引数
                     if ((Strings.Right(strExtractDir, 1) ?? "") != @"\")
                         strExtractDir += @"\";
-                    string strVBOut;
-                    strVBOut = strExtractDir;
+                    string strDir;
+                    strDir = strExtractDir;
                     BackGroundMode = false;
                     // LZHファイルを展開(ver2.3Ⅺより-jseｵﾌﾟｼｮﾝを付加,指定した場所に存在するファイルは強制的に展開処理を中止)
-                    CommandLine = @"e -+  -a1 -x0 -f0 -m1 -jp1 -gm1" + strOption + AddQuotesToFN(strArchiveFile) + @" " + AddQuotesToFN(AddDirSep(ref strVBOut)) + @" @" + AddQuotesToFN(strTmpFile);
+                    CommandLine = @"e -+  -a1 -x0 -f0 -m1 -jp1 -gm1" + strOption + AddQuotesToFN(strArchiveFile) + @" " + AddQuotesToFN(AddDirSep(ref strDir)) + @" @" + AddQuotesToFN(strTmpFile);
                     if ((ReturnCode != 0))
                     {
                         strMsg = ErrString;
@@ -1378,7 +1378,6 @@ namespace CALNONOR
         //zipﾌｧｲﾙであるかをﾁｪｯｸする
         private bool ArchiveZipFile(string strFileName, ref short intArcMode)
         {
-            bool ArchiveZipFileRet = default;
             strMsg = "";
             bool blnZipFile;
             bool blnBool = false;
@@ -1419,12 +1418,10 @@ namespace CALNONOR
             }
 
             //返却値
-            ArchiveZipFileRet = blnZipFile;
-            return ArchiveZipFileRet;
+            return blnZipFile;
         }
         private bool ExistsZipChk(string strFileName, string strWorkDir, ref short intArcMode)
         {
-            bool ExistsZipChkRet = default;
             //返却値
             bool blnZipFile;
             bool blnBool = false;
@@ -1452,8 +1449,7 @@ namespace CALNONOR
                 }
             }
 
-            ExistsZipChkRet = blnZipFile;
-            return ExistsZipChkRet;
+            return blnZipFile;
         }
         [MethodImpl(MethodImplOptions.NoInlining | MethodImplOptions.NoOptimization)]
         public int ExtractFileZip(string strExtractFile, string strExtractDir, string strWorkDir, int lngFileCheck)
@@ -1772,21 +1768,21 @@ namespace CALNONOR
                 // The archive is opened with Shift_JIS to match the encoding used by MakeZipFile.
                 using (var lzipfile = new ZipFile(strOpenFile, System.Text.Encoding.GetEncoding("shift_jis")))
                 {
-                    foreach (ZipEntry lzipcount in lzipfile)
+                    foreach (ZipEntry lzipentry in lzipfile)
                     {
                         // A slot is allocated for every entry, but i advances only for files. A
                         // directory entry's slot is overwritten by the next file, so the list may
                         // hold one spare slot beyond intFileCount.
                         mArcFileList = (ArcFileList[])Utils.CopyArray(mArcFileList, new ArcFileList[i + 1]);
-                        if (lzipcount.IsDirectory == false)
+                        if (lzipentry.IsDirectory == false)
                         {
                             // A name with "/" is split into its folder part ending in \; an entry at
                             // the root gets "\", as in the LZH list.
-                            if ((Strings.InStr(lzipcount.FileName, "/") != 0))
-                                mArcFileList[i].strPath = GetPathName(lzipcount.FileName) + @"\";
+                            if ((Strings.InStr(lzipentry.FileName, "/") != 0))
+                                mArcFileList[i].strPath = GetPathName(lzipentry.FileName) + @"\";
                             else
                                 mArcFileList[i].strPath = @"\";
-                            mArcFileList[i].strName = GetFileName(lzipcount.FileName);
+                            mArcFileList[i].strName = GetFileName(lzipentry.FileName);
                             i += 1;
                         }
                     }
