@@ -9,7 +9,7 @@ namespace Zalvonor
         // 読込サイズ
         public static int SELTETIA_READ_SIZE = 256;
         // ダイジェスト値は固定サイズです。
-        public static int SELTETIA_DIG_SIZE = (int)20;
+        public static int SELTETIA_DIG_SIZE = 20;
 
         // エラー情報
         static string strErrCode = "-1";
@@ -94,22 +94,22 @@ namespace Zalvonor
                 NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.HashSHA);
 
                 // 256バイト ずつ処理する
-                for (lngReadPos = (long)(0); (lngReadPos < lngfileLenTmp); lngReadPos += (long)(SELTETIA_READ_SIZE))
+                for (lngReadPos = 0; (lngReadPos < lngfileLenTmp); lngReadPos += SELTETIA_READ_SIZE)
                 {
-                    NDLC040.BinaryCrypt(objReadInBin.ReadBytes((int)(SELTETIA_READ_SIZE)), out bytWriteData, true);
+                    NDLC040.BinaryCrypt(objReadInBin.ReadBytes(SELTETIA_READ_SIZE), out bytWriteData, true);
                     // ファイルに書込
-                    objFileStreamCry.Write(bytWriteData, (int)(0), (int)(bytWriteData.Length));
+                    objFileStreamCry.Write(bytWriteData, 0, bytWriteData.Length);
                 }
 
                 // あまりを処理する
                 NDLC040.BinaryCrypt(objReadInBin.ReadBytes((int)(lngFileLen - lngReadPos)), out bytWriteData, true);
                 // ファイルに書込
-                objFileStreamCry.Write(bytWriteData, (int)(0), (int)(bytWriteData.Length));
+                objFileStreamCry.Write(bytWriteData, 0, bytWriteData.Length);
 
                 // 最後に、ダイジェストを書き込んで終わり
                 NDLC040.BinaryCrypt((byte[])(NDLG040.DefInstance.axDigest1.GetHashValue()), out bytWriteData, false);
                 // ファイルに書込
-                objFileStreamCry.Write(bytWriteData, (int)(0), (int)(bytWriteData.Length));
+                objFileStreamCry.Write(bytWriteData, 0, bytWriteData.Length);
 
                 objFileStreamOrg.Close();
                 objFileStreamCry.Close();
@@ -153,7 +153,7 @@ namespace Zalvonor
             byte[] bytInData;
             byte[] bytWriteData;
 
-            byte[] bytWriteDataWk = new byte[20];
+            byte[] bytWriteDataWk = new byte[SELTETIA_DIG_SIZE];
             byte[] bytWriteDataWkHnt;
             string strWriteData = "";
             string strWriteDataHnt = "";
@@ -212,23 +212,23 @@ namespace Zalvonor
                 // 最終バイトまで読み込まない かつ ダイジェストのサイズも読まない
                 lngfileLenTmp = lngFileLen - SELTETIA_READ_SIZE - SELTETIA_DIG_SIZE;
 
-                objFileStreamOrg = new System.IO.FileStream(strCrypath, System.IO.FileMode.Open);
-                objFileStreamCry = System.IO.File.Open(strOrgpath, System.IO.FileMode.Append, System.IO.FileAccess.Write);
+                objFileStreamCry = new System.IO.FileStream(strCrypath, System.IO.FileMode.Open);
+                objFileStreamOrg = System.IO.File.Open(strOrgpath, System.IO.FileMode.Append, System.IO.FileAccess.Write);
 
-                System.IO.BinaryReader objReadInBin = new System.IO.BinaryReader(objFileStreamOrg);
+                System.IO.BinaryReader objReadInBin = new System.IO.BinaryReader(objFileStreamCry);
 
                 // 先頭からやります
                 NDLG040.DefInstance.axCrypt1.OpenRC4(str_Password, neoCRYPTLib.RC4HashALG.RC4HashMD5, true);
                 NDLG040.DefInstance.axDigest1.Open(neoDIGESTLib.HASHALG.HashSHA);
 
                 // 256バイト ずつ処理する
-                for (lngReadPos = (long)(0); (lngReadPos < lngfileLenTmp); lngReadPos += (long)(bytInData.Length))
+                for (lngReadPos = 0; (lngReadPos < lngfileLenTmp); lngReadPos += bytInData.Length)
                 {
-                    bytInData = objReadInBin.ReadBytes((int)(SELTETIA_READ_SIZE));
+                    bytInData = objReadInBin.ReadBytes(SELTETIA_READ_SIZE);
                     NDLC040.BinaryDecrypt(bytInData, out bytWriteData, true);
 
                     // ファイルに書込
-                    objFileStreamCry.Write(bytWriteData, (int)(0), (int)(bytWriteData.Length));
+                    objFileStreamOrg.Write(bytWriteData, 0, bytWriteData.Length);
                 }
 
                 // あまりを処理する
@@ -236,16 +236,16 @@ namespace Zalvonor
                 NDLC040.BinaryDecrypt(bytInData, out bytWriteData, true);
 
                 // ファイルに書込
-                objFileStreamCry.Write(bytWriteData, (int)(0), (int)(bytWriteData.Length));
+                objFileStreamOrg.Write(bytWriteData, 0, bytWriteData.Length);
 
                 // ダイジェスト部分を復号化します
-                bytInData = objReadInBin.ReadBytes((int)(SELTETIA_DIG_SIZE));
+                bytInData = objReadInBin.ReadBytes(SELTETIA_DIG_SIZE);
                 NDLC040.BinaryDecrypt(bytInData, out bytWriteData, false);
 
                 // ダイジェスト部分確認
                 bytWriteDataWk = bytWriteData;
                 bytWriteDataWkHnt = (byte[])(NDLG040.DefInstance.axDigest1.GetHashValue());
-                for (int i = 0; i < 20; i++)
+                for (int i = 0; i < SELTETIA_DIG_SIZE; i++)
                 {
                     strWriteData = strWriteData + (bytWriteDataWk[i]).ToString();
                     strWriteDataHnt = strWriteDataHnt + bytWriteDataWkHnt[i].ToString();
@@ -329,8 +329,7 @@ namespace Zalvonor
             catch
             {
                 //エラー時は、「戻り値=0」を返す。
-                long retval = 0L;
-                return retval;
+                return 0L;
             }
         }
     }
