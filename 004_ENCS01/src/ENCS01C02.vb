@@ -98,7 +98,7 @@ Public Class ENCS01C02
             '読み込み文字列
             strReturn = strReturn.TrimEnd(Chr(0))
             '読み込みストリーム
-            Dim ReadStream As String() = strReturn.ToString.Split(Chr(0))
+            Dim ReadStream As String() = strReturn.Split(Chr(0))
             strReturn = Nothing
 
             Dim ReadRecode As DataRow
