@@ -92,14 +92,14 @@ namespace PUC71
             String fileLn;
             String jisLine;
             String fileLnStr;
-            String GimusyaCD = "";
+            String befShichosonCD = "";
             String mojiCode = "";
 
-            String befTsuchiNaiyo = "";
+            String befHanteiCode = "";
 
             String befMunicipalCD = "";
             String befGimusyaCD = "";
-            String befSyoriYM = "";
+            String befTsuchiCD = "";
             String befRecKbn = "";
             String befSeidoCD = "";
 
@@ -186,7 +186,7 @@ namespace PUC71
 
                                         gcd.MunicipalityCD = fileLn.Substring(0, 5);
                                         gcd.MediaNo = fileLn.Substring(6, 3);
-                                        gcd.CreateDate = fileLn.Substring(9, 8).ToString();
+                                        gcd.CreateDate = fileLn.Substring(9, 8);
                                     }
                                 }
                                 else
@@ -254,7 +254,7 @@ namespace PUC71
                                         // An empty previous kind means this is the first data
                                         // record. It must be a header ("1"), and its codes must be
                                         // numeric before later headers can be compared with them.
-                                        if (befTsuchiNaiyo == "")
+                                        if (befHanteiCode == "")
                                         {
                                             befMunicipalCD = fileLn.Substring(6, 3);
                                             befGimusyaCD = fileLn.Substring(9, 2);
@@ -294,17 +294,17 @@ namespace PUC71
                                             // The allowed transitions are header → detail, detail
                                             // → detail or trailer, and trailer → header. Any other
                                             // sequence is a sort error.
-                                            if (befTsuchiNaiyo == "1" && hanteiCode != "2")
+                                            if (befHanteiCode == "1" && hanteiCode != "2")
                                             {
                                                 PUC71_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "602", "ソート順が不正です。", ShoriYM, ref gcd, ref ghd);
                                                 return -1;
                                             }
-                                            if (befTsuchiNaiyo == "2" && (hanteiCode != "2" && hanteiCode != "3"))
+                                            if (befHanteiCode == "2" && (hanteiCode != "2" && hanteiCode != "3"))
                                             {
                                                 PUC71_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "602", "ソート順が不正です。", ShoriYM, ref gcd, ref ghd);
                                                 return -1;
                                             }
-                                            if (befTsuchiNaiyo == "3" && hanteiCode != "1")
+                                            if (befHanteiCode == "3" && hanteiCode != "1")
                                             {
                                                 PUC71_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "602", "ソート順が不正です。", ShoriYM, ref gcd, ref ghd);
                                                 return -1;
@@ -361,7 +361,7 @@ namespace PUC71
                                             }
                                         }
                                     }
-                                    befTsuchiNaiyo = hanteiCode;
+                                    befHanteiCode = hanteiCode;
                                     sortCount += 1;
                                     frmPUCG71.prgMessage3.Value = sortCount + 2;
                                     Application.DoEvents();
@@ -386,7 +386,7 @@ namespace PUC71
 
                         // The file must end on a trailer ("3"). An empty previous kind means there
                         // were no data records, and that is accepted here.
-                        if (befTsuchiNaiyo != "3" && befTsuchiNaiyo != "")
+                        if (befHanteiCode != "3" && befHanteiCode != "")
                         {
                             PUC71_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "602", "ソート順が不正です。", ShoriYM, ref gcd, ref ghd);
                             return -1;
@@ -397,7 +397,7 @@ namespace PUC71
                 catch (Exception ex)
                 {
                     PUC71ComUtil.MsgLog("ファイルの読み込み処理が異常終了しました。");
-                    PUC71ComUtil.MsgLog(ex.Message.ToString());
+                    PUC71ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13102;
                     ErrorMSG = "ファイル名：" + Path.GetFileName(TemporaryFilePath) + "のOPENに失敗しました。";
                     return -9;
@@ -607,7 +607,7 @@ namespace PUC71
                                     }
 
                                     //各種金額欄チェック
-                                    String mycheck = "";
+                                    String kakusyuKubun = "";
 
                                     // These counters are set by ErrorShori for the current record
                                     // only. F counts hard errors and S counts soft errors (flag
@@ -743,7 +743,7 @@ namespace PUC71
                                         // header.
                                         befMunicipalCD = stArray[1];
                                         befGimusyaCD = stArray[2];
-                                        befSyoriYM = stArray[3];
+                                        befTsuchiCD = stArray[3];
                                         befSeidoCD = stArray[5];
                                     }
                                     else if (hanteiCode == "2")
@@ -813,7 +813,7 @@ namespace PUC71
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "4", "410", stArray[3], "通知内容コード", false);
                                         }
                                         //ヘッダー記録とデータ種別が異なる通知引受通知書
-                                        if (PUC71ComUtil.EqualStringCheck(stArray[3], befSyoriYM) != 0)
+                                        if (PUC71ComUtil.EqualStringCheck(stArray[3], befTsuchiCD) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "4", "411", stArray[3], "通知内容コード", false);
@@ -1091,7 +1091,7 @@ namespace PUC71
                                         }
                                         // The category code is kept so the amount checks can
                                         // depend on the notice and category together.
-                                        mycheck = stArray[17];
+                                        kakusyuKubun = stArray[17];
 
                                         //処理結果
                                         if (PUC71ComUtil.EqualStringCheck(stArray[18], "00") != 0)
@@ -1137,7 +1137,7 @@ namespace PUC71
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "26", "447", stArray[21].Substring(0, 11), "各種金額欄／金額１", false);
                                         }
-                                        if (PUC71ComUtil.Kingaku1Check(stArray[21].Substring(0, 11), stArray[3], mycheck) != 0)
+                                        if (PUC71ComUtil.Kingaku1Check(stArray[21].Substring(0, 11), stArray[3], kakusyuKubun) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "26", "448", stArray[21].Substring(0, 11), "各種金額欄／金額１", false);
@@ -1148,7 +1148,7 @@ namespace PUC71
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "26", "449", stArray[21].Substring(11, 11), "各種金額欄／金額２", false);
                                         }
-                                        if (PUC71ComUtil.Kingaku2Check(stArray[21].Substring(11, 11), stArray[3], mycheck, ShoriYM) != 0)
+                                        if (PUC71ComUtil.Kingaku2Check(stArray[21].Substring(11, 11), stArray[3], kakusyuKubun, ShoriYM) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], stArray[12], dataCount + 1, stArray[0], "26", "450", stArray[21].Substring(11, 11), "各種金額欄／金額２", false);
@@ -1240,7 +1240,7 @@ namespace PUC71
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "4", "510", stArray[3], "通知内容コード", false);
                                         }
                                         //ヘッダー記録とデータ種別が異なる通知引受通知書
-                                        if (PUC71ComUtil.EqualStringCheck(stArray[3], befSyoriYM) != 0)
+                                        if (PUC71ComUtil.EqualStringCheck(stArray[3], befTsuchiCD) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "4", "511", stArray[3], "通知内容コード", false);
@@ -1279,14 +1279,14 @@ namespace PUC71
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "8", "517", stArray[7], "合計件数", false);
                                         }
                                         //各合計金額
-                                        mycheck = "";
+                                        kakusyuKubun = "";
 
                                         if (PUC71ComUtil.numCheck(stArray[8].Substring(0, 11)) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "9", "518", stArray[8].Substring(0, 11), "各種金額欄／金額１", false);
                                         }
-                                        if (PUC71ComUtil.Kingaku1Check(stArray[8].Substring(0, 11), stArray[3], mycheck) != 0)
+                                        if (PUC71ComUtil.Kingaku1Check(stArray[8].Substring(0, 11), stArray[3], kakusyuKubun) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "9", "519", stArray[8].Substring(0, 11), "各種金額欄／金額１", false);
@@ -1297,7 +1297,7 @@ namespace PUC71
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "9", "520", stArray[8].Substring(11, 11), "各種金額欄／金額２", false);
                                         }
-                                        if (PUC71ComUtil.Kingaku2Check(stArray[8].Substring(11, 11), stArray[3], mycheck, ShoriYM) != 0)
+                                        if (PUC71ComUtil.Kingaku2Check(stArray[8].Substring(11, 11), stArray[3], kakusyuKubun, ShoriYM) != 0)
                                         {
                                             //エラー情報2の画面格納
                                             ErrorShori(TSORT, ref ghd, ShoriYM, stArray[3], "", dataCount + 1, stArray[0], "9", "521", stArray[8].Substring(11, 11), "各種金額欄／金額２", false);
@@ -1323,17 +1323,16 @@ namespace PUC71
                                         // The municipality codes of successive headers are
                                         // compared. Any change sets a flag that fails the whole
                                         // file with 610 after the loop ends.
-                                        if (GimusyaCD != "" && stArray[1] != GimusyaCD)
+                                        if (befShichosonCD != "" && stArray[1] != befShichosonCD)
                                         {
                                             syushinHonninFlg = true;
                                         }
-                                        GimusyaCD = stArray[1];
+                                        befShichosonCD = stArray[1];
                                     }
 
                                     fileData.zeroFlg = "0";
-                                    // Despite its name, this holds the notice code. Per-notice
-                                    // counts in gld are grouped by it.
-                                    string CreateDate = stArray[3];
+                                    // Per-notice counts in gld are grouped by the notice code.
+                                    string tsuchiNaiyou = stArray[3];
 
                                     // Each record counts in exactly one bucket. A hard error wins
                                     // over a soft error, and records with neither count as clean.
@@ -1356,11 +1355,11 @@ namespace PUC71
                                     // consecutive records with the same code hit.
                                     if (gld.Count > 0)
                                     {
-                                        if (((getListData)gld[gld.Count - 1]).TsuchiNaiyou == CreateDate)
+                                        if (((getListData)gld[gld.Count - 1]).TsuchiNaiyou == tsuchiNaiyou)
                                         {
                                             //配列内の最後の要素と一致
                                             glData = (getListData)gld[gld.Count - 1];
-                                            glData.TsuchiNaiyou = CreateDate;
+                                            glData.TsuchiNaiyou = tsuchiNaiyou;
                                             glData.CheckCount = ((getListData)gld[gld.Count - 1]).CheckCount + 1;
                                             if (iSyushinF > 0)
                                             {
@@ -1383,7 +1382,7 @@ namespace PUC71
                                             bool flg = false;
                                             for (k = 0; k < gld.Count; k++)
                                             {
-                                                if (CreateDate == ((getListData)gld[k]).TsuchiNaiyou)
+                                                if (tsuchiNaiyou == ((getListData)gld[k]).TsuchiNaiyou)
                                                 {
                                                     flg = true;
                                                     break;
@@ -1409,7 +1408,7 @@ namespace PUC71
                                             }
                                             else
                                             {
-                                                glData.TsuchiNaiyou = CreateDate;
+                                                glData.TsuchiNaiyou = tsuchiNaiyou;
                                                 glData.CheckCount = 1;
                                                 if (iSyushinF > 0)
                                                 {
@@ -1429,7 +1428,7 @@ namespace PUC71
                                     }
                                     else
                                     {
-                                        glData.TsuchiNaiyou = CreateDate;
+                                        glData.TsuchiNaiyou = tsuchiNaiyou;
                                         glData.CheckCount = 1;
                                         if (iSyushinF > 0)
                                         {
@@ -1515,7 +1514,7 @@ namespace PUC71
                 catch (System.IO.IOException ex)
                 {
                     PUC71ComUtil.MsgLog("ファイルオープン処理が異常終了しました。");
-                    PUC71ComUtil.MsgLog(ex.Message.ToString());
+                    PUC71ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13102;
                     ErrorMSG = "ファイル名：" + Path.GetFileName(TemporaryFilePath) + "のOPENに失敗しました。";
                     return -9;
@@ -1523,7 +1522,7 @@ namespace PUC71
                 catch (System.Exception ex)
                 {
                     PUC71ComUtil.MsgLog("345系チェック処理が異常終了しました。");
-                    PUC71ComUtil.MsgLog(ex.Message.ToString());
+                    PUC71ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13105;
                     ErrorMSG = "ファイルチェック処理で予期せぬエラーが発生しました。";
                     return -9;
@@ -1551,7 +1550,7 @@ namespace PUC71
             catch (Exception ex)
             {
                 PUC71ComUtil.MsgLog("ファイルチェック処理が異常終了しました。");
-                PUC71ComUtil.MsgLog(ex.Message.ToString());
+                PUC71ComUtil.MsgLog(ex.Message);
                 string fileName = Path.GetFileName(TemporaryFilePath);
                 // Path.GetFileName returns an empty string or null for an empty or null path, and
                 // that case is reported as a missing argument.
@@ -1608,44 +1607,42 @@ namespace PUC71
 
                 int month;
                 int year;
-                String stryear;
-                String strMonth;
+                String strMMDD;
+                String strYYYY;
 
-                String s3g1g = tsuchicd.Substring(0, 2);
+                String strTsuchiCD = tsuchicd.Substring(0, 2);
 
                 // For notice codes beginning "01", the year and month of the date must also pass
                 // ThisYearCheck.
-                if (s3g1g == "01")
+                if (strTsuchiCD == "01")
                 {
-                    ret = PUC71ComUtil.ThisYearCheck(s3g1g, strDate.Substring(0, 6), ShoriYM);
+                    ret = PUC71ComUtil.ThisYearCheck(strTsuchiCD, strDate.Substring(0, 6), ShoriYM);
                     if (ret == -1)
                     {
                         return ret;
                     }
                 }
 
-                String Tsu0;
+                String strGimusyaCD;
                 // The month-window rules apply only to detail records with notice "31". Header and
                 // trailer records stop after the common checks.
                 if (errKubun == "416") //明細記録
                 {
-                    Tsu0 = tsuchicd.Substring(2, 3);
+                    strGimusyaCD = tsuchicd.Substring(2, 3);
 
-                    if (s3g1g == "31")
+                    if (strTsuchiCD == "31")
                     {
                         month = ShoriYM.Month;
                         year = ShoriYM.Year;
 
-                        // The names are swapped: strMonth holds the four-digit year (yyyy) and
-                        // stryear holds the month and day (MMdd). For example, 20090801 gives
-                        // strMonth "2009" and stryear "0801".
-                        strMonth = strDate.Substring(0, 4);
-                        stryear = strDate.Substring(4, 4);
+                        // For example, 20090801 gives strYYYY "2009" and strMMDD "0801".
+                        strYYYY = strDate.Substring(0, 4);
+                        strMMDD = strDate.Substring(4, 4);
 
                         //2年前対応
                         if ((year == 2007 && month > 3) || (year == 2008 && month < 4))
                         {
-                            if (!(stryear == "0201" || stryear == "0401" || stryear == "0601" || stryear == "0801" || stryear == "1001" || stryear == "1201"))
+                            if (!(strMMDD == "0201" || strMMDD == "0401" || strMMDD == "0601" || strMMDD == "0801" || strMMDD == "1001" || strMMDD == "1201"))
                             {
                                 return -1;
                             }
@@ -1658,23 +1655,23 @@ namespace PUC71
                             // rule here and always pass.
                             if (month == 1 || month == 2)
                             {
-                                if (int.Parse(strMonth) != (year - 1))
+                                if (int.Parse(strYYYY) != (year - 1))
                                 {
                                     return -1;
                                 }
 
                                 //2009年
                                 //移管通知書が、施設移動になったため適用
-                                if (strMonth == "2009" && Tsu0 == "501")
+                                if (strYYYY == "2009" && strGimusyaCD == "501")
                                 {
-                                    if (!(stryear == "0602" || stryear == "0801" || stryear == "1001"))
+                                    if (!(strMMDD == "0602" || strMMDD == "0801" || strMMDD == "1001"))
                                     {
                                         return -1;
                                     }
                                 }
                                 else
                                 {
-                                    if (!(stryear == "0601" || stryear == "0801" || stryear == "1001"))
+                                    if (!(strMMDD == "0601" || strMMDD == "0801" || strMMDD == "1001"))
                                     {
                                         return -1;
                                     }
@@ -1682,44 +1679,44 @@ namespace PUC71
                             }
                             else if (month == 3 || month == 4 )
                             {
-                                if (int.Parse(strMonth) != (year - 1))
+                                if (int.Parse(strYYYY) != (year - 1))
                                 {
                                     return -1;
                                 }
-                                if (!(stryear == "1201"))
+                                if (!(strMMDD == "1201"))
                                 {
                                     return -1;
                                 }
                             }
                             else if (month == 5 || month == 6)
                             {
-                                if (int.Parse(strMonth) != year)
+                                if (int.Parse(strYYYY) != year)
                                 {
                                     return -1;
                                 }
-                                if (!(stryear == "0201"))
+                                if (!(strMMDD == "0201"))
                                 {
                                     return -1;
                                 }
                             }
                             else if (month == 9 || month == 10 )
                             {
-                                if (int.Parse(strMonth) != year)
+                                if (int.Parse(strYYYY) != year)
                                 {
                                     return -1;
                                 }
 
                                 //移管通知書が、施設移動になったため適用
-                                if (strMonth == "2009" && Tsu0 == "501")
+                                if (strYYYY == "2009" && strGimusyaCD == "501")
                                 {
-                                    if (!(stryear == "0602"))
+                                    if (!(strMMDD == "0602"))
                                     {
                                         return -1;
                                     }
                                 }
                                 else
                                 {
-                                    if (!(stryear == "0601"))
+                                    if (!(strMMDD == "0601"))
                                     {
                                         return -1;
                                     }
@@ -1727,11 +1724,11 @@ namespace PUC71
                             }
                             else if (month == 11 || month == 12)
                             {
-                                if (int.Parse(strMonth) != year)
+                                if (int.Parse(strYYYY) != year)
                                 {
                                     return -1;
                                 }
-                                if (!(stryear == "0801"))
+                                if (!(strMMDD == "0801"))
                                 {
                                     return -1;
                                 }
