@@ -42,7 +42,7 @@ namespace PUC71
         public int MakeReportFileXCP(string vRptFolder, getControlData rCtlData, getHeaderData rHdData
             , ArrayList rLstData, DateTime ShoriYM, Hashtable hsMediaData, string tempFile, fileDbData fileData)
         {
-            int RecordCount = 0;
+            int pageCount = 0;
             int DataCount = 0;
 
             string ReportData = "";
@@ -139,34 +139,34 @@ namespace PUC71
                         // The header's page count is the number of lines divided by 8, rounded up.
                         // For example, 17 lines give 3 pages and 16 lines give 2. An empty list
                         // still reports 1 page.
-                        if (rLstData.Count % 8 > 0)
+                        if (rLstData.Count % PAGE_MAX_LIST > 0)
                         {
-                            RecordCount = (rLstData.Count / 8) + 1;
+                            pageCount = (rLstData.Count / PAGE_MAX_LIST) + 1;
                         }
                         else
                         {
-                            RecordCount = rLstData.Count / 8;
+                            pageCount = rLstData.Count / PAGE_MAX_LIST;
                         }
                     }
                     else
                     {
-                        RecordCount = 1;
+                        pageCount = 1;
                     }
 
                     head1Msg = "\"H1\",\"" + kind + "\",\"" + "情報受付チェック処理　" + "処理結果リスト" + "\","
-                        + "\"" + RecordCount + "　" + "頁" + "\"";
+                        + "\"" + pageCount + "　" + "頁" + "\"";
                     writer.WriteLine(head1Msg);
 
                     if (rHdData.MediaCD != "" || vMedia != "")
                     {
                         encRecord = rHdData.MediaCD + "　" + vMedia;
                     }
-                    string shoriYmd = "";
+                    string createYmd = "";
                     // CreateDate is read as yyyyMMdd and needs at least 8 characters. For example,
                     // 20240315 becomes 2024.03.15.
                     if (rCtlData.CreateDate != "")
                     {
-                        shoriYmd
+                        createYmd
                             = rCtlData.CreateDate.Substring(0, 4) + "."
                             + rCtlData.CreateDate.Substring(4, 2) + "."
                             + rCtlData.CreateDate.Substring(6, 2);
@@ -182,7 +182,7 @@ namespace PUC71
                         rCtlData.MunicipalityCD +
                         "\",\"" + encRecord +
                         "\",\"" + rCtlData.MediaNo +
-                        "\",\"" + shoriYmd +
+                        "\",\"" + createYmd +
                         "\",\"" + rCtlData.FileRecordCount.ToString() +      // データ件数は+2
                         "\",\"" + rHdData.RecordCount.ToString() +           // データ件数は+2
                         "\",\"" + (rHdData.NormalRecordCount + fileData.warCount).ToString() +
@@ -195,9 +195,9 @@ namespace PUC71
                     // the total page count worked out above.
                     for (int i = 0; i < rLstData.Count; i++)
                     {
-                        if (i + 1 > 8)
+                        if (i + 1 > PAGE_MAX_LIST)
                         {
-                            if ((i + 1) % 8 == 1)
+                            if ((i + 1) % PAGE_MAX_LIST == 1)
                             {
                                 writer.WriteLine(head1Msg);
                                 writer.WriteLine(head2Msg);
@@ -276,23 +276,23 @@ namespace PUC71
                             {
                                 // Item errors are counted at 5 per page and rounded up. For
                                 // example, 11 errors give 3 pages and 10 give 2.
-                                if (rHdData.ErrItemCount % 5 > 0)
+                                if (rHdData.ErrItemCount % PAGE_MAX_ERROR > 0)
                                 {
-                                    RecordCount = (rHdData.ErrItemCount / 5) + 1;
+                                    pageCount = (rHdData.ErrItemCount / PAGE_MAX_ERROR) + 1;
                                 }
                                 else
                                 {
-                                    RecordCount = rHdData.ErrItemCount / 5;
+                                    pageCount = rHdData.ErrItemCount / PAGE_MAX_ERROR;
                                 }
                             }
                             else
                             {
-                                RecordCount = 1;
+                                pageCount = 1;
                             }
                             writer.WriteLine("XML_ID=\"PRR02\" XML_File=\"PRR02.xml\"");
 
                             head1Msg = "\"H1\",\"" + kind + "\",\"" + "情報受付チェック処理　" + "項目チェックエラー情報" + "\","
-                                + "\"" + RecordCount + "　" + "頁" + "\"";
+                                + "\"" + pageCount + "　" + "頁" + "\"";
                             writer.WriteLine(head1Msg);
 
                             if (rHdData.MediaCD != "" || vMedia != "")
@@ -306,7 +306,7 @@ namespace PUC71
                                 rCtlData.FileRecordCount.ToString() + "\",\"" +      // データ件数は+2
                                 rCtlData.MediaNo + "\",\"" +
                                 DataCount.ToString() + "\",\"" +
-                                shoriYmd + "\",\"" +
+                                createYmd + "\",\"" +
                                 rHdData.ErrItemCount.ToString() +
                                 "\"";
                             writer.WriteLine(head2Msg);
@@ -322,9 +322,9 @@ namespace PUC71
                             // on, so that each page holds 5 lines.
                             while ((strPRR002 = sReaderTemp.ReadLine()) != null)
                             {
-                                if (i + 1 > 5)
+                                if (i + 1 > PAGE_MAX_ERROR)
                                 {
-                                    if ((i + 1) % 5 == 1)
+                                    if ((i + 1) % PAGE_MAX_ERROR == 1)
                                     {
                                         writer.WriteLine(head1Msg);
                                         writer.WriteLine(head2Msg);

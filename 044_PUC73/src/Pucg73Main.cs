@@ -45,7 +45,7 @@ namespace PUC73 {
 			string hedBuf = "";
 			string frPage = "";
 			string medBuf = "";
-			string wkMedBuf = "";
+			string createYmd = "";
 			string kitei = "";
 			StreamWriter fr = null;
 			StreamReader fR01 = null;
@@ -60,7 +60,7 @@ namespace PUC73 {
 				}
 
 				//和暦属性を登録
-				culture.DateTimeFormat.Calendar = (Calendar)new JapaneseCalendar();
+				culture.DateTimeFormat.Calendar = new JapaneseCalendar();
 				rHdData.ReceiveDate = ShoriYM.ToString("ggyy年M月d日", culture);
 				var allRecordCount = rHdData.NormalRecordCount + rHdData.ErrRecordCount;
 
@@ -92,10 +92,10 @@ namespace PUC73 {
 					if (rLstData.Count > 0) {
 						// Ceiling of items / 8 with at least one page. For example, 17 items give
 						// 3 pages and an empty list gives 1 page.
-						if (rLstData.Count % 8 > 0) {
-							pageCnt = (rLstData.Count / 8) + 1;
+						if (rLstData.Count % PAGE_MAX_LIST > 0) {
+							pageCnt = (rLstData.Count / PAGE_MAX_LIST) + 1;
 						} else {
-							pageCnt = (rLstData.Count / 8);
+							pageCnt = (rLstData.Count / PAGE_MAX_LIST);
 						}
 					} else {
 						pageCnt = 1;
@@ -116,7 +116,7 @@ namespace PUC73 {
 					if (rCtlData.CreateDate != "") {
 						// CreateDate is read as yyyyMMdd and becomes yyyy.MM.dd. A value shorter
 						// than 8 characters throws, which is logged and rethrown below.
-						wkMedBuf = string.Format("{0}.{1}.{2}",
+						createYmd = string.Format("{0}.{1}.{2}",
 							rCtlData.CreateDate.Substring(0, 4),
 							rCtlData.CreateDate.Substring(4, 2),
 							rCtlData.CreateDate.Substring(6, 2));
@@ -130,7 +130,7 @@ namespace PUC73 {
 								"\"" + rCtlData.MunicipalityCD + "\"" + "," +
 								"\"" + medBuf + "\"" + "," +
 								"\"" + rCtlData.MediaNo + "\"" + "," +
-								"\"" + wkMedBuf + "\"" + "," +
+								"\"" + createYmd + "\"" + "," +
 								"\"" + rCtlData.FileRecordCount.ToString() + "\"" + "," +
 								"\"" + rHdData.RecordCount.ToString() + "\"" + "," +
 								"\"" + (rHdData.NormalRecordCount + fileData.warCount).ToString() + "\"" + "," +
@@ -139,7 +139,7 @@ namespace PUC73 {
 
 					// 対象データ情報集計情報処理（明細部）
 					for (int i = 0; i < rLstData.Count; i++) {
-						if (i > 0 && i % 8 == 0) {
+						if (i > 0 && i % PAGE_MAX_LIST == 0) {
 							fr.WriteLine(frPage);
 							fr.WriteLine(hedBuf);
 						}
@@ -210,11 +210,11 @@ namespace PUC73 {
 						if (rHdData.ErrItemCount > 0) {
 							// Ceiling of item errors / 5, because each PRR02 page holds five
 							// lines.
-							if (rHdData.ErrItemCount % 5 > 0) {
-								pageCnt = (rHdData.ErrItemCount / 5) + 1;
+							if (rHdData.ErrItemCount % PAGE_MAX_ERROR > 0) {
+								pageCnt = (rHdData.ErrItemCount / PAGE_MAX_ERROR) + 1;
 
 							} else {
-								pageCnt = (rHdData.ErrItemCount / 5);
+								pageCnt = (rHdData.ErrItemCount / PAGE_MAX_ERROR);
 							}
 						} else {
 							pageCnt = 1;
@@ -239,7 +239,7 @@ namespace PUC73 {
 							"\"" + rCtlData.FileRecordCount.ToString() + "\"" + "," +
 							"\"" + rCtlData.MediaNo + "\"" + "," +
 							"\"" + allRecordCount.ToString() + "\"" + "," +
-							"\"" + wkMedBuf + "\"" + "," +
+							"\"" + createYmd + "\"" + "," +
 							"\"" + rHdData.ErrItemCount.ToString() + "\"" + "";
 						fr.WriteLine(hedBuf);
 
@@ -252,7 +252,7 @@ namespace PUC73 {
 							while ((wrText2 = steprd.ReadLine()) != null) {
 								// The H1/H2 pair is repeated before the 6th, 11th, 16th line and
 								// so on, giving five lines per page to match the page count.
-								if (iCount + 1 > 5 && (iCount + 1) % 5 == 1) {
+								if (iCount + 1 > PAGE_MAX_ERROR && (iCount + 1) % PAGE_MAX_ERROR == 1) {
 									fr.WriteLine(frPage);
 									fr.WriteLine(hedBuf);
 								}
