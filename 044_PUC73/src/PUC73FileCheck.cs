@@ -80,14 +80,14 @@ namespace PUC73
             StreamReader sr2 = null;
             Int32 pos1, pos2;
             int recordNum = 0;  //レコード数のチェック用
-            int err = 0;
+            int ctlRecCount = 0;
             int jj=0;
             int recordCount = 0;
             int[] shiftErr;
             int i = 0;
             int wkTbl = 0;
             int wkNenkin = 0;
-            int wkMuni = 0;
+            int ret = 0;
             int chkFlg = 0;
             string RecType;
             string RecType2, RecTypeKbn;
@@ -97,19 +97,19 @@ namespace PUC73
             string[] str;
             string RecordType;
             string RecTypeKoteisSort;
-            string RecordTypeMeyear;
+            string RecordKbn;
             string RecordTypeNenkinM = "";
-            string RecordTypeNenkinC = "";
+            string RecordTypeTsuchiCD = "";
 
             string RecordTypeKoteisMun = "";
             string RecordTypeKoteisNenkinM = "";
-            string RecordTypeKoteisNenkinC = "";
+            string tsuchiNaiyou = "";
             string RecordTypeKoteisSort = "";
             string RecordTypeSeido = "";
             string backRecordTypeSort = "";
-            string char40;
-            string char40Kbn;
-            string RecordTypeCreatekYMD="";
+            string jisLine;
+            string jisRecTypeKbn;
+            string befShichosonCD="";
 
             getListData listData = new getListData();
             char[] datachk;
@@ -134,7 +134,7 @@ namespace PUC73
                     pos1 = 0;
                     pos2 = 0;
                     RecType2 = "";
-                    err = 0;
+                    ctlRecCount = 0;
 
                     while (sr.Peek() >= 0)
                     {
@@ -172,19 +172,19 @@ namespace PUC73
                         {
                             // The first two kind-2 lines are control records and are not
                             // sort-checked. Only the first one is parsed, for the municipality,
-                            // media number and creation date. After err reaches 2, every further
-                            // kind-2 line is a data record.
-                            if (err <= 1)
+                            // media number and creation date. After ctlRecCount reaches 2, every
+                            // further kind-2 line is a data record.
+                            if (ctlRecCount <= 1)
                             {
-                                err++;
-                                if (err == 1)
+                                ctlRecCount++;
+                                if (ctlRecCount == 1)
                                 {
 
                                     // The creation date is 8 characters at offset 9 of the control
                                     // body. -9 aborts the whole check. -1 only records header
                                     // error 611 and sets the flag, so the count pass goes on.
-                                    wkMuni = check.CDateCheck(HanteiDate, RecTypeKbn.Substring(9, 8), ShoriYM);
-                                    if (wkMuni == -9)
+                                    ret = check.CDateCheck(HanteiDate, RecTypeKbn.Substring(9, 8), ShoriYM);
+                                    if (ret == -9)
                                     {
                                         ErrorCd = check.ErrorCd;
                                         ErrorMSG = check.ErrorMSG;
@@ -192,7 +192,7 @@ namespace PUC73
                                     }
                                     //作成年月日が判定年月日より過去となっている場合はエラーとする
                                     //作成YMDが判定YMDと等しい場合はデータ抽出対象とする
-                                    if (wkMuni == -1)
+                                    if (ret == -1)
                                     {
                                         ErrorCd = check.ErrorCd;
                                         ErrorMSG = check.ErrorMSG;
@@ -203,7 +203,7 @@ namespace PUC73
 
                                     gcd.MunicipalityCD = RecTypeKbn.Substring(0, 5);
                                     gcd.MediaNo = RecTypeKbn.Substring(6, 3);
-                                    gcd.CreateDate = RecTypeKbn.Substring(9,8).ToString();
+                                    gcd.CreateDate = RecTypeKbn.Substring(9,8);
 
 
 
@@ -329,8 +329,8 @@ namespace PUC73
                                     #region (N(年金保険者 市町村-2)→市町村)→N(年金保険者 市町村-3)・(M→N(年金保険者 市町村-3))
                                     if (RecTypeKoteisSort == "1")
                                     {
-                                        wkMuni = PUC73ComUtil.numCheck(RecTypeKbn.Substring(6, 3));
-                                        if (wkMuni != 0)
+                                        ret = PUC73ComUtil.numCheck(RecTypeKbn.Substring(6, 3));
+                                        if (ret != 0)
                                         {
                                             PUC73_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "602", "ソート順が不正です。", ShoriYM, ref gcd, ref ghd);
                                             return -1;
@@ -385,7 +385,7 @@ namespace PUC73
                 catch (Exception ex)
                 {
                     PUC73ComUtil.MsgLog("ファイルの読み込み処理が異常終了しました。");
-                    PUC73ComUtil.MsgLog(ex.Message.ToString());
+                    PUC73ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13102;
                     ErrorMSG = "ファイル名：" + Path.GetFileName(TemporaryFilePath) + "のOPENに失敗しました。";
                     return -9;
@@ -407,14 +407,14 @@ namespace PUC73
                     // The second reader decodes the same file as ISO-2022-JP (code page 50220), so
                     // the shift escape bytes are consumed and kanji come out as single characters.
                     // The first reader (code page 932) leaves each escape byte as its own
-                    // character. Offsets into char40Kbn therefore differ from offsets into
+                    // character. Offsets into jisRecTypeKbn therefore differ from offsets into
                     // RecTypeKbn, and both readers must advance one line at a time in step.
                     sr2 = new StreamReader(TemporaryFilePath, System.Text.Encoding.GetEncoding(50220));//JISでオープン
                     RecType = "";
                     pos1 = 0;
                     pos2 = 0;
                     RecType2 = "";
-                    err = 0;
+                    ctlRecCount = 0;
 
                     // iAll caps how many error lines ErrorShori writes. A negative value lifts the
                     // cap.
@@ -429,7 +429,7 @@ namespace PUC73
                     while (sr.Peek() >= 0)
                     {
                         RecType = sr.ReadLine();
-                        char40 = sr2.ReadLine();
+                        jisLine = sr2.ReadLine();
                         // Field slots are cleared for each line, so a field left unset by a
                         // shorter record type reads as "" rather than a previous record's value.
                         for (int p = 0; p < 44; p++)
@@ -446,12 +446,12 @@ namespace PUC73
                         pos1 = RecType.IndexOf(',', 0);
                         pos2 = RecType.IndexOf(',', pos1 + 1);
                         RecTypeKbn = RecType.Substring(pos2 + 1);
-                        char40Kbn = char40.Substring(pos2 + 1);
+                        jisRecTypeKbn = jisLine.Substring(pos2 + 1);
                         if (RecType2 == "2")
                         {
-                            if (err <= 1)
+                            if (ctlRecCount <= 1)
                             {
-                                err++;
+                                ctlRecCount++;
                             }
                             else
                             {
@@ -585,13 +585,13 @@ namespace PUC73
                                     // B at 72. In the JIS-decoded line those escape bytes vanish,
                                     // so the name begins at character 72 and its 50 bytes become
                                     // 25 characters.
-                                    str[13] = char40Kbn.Substring(72, 25).TrimEnd();//氏名（漢字）
+                                    str[13] = jisRecTypeKbn.Substring(72, 25).TrimEnd();//氏名（漢字）
 
                                     str[14] = RecTypeKbn.Substring(128, 7);//郵便番号
 
                                     str[15] = RecTypeKbn.Substring(135, 80).TrimEnd();//住所（カナ）
 
-                                    str[16] = char40Kbn.Substring(184, 80).TrimEnd();//住所（漢字）
+                                    str[16] = jisRecTypeKbn.Substring(184, 80).TrimEnd();//住所（漢字）
 
                                     str[17] = RecTypeKbn.Substring(381, 2);//事務区分
 
@@ -669,7 +669,7 @@ namespace PUC73
                                     str[8] = RecTypeKbn.Substring(30, 470);//予備（４７０桁）
                                 }
 
-                                RecordTypeMeyear = str[0];//レコード区分
+                                RecordKbn = str[0];//レコード区分
 
                                 // These counters are filled by ErrorShori while the current record
                                 // is checked. They decide below whether the record is tallied as
@@ -681,13 +681,13 @@ namespace PUC73
                                 // item error 301 but does not stop the pass.
                                 if (recordNum == 0)
                                 {
-                                    if (RecordTypeMeyear != "1")
+                                    if (RecordKbn != "1")
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "1", "301", str[0], "レコード区分", false);
                                     }
                                 }
 
-                                if (RecordTypeMeyear == "1")
+                                if (RecordKbn == "1")
                                 {
                                     #region データ1レコード目
                                     // A header after the first is valid only when the previous
@@ -699,24 +699,24 @@ namespace PUC73
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "1", "301", str[0], "レコード区分", false);
                                         }
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[1]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[1]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "2", "302", str[1], "市町村コード", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[2]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[2]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "3", "304", str[2], "年金保険者コード", false);
                                     }
-                                    if (!hsNenkinHokensyaData.ContainsKey((object)str[2]))
+                                    if (!hsNenkinHokensyaData.ContainsKey(str[2]))
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "3", "305", str[2], "年金保険者コード", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[3]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[3]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "4", "306", str[3], "通知内容コード", false);
                                     }
@@ -727,14 +727,14 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "4", "307", str[3], "通知内容コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.MediacdCheck(str[4]);
+                                    ret = PUC73ComUtil.MediacdCheck(str[4]);
 
-                                    if (wkMuni != 0)
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "5", "308", str[4], "媒体コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[5]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[5]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "6", "309", str[5], "制度コード", false);
                                     }
@@ -742,13 +742,13 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "6", "310", str[5], "制度コード", false);
                                     }
-                                    wkMuni = CreateDateCheck(str[6], ShoriYM);
-                                    if (wkMuni != 0)
+                                    ret = CreateDateCheck(str[6], ShoriYM);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "7", "311", str[6], "作成年月日", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[7]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[7]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "8", "312", str[7], "所得証明対象年", false);
                                     }
@@ -759,19 +759,19 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "8", "313", str[7], "所得証明対象年", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "9", "314", str[8], "予備（４７５桁）", false);
                                     }
                                     //データ項番1から順番に格納
                                     RecordTypeKoteisMun = str[1];//市町村
                                     RecordTypeNenkinM = str[2];//年金保険者
-                                    RecordTypeNenkinC = str[3];//通知内容
+                                    RecordTypeTsuchiCD = str[3];//通知内容
                                     RecordTypeSeido = str[5];//制度区分
                                     #endregion
                                 }
-                                else if (RecordTypeMeyear == "2")
+                                else if (RecordKbn == "2")
                                 {
                                     #region データ2レコード目
                                     // shimeiFlg stays true only while the insurer code is numeric.
@@ -787,8 +787,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "1", "401", str[0], "レコード区分", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[1]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[1]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "2", "402", str[1], "市町村コード", false);
                                     }
@@ -796,8 +796,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "2", "403", str[1], "市町村コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[2]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[2]);
+                                    if (ret != 0)
                                     {
                                         shimeiFlg = false;
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "3", "405", str[2], "年金保険者コード", false);
@@ -807,8 +807,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "3", "406", str[2], "年金保険者コード", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[3]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[3]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "4", "407", str[3], "通知内容コード", false);
                                     }
@@ -816,18 +816,18 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "4", "408", str[3], "通知内容コード", false);
                                     }
-                                    if (str[3] != RecordTypeNenkinC)
+                                    if (str[3] != RecordTypeTsuchiCD)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "4", "409", str[3], "通知内容コード", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[4]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[4]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "5", "410", str[4], "予備（１桁）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[5]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[5]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "6", "411", str[5], "制度コード", false);
                                     }
@@ -839,41 +839,41 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "6", "413", str[5], "制度コード", false);
                                     }
-                                    wkMuni = CreateDateCheck(str[6], ShoriYM);
-                                    if (wkMuni != 0)
+                                    ret = CreateDateCheck(str[6], ShoriYM);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "7", "414", str[6], "作成年月日", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[7]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[7]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "8", "415", str[7], "基礎年金番号", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "9", "416", str[8], "予備（４桁）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[9]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[9]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "10", "417", str[9], "予備（３桁）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.BirthDateCheck(str[10]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.BirthDateCheck(str[10]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "11", "418", str[10], "生年月日", false);
 
                                     }
-                                    wkMuni = PUC73ComUtil.SeibetsuCheck(str[11]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.SeibetsuCheck(str[11]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "12", "419", str[11], "性別", false);
 
                                     }
-                                    wkMuni = PUC73ComUtil.BadStringCheck(datachk, 0, 0);//半角カナ不許可文字チェック
+                                    ret = PUC73ComUtil.BadStringCheck(datachk, 0, 0);//半角カナ不許可文字チェック
 
                                     // For insurer codes 594 to 685 or exactly 700, the
                                     // disallowed-character and SyomonjiCheck tests on the kana
@@ -885,15 +885,15 @@ namespace PUC73
                                     }
                                     else
                                     {
-                                        if (wkMuni != 0)
+                                        if (ret != 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "13", "420", str[12], "氏名（カナ）", false);
 
                                         }
                                         else
                                         {
-                                            wkMuni = PUC73ComUtil.SyomonjiCheck(str[12]);
-                                            if (wkMuni != 0)
+                                            ret = PUC73ComUtil.SyomonjiCheck(str[12]);
+                                            if (ret != 0)
                                             {
                                                 ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "13", "420", str[12], "氏名（カナ）", false);
                                             }
@@ -906,26 +906,26 @@ namespace PUC73
                                     // throw on an empty string.
                                     if (str[12].Length > 0)
                                     {
-                                        wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[12]);
-                                        if (wkMuni == 0)
+                                        ret = PUC73ComUtil.HankakuAllSpaceCheck(str[12]);
+                                        if (ret == 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "13", "421", str[12], "氏名（カナ）", false);
                                         }
                                         //1 文字目スペースチェック
-                                        wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[12].Substring(0, 1));
-                                        if (wkMuni == 0)
+                                        ret = PUC73ComUtil.HankakuAllSpaceCheck(str[12].Substring(0, 1));
+                                        if (ret == 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "13", "422", str[12], "氏名（カナ）", false);
                                         }
                                         //英文カナ半角チェックに英数半角文字も実装
-                                        wkMuni = PUC73ComUtil.EnglishKanaHankakuSpaceCheck(str[12]);
-                                        if (wkMuni != 0)
+                                        ret = PUC73ComUtil.EnglishKanaHankakuSpaceCheck(str[12]);
+                                        if (ret != 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "13", "423", str[12], "氏名（カナ）", false);
                                         }
                                         //通知番号532に対応
-                                        wkMuni = PUC73ComUtil.HankakuSpaceDoubleCheck(str[12]);
-                                        if (wkMuni != 0)
+                                        ret = PUC73ComUtil.HankakuSpaceDoubleCheck(str[12]);
+                                        if (ret != 0)
                                         {
                                             // Only errors raised with the last argument true (424
                                             // and 432) count toward iSyushinS. Every other error
@@ -959,9 +959,9 @@ namespace PUC73
                                         }
                                         else
                                         {
-                                            wkMuni = PUC73ComUtil.BadStringCheck(datachk, 1, 0);//全角不許可文字チェック
+                                            ret = PUC73ComUtil.BadStringCheck(datachk, 1, 0);//全角不許可文字チェック
 
-                                            if (wkMuni != 0)
+                                            if (ret != 0)
                                             {
                                                 ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "15", "426", str[13], "氏名（漢字）", false);
 
@@ -972,8 +972,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "16", "427", "", "シフトコード（氏名）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.PostNOCheck(str[14]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.PostNOCheck(str[14]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "17", "428", str[14], "郵便番号", false);
 
@@ -985,15 +985,15 @@ namespace PUC73
                                     }
                                     else
                                     {
-                                        wkMuni = PUC73ComUtil.BadStringCheck(datachk, 0, 1);//半角カナ不許可文字チェック
-                                        if (wkMuni != 0)
+                                        ret = PUC73ComUtil.BadStringCheck(datachk, 0, 1);//半角カナ不許可文字チェック
+                                        if (ret != 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "429", str[15], "住所（カナ）", false);
                                         }
                                         else
                                         {
-                                            wkMuni = PUC73ComUtil.SyomonjiCheck(str[15]);
-                                            if (wkMuni != 0)
+                                            ret = PUC73ComUtil.SyomonjiCheck(str[15]);
+                                            if (ret != 0)
                                             {
                                                 ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "429", str[15], "住所（カナ）", false);
                                             }
@@ -1001,13 +1001,13 @@ namespace PUC73
                                     }
                                     if (str[15].Length > 0)
                                     {
-                                        wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[15]);
-                                        if (wkMuni == 0)
+                                        ret = PUC73ComUtil.HankakuAllSpaceCheck(str[15]);
+                                        if (ret == 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "430", str[15], "住所（カナ）", false);
                                         }
-                                        wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[15].Substring(0, 1));
-                                        if (wkMuni == 0)
+                                        ret = PUC73ComUtil.HankakuAllSpaceCheck(str[15].Substring(0, 1));
+                                        if (ret == 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "431", str[15], "住所（カナ）", false);
                                         }
@@ -1017,8 +1017,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "430", str[15], "住所（カナ）", false);
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "431", str[15], "住所（カナ）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuSpaceDoubleCheck(str[15]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuSpaceDoubleCheck(str[15]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "18", "432", str[15], "住所（カナ）", true);//通知番号532に対応
                                     }
@@ -1041,8 +1041,8 @@ namespace PUC73
                                             }
                                             else
                                             {
-                                                wkMuni = PUC73ComUtil.BadStringCheck(datachk, 1, 1);
-                                                if (wkMuni != 0)
+                                                ret = PUC73ComUtil.BadStringCheck(datachk, 1, 1);
+                                                if (ret != 0)
                                                 {
                                                     ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "20", "434", str[16], "住所（漢字）", false);
                                                 }
@@ -1053,23 +1053,23 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "21", "435", "", "シフトコード（住所）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[17]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[17]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "22", "436", str[17], "事務区分", false);
                                     }
-                                    wkMuni = PUC73ComUtil.JimuKubunCheck(str[17]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.JimuKubunCheck(str[17]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "22", "437", str[17], "事務区分", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[18]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[18]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "23", "438", str[18], "予備（２桁）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[19]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[19]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "24", "439", str[19], "所得証明対象年", false);
                                     }
@@ -1083,15 +1083,15 @@ namespace PUC73
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "24", "439", str[19], "所得証明対象年", false);
                                         }
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[20]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[20]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "25", "440", str[20], "所得証明年月日", false);
                                     }
                                     else
                                     {
-                                        wkMuni = PUC73ComUtil.IsDateCheck(str[20]);
-                                        if (wkMuni != 0)
+                                        ret = PUC73ComUtil.IsDateCheck(str[20]);
+                                        if (ret != 0)
                                         {
                                             ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "25", "440", str[20], "所得証明年月日", false);
                                         }
@@ -1105,8 +1105,8 @@ namespace PUC73
                                             }
                                         }
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[21]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[21]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "28", "441", str[21], "所得情報設定表示１", false);
                                     }
@@ -1114,8 +1114,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "28", "442", str[21], "所得情報設定表示１", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[22]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[22]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "29", "443", str[22], "所得情報設定表示２", false);
                                     }
@@ -1124,8 +1124,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "29", "444", str[22], "所得情報設定表示２", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[23]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[23]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "30", "445", str[23], "所得情報設定表示３", false);
                                     }
@@ -1165,8 +1165,8 @@ namespace PUC73
                                     // or 5. When the field is not numeric, 452 is added unless
                                     // display 1 is 2. The else branch parses the value only after
                                     // numCheck has passed.
-                                    wkMuni = PUC73ComUtil.numCheck(str[24].Substring(1, 9));
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[24].Substring(1, 9));
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "32", "451", str[24].Substring(1, 9), "老齢の事務に係る所得情報等／前年所得合計額１", false);
                                         if (str[21] != "2")
@@ -1179,8 +1179,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "32", "452", str[24].Substring(1, 9), "老齢の事務に係る所得情報等／前年所得合計額１", false);
 
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[25]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[25]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "33", "453", str[25], "障害又は遺族の事務に係る所得情報等／前年の所得／前年所得合計額２", false);
                                         if (str[22] != "2")
@@ -1192,8 +1192,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "33", "454", str[25], "障害又は遺族の事務に係る所得情報等／前年の所得／前年所得合計額２", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[26]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[26]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "34", "455", str[26], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／雑損控除額", false);
                                         if (str[22] != "2")
@@ -1205,8 +1205,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "34", "456", str[26], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／雑損控除額", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[27]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[27]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "35", "457", str[27], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／医療費控除額", false);
                                         if (str[22] != "2")
@@ -1218,8 +1218,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "35", "458", str[27], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／医療費控除額", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[28]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[28]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "36", "459", str[28], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／社会保険料控除額", false);
                                         if (str[22] != "2")
@@ -1232,8 +1232,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "36", "460", str[28], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／社会保険料控除額", false);
 
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[29]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[29]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "37", "461", str[29], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／小規模企業共済掛金控除額", false);
                                         if (str[22] != "2")
@@ -1245,8 +1245,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "37", "462", str[29], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／小規模企業共済掛金控除額", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[30]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[30]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "38", "463", str[30], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／配偶者特別控除額", false);
                                         if (str[22] != "2")
@@ -1258,8 +1258,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "38", "464", str[30], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／配偶者特別控除額", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[31]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[31]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "39", "465", str[31], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／免除所得額", false);
                                         if (str[22] != "2")
@@ -1271,8 +1271,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "39", "466", str[31], "障害又は遺族の事務に係る所得情報等／前年の所得／控除額／免除所得額", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[32]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[32]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "40", "467", str[32], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／障害者控除該当表示", false);
                                     }
@@ -1286,8 +1286,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "40", "469", str[32], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／障害者控除該当表示", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[33]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[33]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "41", "470", str[33], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／特別障害者控除該当表示", false);
                                     }
@@ -1299,8 +1299,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "41", "472", str[33], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／特別障害者控除該当表示", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[34]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[34]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "42", "473", str[34], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／寡婦（夫）控除該当表示", false);
                                     }
@@ -1312,8 +1312,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "42", "475", str[34], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／寡婦（夫）控除該当表示", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[35]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[35]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "43", "476", str[35], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／寡婦（夫）控除特例該当表示", false);
                                     }
@@ -1325,8 +1325,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "43", "478", str[35], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／寡婦（夫）控除特例該当表示", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[36]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[36]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "44", "479", str[36], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／勤労学生控除該当表示", false);
                                     }
@@ -1338,8 +1338,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "44", "481", str[36], "障害又は遺族の事務に係る所得情報等／本人控除該当表示／勤労学生控除該当表示", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[37]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[37]);
+                                    if (ret != 0)
                                     {
                                         // iMFlag marks a non-numeric dependant count, so the sum
                                         // check below does not call int.Parse on it. It is cleared
@@ -1356,8 +1356,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "45", "483", str[37], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／控除対象配偶者扶養親族人数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[38]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[38]);
+                                    if (ret != 0)
                                     {
                                         iMFlag = true;
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "46", "484", str[38], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／老人控除対象配偶者老人扶養親族人数", false);
@@ -1370,8 +1370,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "46", "485", str[38], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／老人控除対象配偶者老人扶養親族人数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[39]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[39]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "47", "486", str[39], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／障害者控除対象配偶者扶養親族人数", false);
                                         if (str[22] != "2")
@@ -1383,8 +1383,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "47", "487", str[39], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／障害者控除対象配偶者扶養親族人数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[40]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[40]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "48", "488", str[40], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／特別障害者控除対象配偶者扶養親族人数", false);
                                         if (str[22] != "2")
@@ -1396,8 +1396,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "48", "489", str[40], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／特別障害者控除対象配偶者扶養親族人数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[41]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[41]);
+                                    if (ret != 0)
                                     {
                                         iMFlag = true;
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "49", "490", str[41], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／特定扶養親族人数", false);
@@ -1410,8 +1410,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "49", "491", str[41], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／特定扶養親族人数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[42]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[42]);
+                                    if (ret != 0)
                                     {
                                         iMFlag = true;
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "50", "492", str[42], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／１６歳以上１９歳未満扶養親族人数", false);
@@ -1452,14 +1452,14 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], str[12], recordNum + 1, str[0], "45", "497", str[37], "障害又は遺族の事務に係る所得情報等／扶養親族等の数／控除対象配偶者扶養親族人数", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[43]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[43]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "51", "498", str[43], "予備（１０桁）", false);
                                     }
                                     #endregion
                                 }
-                                else if (RecordTypeMeyear == "3")
+                                else if (RecordKbn == "3")
                                 {
                                     #region データ3レコード目
 
@@ -1470,8 +1470,8 @@ namespace PUC73
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "1", "501", str[0], "レコード区分", false);
                                     }
 
-                                    wkMuni = PUC73ComUtil.numCheck(str[1]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[1]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "2", "502", str[1], "市町村コード", false);
                                     }
@@ -1479,8 +1479,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "2", "503", str[1], "市町村コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[2]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[2]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "3", "505", str[2], "年金保険者コード", false);
                                     }
@@ -1488,8 +1488,8 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "3", "506", str[2], "年金保険者コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[3]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[3]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "4", "507", str[3], "通知内容コード", false);
                                     }
@@ -1497,17 +1497,17 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "4", "508", str[3], "通知内容コード", false);
                                     }
-                                    if (str[3] != RecordTypeNenkinC)
+                                    if (str[3] != RecordTypeTsuchiCD)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "4", "509", str[3], "通知内容コード", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[4]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[4]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "5", "510", str[4], "予備（１桁）", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[5]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[5]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "6", "511", str[5], "制度コード", false);
                                     }
@@ -1519,41 +1519,41 @@ namespace PUC73
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "6", "513", str[5], "制度コード", false);
                                     }
-                                    wkMuni = CreateDateCheck(str[6], ShoriYM);
-                                    if (wkMuni != 0)
+                                    ret = CreateDateCheck(str[6], ShoriYM);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "7", "514", str[6], "作成年月日", false);
                                     }
-                                    wkMuni = PUC73ComUtil.numCheck(str[7]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.numCheck(str[7]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "8", "515", str[7], "合計件数", false);
                                     }
-                                    wkMuni = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
-                                    if (wkMuni != 0)
+                                    ret = PUC73ComUtil.HankakuAllSpaceCheck(str[8]);
+                                    if (ret != 0)
                                     {
                                         ErrorShori(FileType, ref ghd, ShoriYM, str[3], "", recordNum + 1, str[0], "9", "516", str[8], "予備（４７０桁）", false);
 
                                     }
                                     #endregion
                                 }
-                                if (RecordTypeMeyear == "1")
+                                if (RecordKbn == "1")
                                 {
-                                    // RecordTypeCreatekYMD holds the municipality number (str[1])
+                                    // befShichosonCD holds the municipality number (str[1])
                                     // of the previous header. A header with a different number
                                     // sets muniDiffFlg, which fails the whole file with 609 after
                                     // the pass.
-                                    if (RecordTypeCreatekYMD != "")
+                                    if (befShichosonCD != "")
                                     {
-                                        if (str[1] != RecordTypeCreatekYMD)
+                                        if (str[1] != befShichosonCD)
                                         {
                                             muniDiffFlg = 1;
                                         }
                                     }
-                                    RecordTypeCreatekYMD = str[1];
+                                    befShichosonCD = str[1];
                                 }
                                 fileData.zeroFlg = "0";//年金保険者無しフラグ
-                                RecordTypeKoteisNenkinC = str[3];
+                                tsuchiNaiyou = str[3];
 
                                 // Each data record is tallied once. Any ordinary error makes it an
                                 // error record. Otherwise an error that counts toward iSyushinS
@@ -1578,10 +1578,10 @@ namespace PUC73
                                 // the same code.
                                 if (gld.Count > 0)
                                 {
-                                    if (((getListData)gld[gld.Count - 1]).TsuchiNaiyou == RecordTypeKoteisNenkinC)
+                                    if (((getListData)gld[gld.Count - 1]).TsuchiNaiyou == tsuchiNaiyou)
                                     {
                                         listData = (getListData)gld[gld.Count - 1];
-                                        listData.TsuchiNaiyou = RecordTypeKoteisNenkinC;
+                                        listData.TsuchiNaiyou = tsuchiNaiyou;
                                         listData.CheckCount = ((getListData)gld[gld.Count - 1]).CheckCount + 1;
 
                                         if (iSyushinF > 0)
@@ -1608,7 +1608,7 @@ namespace PUC73
 
                                         for (i = 0; i < gld.Count; i++)
                                         {
-                                            if (RecordTypeKoteisNenkinC == ((getListData)gld[i]).TsuchiNaiyou)
+                                            if (tsuchiNaiyou == ((getListData)gld[i]).TsuchiNaiyou)
                                             {
                                                 chkFlg = 1;
                                                 break;
@@ -1635,7 +1635,7 @@ namespace PUC73
                                         }
                                         else//通知内容変わり
                                         {
-                                            listData.TsuchiNaiyou = RecordTypeKoteisNenkinC;
+                                            listData.TsuchiNaiyou = tsuchiNaiyou;
                                             listData.CheckCount = 1;
                                             if (iSyushinF > 0)
                                             {
@@ -1658,7 +1658,7 @@ namespace PUC73
                                 {
                                     // The first entry reuses the listData created at the top of
                                     // FileCheck.
-                                    listData.TsuchiNaiyou = RecordTypeKoteisNenkinC;
+                                    listData.TsuchiNaiyou = tsuchiNaiyou;
                                     listData.CheckCount = 1;
 
                                     if (iSyushinF > 0)
@@ -1679,7 +1679,7 @@ namespace PUC73
 
                                 // The current type becomes "previous type" for the header, detail
                                 // and trailer sequence checks of the next record.
-                                RecordTypeKoteisSort = RecordTypeMeyear;
+                                RecordTypeKoteisSort = RecordKbn;
                                 recordNum++;  //レコード毎に件数カウント
                                 frmPUCG73.prgMessage3.Value = (recordNum + 4 + (gcd.FileRecordCount));//表示を進める
                                 Application.DoEvents();
@@ -1689,7 +1689,7 @@ namespace PUC73
                                     break;
                                 }
                                 //改行文字なくなります時に、１行目を検査
-                                if (char40.Length > 512)
+                                if (jisLine.Length > 512)
                                 {
                                     PUC73_ErrSyori(ghd.MediaCD, ghd.SeidoCD, 0, 1, "607", "不正な桁数のレコード、もしくは不正な改行コードが存在します。", ShoriYM, ref gcd, ref ghd);
                                     return -1;
@@ -1741,7 +1741,7 @@ namespace PUC73
                 catch (System.IO.IOException ex)
                 {
                     PUC73ComUtil.MsgLog("ファイルオープン処理が異常終了しました。");
-                    PUC73ComUtil.MsgLog(ex.Message.ToString());
+                    PUC73ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13102;
                     ErrorMSG = "ファイル名：" + Path.GetFileName(TemporaryFilePath) + "のOPENに失敗しました。";
                     return -9;
@@ -1749,7 +1749,7 @@ namespace PUC73
                 catch (Exception ex)
                 {
                     PUC73ComUtil.MsgLog("345系チェック処理が異常終了しました。");
-                    PUC73ComUtil.MsgLog(ex.Message.ToString());
+                    PUC73ComUtil.MsgLog(ex.Message);
                     ErrorCd = 13105;
                     ErrorMSG = "ファイルチェック処理で予期せぬエラーが発生しました。";
                     return -9;
@@ -1778,7 +1778,7 @@ namespace PUC73
             catch (Exception ex)
             {
                 PUC73ComUtil.MsgLog("ファイルチェック処理が異常終了しました。");
-                PUC73ComUtil.MsgLog(ex.Message.ToString());
+                PUC73ComUtil.MsgLog(ex.Message);
                 string fileName = Path.GetFileName(TemporaryFilePath);
                 // Path.GetFileName returns "" for a path ending in a separator and null for null.
                 if (fileName == "" || fileName == null)
