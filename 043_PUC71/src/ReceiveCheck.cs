@@ -468,7 +468,7 @@ namespace PUC71
             catch (Exception ex)
             {
                 PUC71ComUtil.MsgLog("帳票作成" + PUC71Com.MSGID);
-                PUC71ComUtil.MsgLog(ex.Message.ToString());
+                PUC71ComUtil.MsgLog(ex.Message);
 
                 this.ErrorCd = 13104;
                 // The message names only the last segment of ReportFolder.

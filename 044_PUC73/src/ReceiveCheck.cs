@@ -10,7 +10,6 @@ using PUC73;
 * 作成日付     ：
 * 変更日付     ：2018/11/05
 * 変更理由     ：新規作成
-* TEST0-1
 ================================================================================*/
 namespace PUC73
 
@@ -41,7 +40,6 @@ namespace PUC73
          * 機能概要　　：エラーコードプロパティ
          * 作成日付　　：
          * 変更日付　　：2018/11/05
-         * TEST0-2
          ================================================================================*/
         public int ErrorCd
         {
@@ -80,7 +78,6 @@ namespace PUC73
          * 機能概要　　：受付開始年月日プロパティ
          * 作成日付　　：
          * 変更日付　　：2018/11/05
-         * TEST30-25
          ================================================================================*/
         public string SCheckStYMD
         {
@@ -100,7 +97,6 @@ namespace PUC73
          * 機能概要　　：受付終了年月日プロパティ
          * 作成日付　　：
          * 変更日付　　：2018/11/05
-         * TEST30-26
          ================================================================================*/
         public string SCheckEdYMD
         {
@@ -120,7 +116,7 @@ namespace PUC73
          * 機能概要      ：データチェック
          * 作成日付      ：
          * 更新日付      ：
-         * 更新内容      ：TEST20-1
+         * 更新内容      ：
          戻り値: 0
                 -1
                 -8
@@ -277,9 +273,9 @@ namespace PUC73
                 }
                 // Cancellation from the progress window. No report is produced, and the temporary
                 // file is still removed in finally.
-                if (intRtn == -8)
+                if (intRtn == PUC73Com.CANCEL)
                 {
-                    res = -8;
+                    res = PUC73Com.CANCEL;
                     frmProgress.Close();
                     //ログメッセージ表示(受付チェック(PUC73)処理完了)
                     PUC73ComUtil.MsgLog("戻り値：" + res + "。受付チェック(PUC73)処理がキャンセルされました。");
@@ -320,22 +316,22 @@ namespace PUC73
                 // Only a -1 result from the file check is refined here. Schedule and creation-date
                 // flags take priority over the all-normal case, because they are tested after it
                 // and overwrite res.
-                if (res == -1)
+                if (res == PUC73Com.RCERROR)
                 {
                     // A file whose records all ended normal, or warning-only, after warning counts
                     // are folded in, is reported as -2 instead of -1.
                     if ((get1_hdData.NormalRecordCount >= 1 && get1_hdData.ErrRecordCount == 0))
                     {
-                        res = -2;
+                        res = PUC73Com.RCERRORK;
                     }
                     // Schedule error wins over creation-date error. Both set, the result is -3.
                     if (this.SCheduleChkErrFlg == true)
                     {
-                        res = -3;
+                        res = PUC73Com.RCERRORU;
                     }
                     else if (this.CreateDateChkErrFlg == true)
                     {
-                        res = -4;
+                        res = PUC73Com.RCERRORS;
                     }
                 }
 
@@ -525,7 +521,7 @@ namespace PUC73
             catch (Exception ex)
             {
                 PUC73ComUtil.MsgLog("帳票作成処理が異常終了しました。");
-                PUC73ComUtil.MsgLog(ex.Message.ToString());
+                PUC73ComUtil.MsgLog(ex.Message);
                 ErrorCd = 13104;
                 ErrorMSG = "ファイル名：" + System.IO.Path.GetFileName(ReportFolder) + "が作成できません。";
                 return -9;
