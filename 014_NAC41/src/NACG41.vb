@@ -52,13 +52,13 @@ Friend Class NACG41
 		Dim strDataSbt As String = ""
 		Dim strDataSbtName As String = ""
 		Dim strPrinterName As String = ""
-		Dim strJigyosyo As String = ""
+		Dim strSiCyo As String = ""
         Dim strJigyosyoNo As String = ""
         Dim strNaiyo As String = ""
         Dim intResult As Integer
         Dim blnResult As Boolean
         Dim strMsg As String = ""
-        Dim strServiceYM As String = ""
+        Dim strToDo As String = ""
 
 		'**********************
 		'ソート関連
@@ -160,7 +160,7 @@ Friend Class NACG41
 			' call with a new pattern inside this loop would restart the enumeration.
 			Do While strFileName <> vbNullString
 				'CSVファイルの読込
-				blnResult = NACP41.NACP01_DataSbt_Get(strFolder & "\" & strFileName, strDataSbt, strServiceYM, strJigyosyo, intResult, strMsg)
+				blnResult = NACP41.NACP01_DataSbt_Get(strFolder & "\" & strFileName, strDataSbt, strToDo, strSiCyo, intResult, strMsg)
 
 				'データ種別をキーとして、名称を取得（N1030）
 				blnResult = NACP41.NACP01_N1030_Get(strDataSbt, strDataSbtName, strNaiyo, intResult, strMsg)
@@ -173,89 +173,89 @@ Friend Class NACG41
 					' below appends at the next index. The inserts must stay in column order 1 to
 					' 6, or Insert raises an out-of-range error.
 					If itmX.SubItems.Count > 1 Then
-						itmX.SubItems.Item(1).Text = ""
+						itmX.SubItems.Item(SID_結果).Text = ""
 					Else
-						itmX.SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, ""))
+						itmX.SubItems.Insert(SID_結果, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, ""))
 					End If
 					If blnResult = False Then
 						'ファイル指定に該当しない場合
 						If itmX.SubItems.Count > 2 Then
-                            itmX.SubItems.Item(2).Text = "対象外"
+                            itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
 						Else
-							itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+							itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
 						End If
 						itmX.Selected = False
 					Else
                         '国保連合会は除く
                         If strNaiyo = "2" Then
                             If strDataSbt = "E72" Or strDataSbt = "E73" Then
-                                If strServiceYM = "00" Or strServiceYM = "0" Or strServiceYM = "" Then
-                                    ' For E72/E73 with no service year-month, a row is a target
-                                    ' only if the office number is exactly 6 characters and
+                                If strToDo = "00" Or strToDo = "0" Or strToDo = "" Then
+                                    ' For E72/E73 with no strToDo, a row is a target only if
+                                    ' strSiCyo is exactly 6 characters and
                                     ' characters 3 to 5 are "000". For example, "130001" is a
                                     ' target and "131234" is not. The length check comes first so
                                     ' Substring never runs on a shorter string.
-                                    If strJigyosyo.Length = 6 AndAlso strJigyosyo.Substring(2, 3) = "000" Then
+                                    If strSiCyo.Length = 6 AndAlso strSiCyo.Substring(2, 3) = "000" Then
                                         If itmX.SubItems.Count > 2 Then
-                                            itmX.SubItems.Item(2).Text = "対象"
+                                            itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                                         Else
-                                            itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                            itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                                         End If
                                         itmX.Selected = True
                                     Else
                                         If itmX.SubItems.Count > 2 Then
-                                            itmX.SubItems.Item(2).Text = "対象外"
+                                            itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
                                         Else
-                                            itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+                                            itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
                                         End If
                                         itmX.Selected = False
                                     End If
                                 Else
                                     If itmX.SubItems.Count > 2 Then
-                                        itmX.SubItems.Item(2).Text = "対象"
+                                        itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                                     Else
-                                        itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                        itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                                     End If
                                     itmX.Selected = True
                                 End If
                             Else
                                 If itmX.SubItems.Count > 2 Then
-                                    itmX.SubItems.Item(2).Text = "対象"
+                                    itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                                 Else
-                                    itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                    itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                                 End If
                                 itmX.Selected = True
                             End If
                         Else
                             If itmX.SubItems.Count > 2 Then
-                                itmX.SubItems.Item(2).Text = "対象外"
+                                itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
                             Else
-                                itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+                                itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
                             End If
                             itmX.Selected = False
                         End If
 					End If
 					If itmX.SubItems.Count > 3 Then
-						itmX.SubItems.Item(3).Text = strFileName
+						itmX.SubItems.Item(SID_ファイル名).Text = strFileName
 					Else
-						itmX.SubItems.Insert(3, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strFileName))
+						itmX.SubItems.Insert(SID_ファイル名, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strFileName))
 					End If
 					If itmX.SubItems.Count > 4 Then
-						itmX.SubItems.Item(4).Text = strDataSbt
+						itmX.SubItems.Item(SID_データ種別).Text = strDataSbt
 					Else
-						itmX.SubItems.Insert(4, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbt))
+						itmX.SubItems.Insert(SID_データ種別, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbt))
 					End If
 					If itmX.SubItems.Count > 5 Then
-                        itmX.SubItems.Item(5).Text = strDataSbtName
+                        itmX.SubItems.Item(SID_データ種別名).Text = strDataSbtName
 					Else
-                        itmX.SubItems.Insert(5, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbtName))
+                        itmX.SubItems.Insert(SID_データ種別名, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbtName))
                     End If
 					' Example: 1234567 bytes shows as "1,234,567", and 0 shows as "0".
 					If itmX.SubItems.Count > 6 Then
 						'カンマ編集をして
-                        itmX.SubItems.Item(6).Text = Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")
+                        itmX.SubItems.Item(SID_サイズ).Text = Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")
 					Else
-                        itmX.SubItems.Insert(6, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")))
+                        itmX.SubItems.Insert(SID_サイズ, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")))
                     End If
 				End With
 				iCount = iCount + 1
@@ -306,7 +306,7 @@ Form_Load_Error:
 		Dim strWorkFile As String
 		Dim strMsg As String = ""
 		Dim intADOCode As Integer
-		Dim intPrintResult As Integer
+		Dim intPrintMode As Integer
         Dim hstKey As System.Collections.Hashtable
         Dim blnResult As Boolean
 		Dim strEndMessage As String
@@ -329,7 +329,7 @@ Form_Load_Error:
 		' The sort rules follow the data type of the first selected row only. A combo index of 0
 		' or less means that key is unset.
 		If _optSort_1.Checked = True Then
-			If lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E75" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "B73" Then
+			If lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E75" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "B73" Then
 				'E75,B73の場合
 				'第１キー項目に指定がない場合
                 If cmbKey1.SelectedIndex <= 0 And cmbKey2.SelectedIndex <= 0 And cmbKey3.SelectedIndex <= 0 Then
@@ -386,13 +386,13 @@ Form_Load_Error:
 			Else
 				' A8A and BHA reject the sort option outright. Any other data type not named below
 				' leaves strType empty.
-				If lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "A8A" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "BHA" Then
-                    strMsg = lstListView.SelectedItems.Item(0).SubItems.Item(5).Text & "は、ソート条件を指定できません。" & vbCrLf & vbCrLf & _
+				If lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "A8A" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "BHA" Then
+                    strMsg = lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別名).Text & "は、ソート条件を指定できません。" & vbCrLf & vbCrLf & _
                              "［ソートしない］を選択してください。"
                     Call MsgBox(strMsg, MsgBoxStyle.Exclamation, Me.Text)
                     Exit Sub
                 End If
-				If lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "B72" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E72" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E73" Then
+				If lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "B72" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E72" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E73" Then
 					'第１キー項目に指定がない場合
                     If cmbKey1.SelectedIndex <= 0 And cmbKey2.SelectedIndex <= 0 And cmbKey3.SelectedIndex <= 0 Then
                         strMsg = "ソート項目を設定してください。"
@@ -475,8 +475,8 @@ Form_Load_Error:
 		'プリントスルー時のCSVファイル
 		For iReturn = 0 To lstListView.Items.Count - 1
 			If lstListView.Items.Item(iReturn).Selected = True Then
-				If lstListView.Items.Item(iReturn).SubItems.Item(2).Text = "対象" Then
-					lngByte_BK = lngByte_BK + lstListView.Items.Item(iReturn).SubItems.Item(6).Text
+				If lstListView.Items.Item(iReturn).SubItems.Item(SID_印刷対象区分).Text = "対象" Then
+					lngByte_BK = lngByte_BK + lstListView.Items.Item(iReturn).SubItems.Item(SID_サイズ).Text
 					iCount = 1
 				End If
 			Else
@@ -497,9 +497,9 @@ Form_Load_Error:
 		'印刷区分（印刷プレビュー、プリンタ出力）の判定
 		If _optPrint_0.Checked = True Then
 			' PrintCsv receives 1 for preview and 0 for direct printer output.
-			intPrintResult = 1		'印刷プレビュー
+			intPrintMode = 1		'印刷プレビュー
 		Else
-			intPrintResult = 0		'プリンタ出力
+			intPrintMode = 0		'プリンタ出力
 		End If
 		'処理中の表示
 		sbStatusBar.Items.Item(0).Text = "印刷処理を実行中 ･･････ "
@@ -508,8 +508,8 @@ Form_Load_Error:
 	
 			If lstListView.Items.Item(iReturn).Selected = True Then
 				
-				If lstListView.Items.Item(iReturn).SubItems.Item(2).Text = "対象" Then
-                    strWorkFile = txtCsvFolder.Text & "\" & lstListView.Items.Item(iReturn).SubItems.Item(3).Text
+				If lstListView.Items.Item(iReturn).SubItems.Item(SID_印刷対象区分).Text = "対象" Then
+                    strWorkFile = txtCsvFolder.Text & "\" & lstListView.Items.Item(iReturn).SubItems.Item(SID_ファイル名).Text
 
                     ' Only the option button is checked here, so a data type without sort rules
                     ' still goes through CreateTable and SortCsv, with an empty strType.
@@ -577,17 +577,17 @@ Form_Load_Error:
                         ' The report component is chosen from the data type of the first selected
                         ' row, not of row iReturn, so every file in one run goes to the same
                         ' component. A data type not listed here calls no component at all.
-                        If (lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E75" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "B73") Then
-                            intADOCode = nac01.PrintCsv(strWorkFile, intPrintResult, strPrinterName)
+                        If (lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E75" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "B73") Then
+                            intADOCode = nac01.PrintCsv(strWorkFile, intPrintMode, strPrinterName)
                         Else
-                            If (lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "A8A" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "BHA") Then
-                                intADOCode = nac02.PrintCsv(strWorkFile, intPrintResult, strPrinterName)
+                            If (lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "A8A" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "BHA") Then
+                                intADOCode = nac02.PrintCsv(strWorkFile, intPrintMode, strPrinterName)
                             Else
-                                If (lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "B72") Then
-                                    intADOCode = nac03.PrintCsv(strWorkFile, intPrintResult, strPrinterName)
+                                If (lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "B72") Then
+                                    intADOCode = nac03.PrintCsv(strWorkFile, intPrintMode, strPrinterName)
                                 Else
-                                    If (lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E72" Or lstListView.SelectedItems.Item(0).SubItems.Item(4).Text = "E73") Then
-                                        intADOCode = nac04.PrintCsv(strWorkFile, intPrintResult, strPrinterName)
+                                    If (lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E72" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "E73") Then
+                                        intADOCode = nac04.PrintCsv(strWorkFile, intPrintMode, strPrinterName)
                                     End If
                                 End If
                             End If
@@ -599,15 +599,15 @@ Form_Load_Error:
                     ' row with RESULT_OK.
                     If intADOCode = -1 Then
                         If lstListView.Items.Item(iReturn).SubItems.Count > 1 Then
-                            lstListView.Items.Item(iReturn).SubItems.Item(1).Text = RESULT_NG
+                            lstListView.Items.Item(iReturn).SubItems.Item(SID_結果).Text = RESULT_NG
                         Else
-                            lstListView.Items.Item(iReturn).SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, RESULT_NG))
+                            lstListView.Items.Item(iReturn).SubItems.Insert(SID_結果, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, RESULT_NG))
                         End If
                     Else
                         If lstListView.Items.Item(iReturn).SubItems.Count > 1 Then
-                            lstListView.Items.Item(iReturn).SubItems.Item(1).Text = RESULT_OK
+                            lstListView.Items.Item(iReturn).SubItems.Item(SID_結果).Text = RESULT_OK
                         Else
-                            lstListView.Items.Item(iReturn).SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, RESULT_OK))
+                            lstListView.Items.Item(iReturn).SubItems.Insert(SID_結果, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, RESULT_OK))
                         End If
                     End If
                     '作業用ファイルの削除
@@ -654,13 +654,13 @@ cmdGoRun_Click_Error:
 		Dim strFolderCommon As String
 		Dim iCount As Integer
 		Dim strDataSbtName As String = ""
-        Dim strJigyosyo As String = ""
+        Dim strSiCyo As String = ""
         Dim strJigyosyoNo As String = ""
         Dim strNaiyo As String = ""
         Dim intResult As Integer
         Dim blnResult As Boolean
         Dim strMsg As String = ""
-        Dim strServiceYM As String = ""
+        Dim strToDo As String = ""
 
 		On Error GoTo cmdCsvFile_Click_Error
 
@@ -710,7 +710,7 @@ cmdGoRun_Click_Error:
 		iCount = 1
 		Do While strFileName <> vbNullString
 			'CSVファイルの読込
-			blnResult = NACP41.NACP01_DataSbt_Get(strFolder & "\" & strFileName, strDataSbt, strServiceYM, strJigyosyo, intResult, strMsg)
+			blnResult = NACP41.NACP01_DataSbt_Get(strFolder & "\" & strFileName, strDataSbt, strToDo, strSiCyo, intResult, strMsg)
 
 			'データ種別をキーとして、名称を取得（N1030）
 			blnResult = NACP41.NACP01_N1030_Get(strDataSbt, strDataSbtName, strNaiyo, intResult, strMsg)
@@ -721,85 +721,85 @@ cmdGoRun_Click_Error:
 			'メモ:選択状態にしてあります。
 			With itmX
 				If itmX.SubItems.Count > 1 Then
-					itmX.SubItems.Item(1).Text = ""
+					itmX.SubItems.Item(SID_結果).Text = ""
 				Else
-					itmX.SubItems.Insert(1, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, ""))
+					itmX.SubItems.Insert(SID_結果, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, ""))
 				End If
 				'取得したデータ種別と初期状態の選択（対象、対象外）
 				'対象区分の表示
 				If blnResult = False Then
 					'ファイル指定に該当しない場合
 					If itmX.SubItems.Count > 2 Then
-                        itmX.SubItems.Item(2).Text = "対象外"
+                        itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
 					Else
-						itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+						itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
 					End If
 					itmX.Selected = False
 				Else
                     '国保連合会は除く
                     If strNaiyo = "2" Then
                         If strDataSbt = "E72" Or strDataSbt = "E73" Then
-                            If strServiceYM = "00" Or strServiceYM = "0" Or strServiceYM = "" Then
-                                If strJigyosyo.Length = 6 AndAlso strJigyosyo.Substring(2, 3) = "000" Then
+                            If strToDo = "00" Or strToDo = "0" Or strToDo = "" Then
+                                If strSiCyo.Length = 6 AndAlso strSiCyo.Substring(2, 3) = "000" Then
                                     If itmX.SubItems.Count > 2 Then
-                                        itmX.SubItems.Item(2).Text = "対象"
+                                        itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                                     Else
-                                        itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                        itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                                     End If
                                     itmX.Selected = True
                                 Else
                                     If itmX.SubItems.Count > 2 Then
-                                        itmX.SubItems.Item(2).Text = "対象外"
+                                        itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
                                     Else
-                                        itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+                                        itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
                                     End If
                                     itmX.Selected = False
                                 End If
                             Else
                                 If itmX.SubItems.Count > 2 Then
-                                    itmX.SubItems.Item(2).Text = "対象"
+                                    itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                                 Else
-                                    itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                    itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                                 End If
                                 itmX.Selected = True
                             End If
                         Else
                             If itmX.SubItems.Count > 2 Then
-                                itmX.SubItems.Item(2).Text = "対象"
+                                itmX.SubItems.Item(SID_印刷対象区分).Text = "対象"
                             Else
-                                itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
+                                itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象"))
                             End If
                             itmX.Selected = True
                         End If
                     Else
                         If itmX.SubItems.Count > 2 Then
-                            itmX.SubItems.Item(2).Text = "対象外"
+                            itmX.SubItems.Item(SID_印刷対象区分).Text = "対象外"
                         Else
-                            itmX.SubItems.Insert(2, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
+                            itmX.SubItems.Insert(SID_印刷対象区分, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, "対象外"))
                         End If
                         itmX.Selected = False
                     End If
                 End If
                 If itmX.SubItems.Count > 3 Then
                     '結果\ファイル名\データ種別\データ種別名\サイズ(Byte)
-                    itmX.SubItems.Item(3).Text = strFileName
+                    itmX.SubItems.Item(SID_ファイル名).Text = strFileName
                 Else
-                    itmX.SubItems.Insert(3, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strFileName))
+                    itmX.SubItems.Insert(SID_ファイル名, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strFileName))
                 End If
                 If itmX.SubItems.Count > 4 Then
-                    itmX.SubItems.Item(4).Text = strDataSbt
+                    itmX.SubItems.Item(SID_データ種別).Text = strDataSbt
                 Else
-                    itmX.SubItems.Insert(4, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbt))
+                    itmX.SubItems.Insert(SID_データ種別, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbt))
                 End If
                 If itmX.SubItems.Count > 5 Then
-                    itmX.SubItems.Item(5).Text = strDataSbtName
+                    itmX.SubItems.Item(SID_データ種別名).Text = strDataSbtName
                 Else
-                    itmX.SubItems.Insert(5, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbtName))
+                    itmX.SubItems.Insert(SID_データ種別名, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, strDataSbtName))
                 End If
                 If itmX.SubItems.Count > 6 Then
-                    itmX.SubItems.Item(6).Text = Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")
+                    itmX.SubItems.Item(SID_サイズ).Text = Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")
                 Else
-                    itmX.SubItems.Insert(6, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")))
+                    itmX.SubItems.Insert(SID_サイズ, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, Format(FileLen(strFolder & "\" & strFileName), "###,###,###,###,##0")))
                 End If
             End With
             iCount = iCount + 1

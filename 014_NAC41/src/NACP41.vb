@@ -389,7 +389,7 @@ NACP01_GetExsitFolder_Err:
         Dim lngSize As Integer
         Dim strBuf As String
         Dim strData() As String
-        Dim strSummaryBody1 As String = ""
+        Dim strDataSbt As String = ""
         Dim blnFirst As Boolean = False
 
         ' lngRunFlg records the last step reached and is put into strReason, so a failure can be
@@ -428,12 +428,12 @@ NACP01_GetExsitFolder_Err:
                 Select Case strData(0)
                     Case "1"
                         g_strHead = strBuf
-                        strSummaryBody1 = strData(4)
+                        strDataSbt = strData(4)
                     Case "2"
                         ' The layout is chosen by field 4 of the header, not of the data line. For
                         ' a data type not listed here, no block starts and only the closing row is
                         ' added.
-                        Select Case strSummaryBody1
+                        Select Case strDataSbt
                             Case "E75"
                                 ' Data lines that start no block, such as other record types or
                                 ' lines not numbered "01", stay inside the block opened before
@@ -832,7 +832,7 @@ NACP01_GetExsitFolder_Err:
         ' dictionary first.
         Dim strWorkDir As String = ""
         Dim lngRunFlag As Integer = 19
-        Dim strSummaryBody As String = ""
+        Dim strKey As String = ""
         Dim Line As String = ""
         Dim strReadDatas() As String
         Dim strLineArray() As String
@@ -883,21 +883,21 @@ NACP01_GetExsitFolder_Err:
                                 ' "0000" and field 3. Any other type uses field 2 and "000000".
                                 ' Example: in a B72 file, field 2 "X1" and field 3 "01" give
                                 ' "X1000001".
-                                strSummaryBody = strReadDatas(2)
+                                strKey = strReadDatas(2)
 
                                 If strDataSbt <> "E75" AndAlso strDataSbt <> "B73" Then
                                     If strDataSbt = "B72" OrElse strDataSbt = "E72" OrElse strDataSbt = "E73" Then
-                                        strSummaryBody = strSummaryBody & "0000" & strReadDatas(3)
+                                        strKey = strKey & "0000" & strReadDatas(3)
                                     Else
-                                        strSummaryBody = strSummaryBody & "000000"
+                                        strKey = strKey & "000000"
                                     End If
                                 Else
-                                    strSummaryBody = strSummaryBody & strReadDatas(3) & strReadDatas(4)
+                                    strKey = strKey & strReadDatas(3) & strReadDatas(4)
                                 End If
 
                                 lngRunFlag = 23
                                 'すでに 同一データ交換識別が含まれるのであれば継続
-                                intKomokuSuKa = g_dicInterfaceItemCntInfo.Item(strSummaryBody)
+                                intKomokuSuKa = g_dicInterfaceItemCntInfo.Item(strKey)
 
                                 lngRunFlag = 24
                                 'データを読み込むまでの配列の数とインタフェース項目数を比較
