@@ -198,7 +198,7 @@ Public Class NAAG99
 
         Dim LastWriteTimeArray As DateTime()
         Dim strLzhPath As String
-        Dim strZipFile As String
+        Dim strExtractDir As String
         Dim strZipFilePath As String
         Dim strLzhFilePath As String
         Dim strCommandLine As String
@@ -365,9 +365,9 @@ Public Class NAAG99
                 strOutput = New String(vbNullChar, 20800)
                 ' The trailing backslash inside the quotes marks the destination as a folder.
                 strLzhFilePath = """" & strLzhFile & """"
-                strZipFile = """" & strLzhPath & "\" & """"
+                strExtractDir = """" & strLzhPath & "\" & """"
 
-                strCommandLine = "e -+ " & " -a1 -d1 -f0 -m1 -jp1 -gm1 -n1 -c1 -jse2 " & strLzhFilePath & " " & strZipFile
+                strCommandLine = "e -+ " & " -a1 -d1 -f0 -m1 -jp1 -gm1 -n1 -c1 -jse2 " & strLzhFilePath & " " & strExtractDir
 
                 Call UnlhaSetCursorMode(0)
                 ' Reset so ReturnCode and ErrString reflect only this call.
