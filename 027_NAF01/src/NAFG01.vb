@@ -10,7 +10,7 @@ Friend Class NAFG01
     Private Sub cmdIniFile_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdIniFile.Click
 
         On Error GoTo ErrorHandler
-        Dim strEnglishMsg As String
+        Dim strErrMsg As String
         Dim wkFileType As String
         Dim wkFileTitle As String
         Dim wkCommonDialogOpen_FileName As String
@@ -69,9 +69,9 @@ Friend Class NAFG01
         ' Only the last three characters of the file name are checked, ignoring case. The file
         ' contents are checked only by IniFileRead.
         If wkFileType = "ini" Then
-            strEnglishMsg = ""
-            If Not IniFileRead(wkCommonDialogOpen_FileName, strEnglishMsg) Then
-                MsgBox(strEnglishMsg, MsgBoxStyle.Critical, Me.Text)
+            strErrMsg = ""
+            If Not IniFileRead(wkCommonDialogOpen_FileName, strErrMsg) Then
+                MsgBox(strErrMsg, MsgBoxStyle.Critical, Me.Text)
                 ' txtIniFile keeps the chosen path even when the read fails.
                 Exit Sub
             End If
@@ -191,8 +191,8 @@ ErrorHandler:
         Dim intRow As Integer
         Dim udtPrmDl6003dens As N1020DENBSBTTBL
         Dim strDenbnsbt_st As String
-        Dim strJuni_st As String
-        Dim wkDensbt As Short
+        Dim strDenbnsbt_K_st As String
+        Dim intUpFlg As Short
         Dim objRecordset As New ADODB.Recordset
         Dim strSQL As String
 
@@ -202,7 +202,7 @@ ErrorHandler:
         If txtIniFile.Text = "" Then
             strMsg = "送信連絡情報設定ファイルが指定されていません 。" & vbNewLine & _
                      "送信連絡情報設定ファイルを指定して下さい。"
-            MsgBox(strMsg, 48, Me.Text)
+            MsgBox(strMsg, MsgBoxStyle.Exclamation, Me.Text)
             Exit Sub
         ElseIf lstListView.Items.Count = 0 Then
             MsgBox("送信連絡情報のデータがありません。", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, Me.Text)
@@ -244,13 +244,13 @@ ErrorHandler:
         For intRow = 0 To lstListView.Items.Count - 1
             ' 独自情報ｺｰﾄﾞを電文種別へ変換
             strDenbnsbt_st = ""
-            strJuni_st = ""
-            wkDensbt = 0
-            DenbnSbtGet(strDenbnsbt_st, strJuni_st, wkDensbt, _
+            strDenbnsbt_K_st = ""
+            intUpFlg = 0
+            DenbnSbtGet(strDenbnsbt_st, strDenbnsbt_K_st, intUpFlg, _
                             lstListView.Items.Item(intRow).SubItems(1).Text)
             ' A row is written only when DenbnSbtGet returns both a type string and a non-zero
             ' code. Otherwise the loop stops at that row, and the rows before it stay written.
-            If strDenbnsbt_st <> "" And wkDensbt <> 0 Then
+            If strDenbnsbt_st <> "" And intUpFlg <> 0 Then
 
                 udtPrmDl6003dens.strTblDenbnsbt = strDenbnsbt_st
 
@@ -286,7 +286,7 @@ ErrorHandler:
                     udtPrmDl6003dens.strTblDummy = " "
 
                     '   Denstbutb更新
-                    If Not DensoTblUpdate(udtPrmDl6003dens, wkDensbt, strJuni_st) Then
+                    If Not DensoTblUpdate(udtPrmDl6003dens, intUpFlg, strDenbnsbt_K_st) Then
                         MsgBox("電文種別情報の更新に失敗しました。", MsgBoxStyle.Critical, Me.Text)
                         End
                     End If

@@ -276,7 +276,7 @@ IniFileReadErr:
         Dim stream As System.IO.StreamReader
         Dim work_str As String
         Dim strKey As String
-        Dim strHoge As String = ""
+        Dim strSessionNames As String = ""
 
         Try
 
@@ -295,14 +295,14 @@ IniFileReadErr:
                             ' Strips the brackets from the section name.
                             strKey = work_str.Substring(1, work_str.Length - 2)
                             '角かっこを取り除いたセッション名に","を付けて保持
-                            strHoge &= strKey & ","
+                            strSessionNames &= strKey & ","
                         End If
                     End If
                 Loop
             End If
             stream.Close()
 
-            GetSessionName = strHoge '　検索完了
+            GetSessionName = strSessionNames '　検索完了
         Catch ex As System.Exception
             GetSessionName = "" ' 検索失敗
         End Try
@@ -346,9 +346,9 @@ IniFileReadErr:
 
             If (IsNumeric(Mid(strDenbnsbt, 2, 1))) Then
                 If Mid(strDenbnsbt, 2, 1) = "9" Then
-                    strDenbnsbt = CStr(Mid(strDenbnsbt, 1, 1)) & "A"
+                    strDenbnsbt = Mid(strDenbnsbt, 1, 1) & "A"
                 Else
-                    strDenbnsbt = CStr(Mid(strDenbnsbt, 1, 1)) & CStr(Val(Mid(strDenbnsbt, 2, 1)) + 1)
+                    strDenbnsbt = Mid(strDenbnsbt, 1, 1) & CStr(Val(Mid(strDenbnsbt, 2, 1)) + 1)
                 End If
             Else
                 If Mid(strDenbnsbt, 2, 1) = "Z" Then
@@ -357,7 +357,7 @@ IniFileReadErr:
                     ' becomes "C1".
                     strDenbnsbt = CStr(Chr(Asc(Mid(Trim(strDenbnsbt), 1, 1)) + 2)) & "1"
                 Else
-                    strDenbnsbt = CStr(Mid(strDenbnsbt, 1, 1)) & CStr(Chr(Asc(Mid(Trim(strDenbnsbt), 2, 1)) + 1))
+                    strDenbnsbt = Mid(strDenbnsbt, 1, 1) & CStr(Chr(Asc(Mid(Trim(strDenbnsbt), 2, 1)) + 1))
                 End If
             End If
             ' The downstream code is the upstream first letter plus one, with the same second
