@@ -126,13 +126,13 @@ ERR_TRAP:
         stuMeisaiDataTemp.strJyukyuSyaNo = arr_strLineSplitData(7)
         stuMeisaiDataTemp.strSimeiKana = arr_strLineSplitData(8)
         stuMeisaiDataTemp.strServiceYM = arr_strLineSplitData(9)
-        Dim strTemp As String = CCA_GetValue(arr_strLineSplitData(10), arr_strLineSplitData(9))
+        Dim strServiceSyurui As String = CCA_GetValue(arr_strLineSplitData(10), arr_strLineSplitData(9))
         ' When CCA_GetValue gives no label for the type code and service month, the raw code is
         ' shown after a fixed prefix.
-        If IsNothing(strTemp) Or strTemp = "" Then
+        If IsNothing(strServiceSyurui) Or strServiceSyurui = "" Then
             stuMeisaiDataTemp.strServiceSyurui = "サービス種類：" & arr_strLineSplitData(10)
         Else
-            stuMeisaiDataTemp.strServiceSyurui = strTemp
+            stuMeisaiDataTemp.strServiceSyurui = strServiceSyurui
         End If
 
         ' Field 4 is compared as a number, so non-numeric text raises an error and the function
@@ -185,8 +185,7 @@ ERR_TRAP:
                               stuJigyosyoDataTemp.strCyoseiGaku & "," & stuJigyosyoDataTemp.strSeikyuGaku
 
             ReDim Preserve g_arr_strInputCsv(UBound(g_arr_strInputCsv) + 1)
-            Dim g_arr_CsvLoop As Integer = UBound(g_arr_strInputCsv)
-            g_arr_strInputCsv(g_arr_CsvLoop) = strJigyosyoLine
+            g_arr_strInputCsv(UBound(g_arr_strInputCsv)) = strJigyosyoLine
 
             ' Restarts the buffer with just the record that opened the new office.
             ReDim g_arr_stuMeisaiData(-1)
@@ -331,8 +330,7 @@ ERR_TRAP:
                           stuJigyosyoDataTemp.strCyoseiGaku & "," & stuJigyosyoDataTemp.strSeikyuGaku
 
         ReDim Preserve g_arr_strInputCsv(UBound(g_arr_strInputCsv) + 1)
-        Dim g_arr_CsvLoop As Integer = UBound(g_arr_strInputCsv)
-        g_arr_strInputCsv(g_arr_CsvLoop) = strJigyosyoLine
+        g_arr_strInputCsv(UBound(g_arr_strInputCsv)) = strJigyosyoLine
         Return True
 ERR_TRAP:
 
