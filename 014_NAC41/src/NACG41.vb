@@ -312,7 +312,7 @@ Form_Load_Error:
 		Dim strEndMessage As String
 		Dim blnProcResult As Boolean = True
 		Dim strSortKey As String = ""
-		Dim strType As String = ""
+		Dim strSort As String = ""
 		Dim strType_desc As String = ""
 
 		On Error GoTo cmdGoRun_Click_Error
@@ -365,27 +365,27 @@ Form_Load_Error:
 				' Combo index 1 to 4 maps to a column through hstKey, and index 0 is the blank
 				' entry. For example, key 1 = 事業所番号 descending and key 2 = サービス提供年月 ascending give
 				' "JIGNO desc,SERVICEYM,GRPSTART".
-				strType = hstKey.Item(cmbKey1.SelectedIndex)
+				strSort = hstKey.Item(cmbKey1.SelectedIndex)
 				If rdoDown1.Checked = True Then
-                    strType &= " desc"
+                    strSort &= " desc"
                 End If
 				If cmbKey2.SelectedIndex > 0 Then
-                    strType &= "," & hstKey.Item(cmbKey2.SelectedIndex)
+                    strSort &= "," & hstKey.Item(cmbKey2.SelectedIndex)
                     If rdoDown2.Checked = True Then
-                        strType &= " desc"
+                        strSort &= " desc"
                     End If
                 End If
 				If cmbKey3.SelectedIndex > 0 Then
-                    strType &= "," & hstKey.Item(cmbKey3.SelectedIndex)
+                    strSort &= "," & hstKey.Item(cmbKey3.SelectedIndex)
                     If rdoDown3.Checked = True Then
-                        strType &= " desc"
+                        strSort &= " desc"
                     End If
                 End If
                 '要配慮対象者情報（B73）はグループ分けする
-                strType &= ",GRPSTART"
+                strSort &= ",GRPSTART"
 			Else
 				' A8A and BHA reject the sort option outright. Any other data type not named below
-				' leaves strType empty.
+				' leaves strSort empty.
 				If lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "A8A" Or lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別).Text = "BHA" Then
                     strMsg = lstListView.SelectedItems.Item(0).SubItems.Item(SID_データ種別名).Text & "は、ソート条件を指定できません。" & vbCrLf & vbCrLf & _
                              "［ソートしない］を選択してください。"
@@ -429,14 +429,14 @@ Form_Load_Error:
                         Call MsgBox(strMsg, MsgBoxStyle.Exclamation, Me.Text)
                         Exit Sub
                     End If
-                    strType = hstKey.Item(cmbKey1.SelectedIndex)
+                    strSort = hstKey.Item(cmbKey1.SelectedIndex)
                     If rdoDown1.Checked = True Then
-                        strType &= " desc"
+                        strSort &= " desc"
                     End If
                     If cmbKey2.SelectedIndex > 0 And cmbKey2.SelectedIndex < 3 Then
-                        strType &= "," & hstKey.Item(cmbKey2.SelectedIndex)
+                        strSort &= "," & hstKey.Item(cmbKey2.SelectedIndex)
                         If rdoDown2.Checked = True Then
-                            strType &= " desc"
+                            strSort &= " desc"
                         End If
                     Else
                         If cmbKey2.SelectedIndex > 2 Then
@@ -454,7 +454,7 @@ Form_Load_Error:
                         Exit Sub
                     End If
                     '要配慮対象者情報（B72）はグループ分けする
-                    strType &= ",GRPSTART"
+                    strSort &= ",GRPSTART"
                 Else
                     'それ以外はソートしない選択とする
                 End If
@@ -512,7 +512,7 @@ Form_Load_Error:
                     strWorkFile = txtCsvFolder.Text & "\" & lstListView.Items.Item(iReturn).SubItems.Item(SID_ファイル名).Text
 
                     ' Only the option button is checked here, so a data type without sort rules
-                    ' still goes through CreateTable and SortCsv, with an empty strType.
+                    ' still goes through CreateTable and SortCsv, with an empty strSort.
                     If _optSort_1.Checked = True Then
                         'ソートする場合
                         'TABLEに格納しソート後csvファイル保存
@@ -527,7 +527,7 @@ Form_Load_Error:
                             Call MsgBox(strEndMessage, MsgBoxStyle.Exclamation, Me.Text)
                         End If
                         If blnProcResult = True Then
-                            blnResult = NACP41.NACP01_SortCsv(strWorkFile, strType, intADOCode, strMsg)
+                            blnResult = NACP41.NACP01_SortCsv(strWorkFile, strSort, intADOCode, strMsg)
                             If blnResult = False Then
                                 blnProcResult = False
                                 strEndMessage = "CSVファイル書込む時、エラーが発生しました。" & vbCrLf & vbCrLf & _
