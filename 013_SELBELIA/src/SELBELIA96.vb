@@ -18,8 +18,7 @@ Module SELBELIA96
     Private m_connString As String = "DSN=N_EntryDB"
 
     ''' <summary>
-    ''' Positions of TABLE_NAME and COLUMN_NAME in an ODBC "Columns" schema row. The column checks
-    ''' read the same indexes, 2 and 3.
+    ''' Positions of TABLE_NAME and COLUMN_NAME in an ODBC "Columns" schema row.
     ''' </summary>
     Private Const m_ColIndex_TableName As Integer = 2
     Private Const m_ColIndex_ColName As Integer = 3
@@ -226,7 +225,7 @@ Err_Renamed:
             ' each check looks for a different column. The name comparison is exact and
             ' case-sensitive.
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9004_TEISEITBL" AndAlso row(3).ToString = "N9004_SANWARISTRYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9004_TEISEITBL" AndAlso row(m_ColIndex_ColName).ToString = "N9004_SANWARISTRYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -242,7 +241,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9004_TEISEITBL" AndAlso row(3).ToString = "N9004_SANWARIENDYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9004_TEISEITBL" AndAlso row(m_ColIndex_ColName).ToString = "N9004_SANWARIENDYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -256,7 +255,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9004_TEISEITBL" AndAlso row(3).ToString = "N9004_POSTCODE" Then
+                If row(m_ColIndex_TableName).ToString = "N9004_TEISEITBL" AndAlso row(m_ColIndex_ColName).ToString = "N9004_POSTCODE" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -314,7 +313,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9011_HIHGSIDOTBL" AndAlso row(3).ToString = "N9011_SANWARISTRYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9011_HIHGSIDOTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9011_SANWARISTRYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -328,7 +327,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9011_HIHGSIDOTBL" AndAlso row(3).ToString = "N9011_SANWARIENDYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9011_HIHGSIDOTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9011_SANWARIENDYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -342,7 +341,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9011_HIHGSIDOTBL" AndAlso row(3).ToString = "N9011_POSTCODE" Then
+                If row(m_ColIndex_TableName).ToString = "N9011_HIHGSIDOTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9011_POSTCODE" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -398,7 +397,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9012_HIHGSTSTBL" AndAlso row(3).ToString = "N9012_SANWARISTRYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9012_HIHGSTSTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9012_SANWARISTRYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -412,7 +411,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9012_HIHGSTSTBL" AndAlso row(3).ToString = "N9012_SANWARIENDYMD" Then
+                If row(m_ColIndex_TableName).ToString = "N9012_HIHGSTSTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9012_SANWARIENDYMD" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -426,7 +425,7 @@ Err_Renamed:
             '//列名に指定の物が含まれていない場合
             bNotFound = True
             For Each row As DataRow In table.Rows
-                If row(2).ToString = "N9012_HIHGSTSTBL" AndAlso row(3).ToString = "N9012_POSTCODE" Then
+                If row(m_ColIndex_TableName).ToString = "N9012_HIHGSTSTBL" AndAlso row(m_ColIndex_ColName).ToString = "N9012_POSTCODE" Then
                     bNotFound = False
                     Exit For
                 End If
@@ -478,21 +477,21 @@ Err_Renamed:
                     ) As Boolean
 
         '//初期設定
-        Dim m_strSQL As String = String.Empty, errMsg As String = String.Empty '//20180126
+        Dim strSQL As String = String.Empty, errMsg As String = String.Empty '//20180126
         Dim objADORs As New Recordset
         On Error GoTo Err_Renamed
 
         N9010_DBSetup_Delete = False
 
-        m_strSQL = ""
-        m_strSQL = m_strSQL & "DELETE FROM N9010_CODETBL "
+        strSQL = ""
+        strSQL = strSQL & "DELETE FROM N9010_CODETBL "
         ' codeKBN and codeItem are Integer, so direct concatenation yields plain numbers, for
         ' example "WHERE N9010_CODEKBN = 521 AND N9010_CODEITEM = 32".
-        m_strSQL = m_strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
-        m_strSQL = m_strSQL & "AND N9010_CODEITEM = " & codeItem & " "
+        strSQL = strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
+        strSQL = strSQL & "AND N9010_CODEITEM = " & codeItem & " "
 
         '//削除実行
-        m_objADOCn.Execute(m_strSQL)
+        m_objADOCn.Execute(strSQL)
 
         N9010_DBSetup_Delete = True
 
@@ -529,64 +528,64 @@ Err_Renamed:
                     ) As Boolean
 
         '//初期設定
-        Dim m_strSQL As String = String.Empty, errMsg As String = String.Empty '//20180126
+        Dim strSQL As String = String.Empty, errMsg As String = String.Empty '//20180126
         Dim objADORs As New Recordset
         On Error GoTo Err_Renamed
 
         N9010_DBSetup_InsUpd = False
 
-        m_strSQL = ""
-        m_strSQL = m_strSQL & "SELECT * FROM N9010_CODETBL "
-        m_strSQL = m_strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
-        m_strSQL = m_strSQL & "AND N9010_CODEITEM = " & codeItem & " "
+        strSQL = ""
+        strSQL = strSQL & "SELECT * FROM N9010_CODETBL "
+        strSQL = strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
+        strSQL = strSQL & "AND N9010_CODEITEM = " & codeItem & " "
 
         '//データセット
-        objADORs.Open(m_strSQL, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+        objADORs.Open(strSQL, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
         If objADORs.EOF = False Then
             objADORs.Close()
             objADORs = Nothing
 
             ' The key columns are written back with the same values the WHERE clause matches, so
             ' the key does not change.
-            m_strSQL = ""
-            m_strSQL = m_strSQL & "UPDATE N9010_CODETBL SET "
-            m_strSQL = m_strSQL & "N9010_CODEKBN       = " & codeKBN & ", "
-            m_strSQL = m_strSQL & "N9010_CODEITEM      = " & codeItem & ", "
+            strSQL = ""
+            strSQL = strSQL & "UPDATE N9010_CODETBL SET "
+            strSQL = strSQL & "N9010_CODEKBN       = " & codeKBN & ", "
+            strSQL = strSQL & "N9010_CODEITEM      = " & codeItem & ", "
             ' Single quotes are doubled so that a quote inside a value cannot end the SQL literal.
             ' Integer values are written unquoted, since they can only produce digits and a minus
             ' sign.
-            m_strSQL = m_strSQL & "N9010_CODEITEMNM    = '" & Replace(codeItemNM, "'", "''") & "', "
-            m_strSQL = m_strSQL & "N9010_CODEDATA      = '" & Replace(codeData, "'", "''") & "', "
-            m_strSQL = m_strSQL & "N9010_CODENUM       = " & codeNum & ", "
-            m_strSQL = m_strSQL & "N9010_CODEKBNNM     = '" & Replace(codeKBNNM, "'", "''") & "', "
-            m_strSQL = m_strSQL & "N9010_CODEUPDYMD    = '" & Replace(codeUPDYMD, "'", "''") & "'  "
-            m_strSQL = m_strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
-            m_strSQL = m_strSQL & "AND N9010_CODEITEM  = " & codeItem & ""
+            strSQL = strSQL & "N9010_CODEITEMNM    = '" & Replace(codeItemNM, "'", "''") & "', "
+            strSQL = strSQL & "N9010_CODEDATA      = '" & Replace(codeData, "'", "''") & "', "
+            strSQL = strSQL & "N9010_CODENUM       = " & codeNum & ", "
+            strSQL = strSQL & "N9010_CODEKBNNM     = '" & Replace(codeKBNNM, "'", "''") & "', "
+            strSQL = strSQL & "N9010_CODEUPDYMD    = '" & Replace(codeUPDYMD, "'", "''") & "'  "
+            strSQL = strSQL & "WHERE N9010_CODEKBN = " & codeKBN & " "
+            strSQL = strSQL & "AND N9010_CODEITEM  = " & codeItem & ""
         Else
             objADORs.Close()
             objADORs = Nothing
 
-            m_strSQL = ""
-            m_strSQL = m_strSQL & "INSERT INTO N9010_CODETBL ("
-            m_strSQL = m_strSQL & "N9010_CODEKBN, "
-            m_strSQL = m_strSQL & "N9010_CODEITEM, "
-            m_strSQL = m_strSQL & "N9010_CODEITEMNM, "
-            m_strSQL = m_strSQL & "N9010_CODEDATA, "
-            m_strSQL = m_strSQL & "N9010_CODENUM, "
-            m_strSQL = m_strSQL & "N9010_CODEKBNNM, "
-            m_strSQL = m_strSQL & "N9010_CODEUPDYMD "
-            m_strSQL = m_strSQL & ") VALUES ("
-            m_strSQL = m_strSQL & "" & codeKBN & ", "
-            m_strSQL = m_strSQL & "" & codeItem & ", '"
-            m_strSQL = m_strSQL & "" & Replace(codeItemNM, "'", "''") & "', '"
-            m_strSQL = m_strSQL & "" & Replace(codeData, "'", "''") & "', "
-            m_strSQL = m_strSQL & "" & codeNum & ", '"
-            m_strSQL = m_strSQL & "" & Replace(codeKBNNM, "'", "''") & "', '"
-            m_strSQL = m_strSQL & "" & Replace(codeUPDYMD, "'", "''") & "')"
+            strSQL = ""
+            strSQL = strSQL & "INSERT INTO N9010_CODETBL ("
+            strSQL = strSQL & "N9010_CODEKBN, "
+            strSQL = strSQL & "N9010_CODEITEM, "
+            strSQL = strSQL & "N9010_CODEITEMNM, "
+            strSQL = strSQL & "N9010_CODEDATA, "
+            strSQL = strSQL & "N9010_CODENUM, "
+            strSQL = strSQL & "N9010_CODEKBNNM, "
+            strSQL = strSQL & "N9010_CODEUPDYMD "
+            strSQL = strSQL & ") VALUES ("
+            strSQL = strSQL & "" & codeKBN & ", "
+            strSQL = strSQL & "" & codeItem & ", '"
+            strSQL = strSQL & "" & Replace(codeItemNM, "'", "''") & "', '"
+            strSQL = strSQL & "" & Replace(codeData, "'", "''") & "', "
+            strSQL = strSQL & "" & codeNum & ", '"
+            strSQL = strSQL & "" & Replace(codeKBNNM, "'", "''") & "', '"
+            strSQL = strSQL & "" & Replace(codeUPDYMD, "'", "''") & "')"
         End If
 
         '//更新・登録実行
-        m_objADOCn.Execute(m_strSQL)
+        m_objADOCn.Execute(strSQL)
 
         N9010_DBSetup_InsUpd = True
 
