@@ -37,7 +37,7 @@ namespace SELBELIA87
             // already running. That case returns 1 without touching the log file.
             if (Process.GetProcessesByName(Process.GetCurrentProcess().ProcessName).Length - 1 > 0)
             {
-                return 1;
+                return (int)Result.ERROR;
             }
             try
             {
@@ -78,11 +78,11 @@ namespace SELBELIA87
             // Exit code 1 means an error was logged, and 0 means every entry was committed.
             if (!string.IsNullOrEmpty(strErr))
             {
-                return 1;
+                return (int)Result.ERROR;
             }
             else
             {
-                return 0;
+                return (int)Result.OK;
             }
         }
 
@@ -237,7 +237,7 @@ namespace SELBELIA87
         private static OdbcCommand MakeCmdInsert(OdbcConnection odbcConn)
         {
 
-            OdbcCommand cmdUpdate = new OdbcCommand(" INSERT INTO N1030_DATASBTTBL(" +
+            OdbcCommand cmdInsert = new OdbcCommand(" INSERT INTO N1030_DATASBTTBL(" +
                                                     "   N1030_DATASBT," +
                                                     "   N1030_DATASBTNM," +
                                                     "   N1030_EXCELTEMP," +
@@ -252,11 +252,11 @@ namespace SELBELIA87
             
             // The Add order follows the ? marks in VALUES: key, name, then paper type. Moving one
             // Add would put values in the wrong columns.
-            cmdUpdate.Parameters.Add("DATASBT", OdbcType.Text);    //データ区分
-            cmdUpdate.Parameters.Add("DATASBTNM", OdbcType.Text);    //データ名称
-            cmdUpdate.Parameters.Add("PRINTUSEKBN", OdbcType.Text);    //プリンタ用紙区分
+            cmdInsert.Parameters.Add("DATASBT", OdbcType.Text);    //データ区分
+            cmdInsert.Parameters.Add("DATASBTNM", OdbcType.Text);    //データ名称
+            cmdInsert.Parameters.Add("PRINTUSEKBN", OdbcType.Text);    //プリンタ用紙区分
 
-            return cmdUpdate;
+            return cmdInsert;
         }
 
         #endregion

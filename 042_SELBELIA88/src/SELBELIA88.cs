@@ -141,7 +141,7 @@ namespace SELBELIA88
 				try
 				{
 					odbcConn.Open();
-					odbcTrn = (OdbcTransaction)odbcConn.BeginTransaction();
+					odbcTrn = odbcConn.BeginTransaction();
 					odbcCmdQuery.Transaction  = odbcTrn;
 					odbcCmdUpdate.Transaction = odbcTrn;
 					odbcCmdInsert.Transaction = odbcTrn;
