@@ -60,11 +60,11 @@ namespace SELBELIA103
                 //---サービス種類情報のデータ登録
                 strlogmsg = N1030_DBSetup();
             }
-            catch (Exception msg)
+            catch (Exception ex)
             {
                 // Exceptions that escape N1030_DBSetup, such as ones from building the commands,
                 // are logged the same way as database errors.
-                strlogmsg = msg.Message;
+                strlogmsg = ex.Message;
             }
 
             //------エラーファイル
@@ -153,10 +153,10 @@ namespace SELBELIA103
                             // The existence check decides between UPDATE and INSERT for the key. A
                             // second run therefore overwrites the row instead of adding a
                             // duplicate.
-                            OdbcDataReader Cmd = odbcCmdQuery.ExecuteReader();
+                            OdbcDataReader reader = odbcCmdQuery.ExecuteReader();
 
                             //存在判定
-                            if (Cmd.HasRows)
+                            if (reader.HasRows)
                             {
                                 //UPDATE
                                 SetParamToCmd(odbcCmdUpdate, data);
@@ -171,7 +171,7 @@ namespace SELBELIA103
 
                             // The reader is closed at the end of each pass so the next pass can
                             // run the query again.
-                            Cmd.Close();
+                            reader.Close();
                         }
 
                         //コミット

@@ -94,7 +94,7 @@ namespace SELBELIA106
         {
             // An empty string means success, and any other value is the error text. Main relies on
             // this convention to pick the exit code.
-            string  iRet = String.Empty;
+            string  errMsg = String.Empty;
             string  strConnString = "DSN=N_DensoDB";        //DB接続文字列
             OdbcCommand  cmdQuery = null;
             OdbcCommand  cmdUpdate = null;
@@ -105,7 +105,7 @@ namespace SELBELIA106
             // Each entry holds the key, display name, print-use flag and dummy text, in the order
             // of the ServiceSBT constructor. Keys must be unique, or a later entry overwrites an
             // earlier one within the same run.
-            ServiceSBT[]    strSettings =
+            ServiceSBT[]    settings =
             {
                  new ServiceSBT("FC5",  "高額障害福祉サービス等給付費給付判定結果情報（施行令第四十三条の五第六項）",  "0" ,"障害者総合支援の審査基準の見直し対応"),
                  new ServiceSBT("FC6",  "高額障害福祉サービス等給付費給付のお知らせ情報（施行令第四十三条の五第六項）",  "0" ,"障害者総合支援の審査基準の見直し対応"),
@@ -143,7 +143,7 @@ namespace SELBELIA106
                     cmdInsert = MakeCmdInsert(odbcConn);
                     cmdInsert.Transaction = sqlTransaction;
 
-                    foreach (ServiceSBT  sbt in strSettings)
+                    foreach (ServiceSBT  sbt in settings)
                     {
                // 存在チェック
                         cmdQuery.Parameters["DATASBT"].Value = sbt.strDataBt;
@@ -176,8 +176,8 @@ namespace SELBELIA106
                 }
                 catch (Exception error)
                 {
-                    iRet = error.Message;
-                    // Failures during rollback or close are swallowed so that iRet keeps the first
+                    errMsg = error.Message;
+                    // Failures during rollback or close are swallowed so that errMsg keeps the first
                     // error message, which is what ends up in the log.
                     try
                     {
@@ -190,7 +190,7 @@ namespace SELBELIA106
                 }
             }
     
-            return iRet;
+            return errMsg;
         }
         private static  OdbcCommand  MakeCmdQuery (OdbcConnection odbcConn)
         {

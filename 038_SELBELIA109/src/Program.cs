@@ -144,10 +144,10 @@ namespace SELBELIA109
 
                     // All codes are updated in one transaction. If any statement fails, no update
                     // is committed.
-                    foreach (ErrListMtrx sbt in ErrList)
+                    foreach (ErrListMtrx errItem in ErrList)
                     {
                         //取得クエリ実行
-                        cmdQuery.Parameters["NGERRORCD"].Value = sbt.strErrCD;
+                        cmdQuery.Parameters["NGERRORCD"].Value = errItem.strErrCD;
                         // OdbcDataReader 作成
                         OdbcDataReader reader = cmdQuery.ExecuteReader();
                         // Only codes already in the table are updated. A missing code is skipped
@@ -155,7 +155,7 @@ namespace SELBELIA109
                         if (reader.HasRows)
                         {
                             //更新パラメータ設定
-                            SetParamToCmd(cmdUpdate, sbt);
+                            SetParamToCmd(cmdUpdate, errItem);
                             //更新クエリ実行
                             cmdUpdate.ExecuteNonQuery();
                         }
@@ -192,11 +192,11 @@ namespace SELBELIA109
         /// コマンドにパラメータを設定
         /// </summary>
         /// <param name="cmd">パラメータを設定するコマンド</param>
-        /// <param name="sbt">パラメータ</param>
-        private static void SetParamToCmd(OdbcCommand cmd, ErrListMtrx sbt)
+        /// <param name="errItem">パラメータ</param>
+        private static void SetParamToCmd(OdbcCommand cmd, ErrListMtrx errItem)
         {
-            cmd.Parameters["NGERRORCD"].Value = sbt.strErrCD;
-            cmd.Parameters["NGERRORIF"].Value = sbt.strErrIF;
+            cmd.Parameters["NGERRORCD"].Value = errItem.strErrCD;
+            cmd.Parameters["NGERRORIF"].Value = errItem.strErrIF;
         }
 
         /// <summary>
