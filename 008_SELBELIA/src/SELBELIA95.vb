@@ -99,9 +99,9 @@ Module SELBELIA95
 #Region "障害支援区分サービス種類マスタ登録・更新"
     Public Structure ServiceSBT
         Public intCodeKbn As Integer
-        Public intCodeItme As Integer
+        Public intCodeItem As Integer
 
-        Public strCodeItmeNm As String
+        Public strCodeItemNm As String
 
         Public strCodeDate As String
 
@@ -111,14 +111,14 @@ Module SELBELIA95
 
         Public strUPDYmd As String
 
-        Public Sub New(ByVal CodeKbn As Integer, ByVal CodeItme As Integer, ByVal CodeItmeNm As String, _
+        Public Sub New(ByVal CodeKbn As Integer, ByVal CodeItem As Integer, ByVal CodeItemNm As String, _
                        ByVal CodeDate As String, ByVal CodeNum As Integer, ByVal CodeKbnNm As String, ByVal UPDYmd As String)
 
             intCodeKbn = CodeKbn
 
-            intCodeItme = CodeItme
+            intCodeItem = CodeItem
 
-            strCodeItmeNm = CodeItmeNm
+            strCodeItemNm = CodeItemNm
 
             strCodeDate = CodeDate
 
@@ -145,9 +145,9 @@ Module SELBELIA95
 
         Dim strSQLS As String = String.Empty
 
-        Dim strAlterSql As String = String.Empty
+        Dim strSelSql As String = String.Empty
 
-        Dim strAlerSql As String = String.Empty
+        Dim strAlterSql As String = String.Empty
 #End Region
         Dim rstN9010 As New Recordset
         ' The upper bound is 7, giving eight rows: items 1 and 2 for each of four categories. Only
@@ -178,7 +178,7 @@ Module SELBELIA95
             ' of them back, and nothing is committed until every step succeeds.
             m_objADOCn.BeginTrans()
             For Each row As ServiceSBT In bSvcSBT
-                strSql = N9010_DBSetup_Sel(row.intCodeKbn, row.intCodeItme)
+                strSql = N9010_DBSetup_Sel(row.intCodeKbn, row.intCodeItem)
                 ' Looking up the row first decides between UPDATE and INSERT. The recordset is
                 ' closed in both branches because it is reopened for every row and for the column
                 ' checks.
@@ -187,13 +187,13 @@ Module SELBELIA95
                 If rstN9010.EOF = False Then
 
                     rstN9010.Close()
-                    strupdateSql = N9010_DBSetup_Upd(row.intCodeKbn, row.intCodeItme, row.strCodeItmeNm, _
+                    strupdateSql = N9010_DBSetup_Upd(row.intCodeKbn, row.intCodeItem, row.strCodeItemNm, _
                                                                              row.strCodeDate, row.intCodeNum, row.strCodeKbnNm, row.strUPDYmd)
                     m_objADOCn.Execute(strupdateSql)
 
                 Else
                     rstN9010.Close()
-                    strInsertSql = N9010_DBSetup_Ins(row.intCodeKbn, row.intCodeItme, row.strCodeItmeNm, _
+                    strInsertSql = N9010_DBSetup_Ins(row.intCodeKbn, row.intCodeItem, row.strCodeItemNm, _
                                                                              row.strCodeDate, row.intCodeNum, row.strCodeKbnNm, row.strUPDYmd)
                     m_objADOCn.Execute(strInsertSql)
 
@@ -204,8 +204,8 @@ Module SELBELIA95
 
             Next
 
-            strAlterSql = N9006_DBSel_Alter()
-            rstN9010.Open(strAlterSql, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            strSelSql = N9006_DBSel_Alter()
+            rstN9010.Open(strSelSql, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             ' The ALTER runs only when the table has fewer than 39 columns, so once its eight
             ' columns exist a second run skips it. Any error here rolls back the code rows as
             ' well.
@@ -213,20 +213,20 @@ Module SELBELIA95
                 rstN9010.Close()
             Else
                 rstN9010.Close()
-                strAlerSql = N9006_DBSetup_Alter()
-                m_objADOCn.Execute(strAlerSql)
+                strAlterSql = N9006_DBSetup_Alter()
+                m_objADOCn.Execute(strAlterSql)
             End If
 
-            strAlterSql = N9008_DBSel_Alter()
-            rstN9010.Open(strAlterSql, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
+            strSelSql = N9008_DBSel_Alter()
+            rstN9010.Open(strSelSql, m_objADOCn, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockUnspecified)
             ' Same rule as above with a threshold of 40 columns. This ALTER also adds eight
             ' columns.
             If rstN9010.Fields.Count >= 40 Then
                 rstN9010.Close()
             Else
                 rstN9010.Close()
-                strAlerSql = N9008_DBSetup_Alter()
-                m_objADOCn.Execute(strAlerSql)
+                strAlterSql = N9008_DBSetup_Alter()
+                m_objADOCn.Execute(strAlterSql)
             End If
 
             rstN9010 = Nothing
@@ -250,42 +250,42 @@ Module SELBELIA95
 
     Private Function N9006_DBSel_Alter() As String
 
-        Dim strAlterSql As String = String.Empty
+        Dim strSelSql As String = String.Empty
 
-        strAlterSql = "SELECT * FROM N9006_SGSARVIDOTBL"
+        strSelSql = "SELECT * FROM N9006_SGSARVIDOTBL"
 
-        Return strAlterSql
+        Return strSelSql
 
     End Function
 
     Private Function N9006_DBSetup_Alter() As String
 
 
-        Dim strAlerSql As String = String.Empty
+        Dim strAlterSql As String = String.Empty
 
-        strAlerSql = "ALTER TABLE N9006_SGSARVIDOTBL ADD N9006_UNDOKNKTSEICD char(1), N9006_UNDOKNKTSEINM char(20), N9006_EIYOMNGTSEICD char(1), N9006_EIYOMNGTSEINM char(20), N9006_KOKUKNKTSEICD char(1), N9006_KOKUKNKTSEINM char(20), N9006_JIGYOHYOKKSNCD char(1), N9006_JIGYOHYOKKSNNM char(20)"
+        strAlterSql = "ALTER TABLE N9006_SGSARVIDOTBL ADD N9006_UNDOKNKTSEICD char(1), N9006_UNDOKNKTSEINM char(20), N9006_EIYOMNGTSEICD char(1), N9006_EIYOMNGTSEINM char(20), N9006_KOKUKNKTSEICD char(1), N9006_KOKUKNKTSEINM char(20), N9006_JIGYOHYOKKSNCD char(1), N9006_JIGYOHYOKKSNNM char(20)"
 
-        Return strAlerSql
+        Return strAlterSql
     End Function
 
     Private Function N9008_DBSel_Alter() As String
 
-        Dim strAlterSql As String = String.Empty
+        Dim strSelSql As String = String.Empty
 
-        strAlterSql = "SELECT * FROM N9008_SGSARVTSTBL"
+        strSelSql = "SELECT * FROM N9008_SGSARVTSTBL"
 
-        Return strAlterSql
+        Return strSelSql
 
     End Function
 
     Private Function N9008_DBSetup_Alter() As String
 
 
-        Dim strAlerSql As String = String.Empty
+        Dim strAlterSql As String = String.Empty
 
-        strAlerSql = "ALTER TABLE N9008_SGSARVTSTBL ADD N9008_UNDOKNKTSEICD char(1), N9008_UNDOKNKTSEINM char(20), N9008_EIYOMNGTSEICD char(1), N9008_EIYOMNGTSEINM char(20), N9008_KOKUKNKTSEICD char(1), N9008_KOKUKNKTSEINM char(20), N9008_JIGYOHYOKKSNCD char(1), N9008_JIGYOHYOKKSNNM char(20)"
+        strAlterSql = "ALTER TABLE N9008_SGSARVTSTBL ADD N9008_UNDOKNKTSEICD char(1), N9008_UNDOKNKTSEINM char(20), N9008_EIYOMNGTSEICD char(1), N9008_EIYOMNGTSEINM char(20), N9008_KOKUKNKTSEICD char(1), N9008_KOKUKNKTSEINM char(20), N9008_JIGYOHYOKKSNCD char(1), N9008_JIGYOHYOKKSNNM char(20)"
 
-        Return strAlerSql
+        Return strAlterSql
 
     End Function
 

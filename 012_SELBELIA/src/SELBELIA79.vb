@@ -157,13 +157,13 @@ ERR_RTN:
     '	戻値：なし
     Private Sub WriteErrLog(ByVal pStrMsg As String)
         On Error GoTo ERR_RTN
-        Dim j As Short
+        Dim intFileNum As Short
 
-        j = FreeFile()
+        intFileNum = FreeFile()
         ' Output mode truncates the file, so the log holds only the last message written.
-        FileOpen(j, My.Application.Info.DirectoryPath & "\" & ERR_LOGNM, OpenMode.Output)
-        PrintLine(j, pStrMsg)
-        FileClose(j)
+        FileOpen(intFileNum, My.Application.Info.DirectoryPath & "\" & ERR_LOGNM, OpenMode.Output)
+        PrintLine(intFileNum, pStrMsg)
+        FileClose(intFileNum)
 
 ' Success falls through to this label too, and errors while writing the log are silently dropped.
 ERR_RTN:

@@ -492,12 +492,12 @@ Module SELBELIA94
     ''' returns it unchanged if there is none.
     ''' </summary>
     Private Function NullTrim(ByVal sBuff As String) As String
-        Dim ValLenBint As Integer
-        ValLenBint = InStr(sBuff, vbNullChar)
-        If ValLenBint = 0 Then
+        Dim offset As Integer
+        offset = InStr(sBuff, vbNullChar)
+        If offset = 0 Then
             NullTrim = sBuff
         Else
-            NullTrim = Left(sBuff, ValLenBint - 1)
+            NullTrim = Left(sBuff, offset - 1)
         End If
     End Function
 #End Region

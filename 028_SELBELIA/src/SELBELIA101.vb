@@ -31,7 +31,6 @@ Module SELBELIA101
 
     Public Sub Main()
 
-        Dim strSQL As String = String.Empty   'SQL文
         Dim strErrMsg As String = String.Empty                      'ADO関数のエラーメッセージ
         Dim strErrMsg2 As String = String.Empty
         Dim strErr As String = String.Empty
@@ -44,12 +43,12 @@ Module SELBELIA101
         On Error GoTo ERROR_EXIT
 
         '文字化け防止
-        Dim dtfi As New CultureInfo("ja-JP", False)
+        Dim ci As New CultureInfo("ja-JP", False)
         ' Dates are turned into SQL text through the current culture. Fixing ja-JP with the
         ' Gregorian calendar, and with user overrides off, keeps that text the same on every
         ' machine; 2018/3/31 becomes "2018/03/31".
-        dtfi.DateTimeFormat.Calendar = New GregorianCalendar
-        System.Threading.Thread.CurrentThread.CurrentCulture = dtfi
+        ci.DateTimeFormat.Calendar = New GregorianCalendar
+        System.Threading.Thread.CurrentThread.CurrentCulture = ci
 
         ' GetProcessesByName includes this process, so a count above one means another copy with
         ' the same process name is already running. End then quits at once, with no log entry and
@@ -64,8 +63,7 @@ Module SELBELIA101
         'ＤＢインスタンス生成
         m_objADOCn = New ADODB.Connection
         'ＤＢオープン
-        strSQL = m_connString
-        m_objADOCn.Open(strSQL)
+        m_objADOCn.Open(m_connString)
         'エラーの場合
         If Err.Number <> 0 Then
             AP_end("異常終了：ＯＤＢＣのＤＳＮ情報が取得できません。", 1)

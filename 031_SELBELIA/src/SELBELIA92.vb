@@ -29,7 +29,7 @@ Module SELBELIA92
     ''' The field order follows the INSERT column order used by SetParamToCmd.
     ''' </summary>
     Public Structure ServiceSBT
-        Public strEexDllName As String
+        Public strExeDllName As String
         Public strVersion As String
         Public lngSeq As Long
         Public strAppName As String
@@ -37,7 +37,7 @@ Module SELBELIA92
         Public strIntRoDate As String
         Public strText As String
         Public Sub New(ExeDllName As String, Version As String, Seq As Long, AppName As String, ReleaseDate As String, IntRoDate As String, Text As String)
-            strEexDllName = ExeDllName
+            strExeDllName = ExeDllName
             strVersion = Version
             lngSeq = Seq
             strAppName = AppName
@@ -230,7 +230,7 @@ Module SELBELIA92
     Private Sub SetParamToCmd(ByVal cmd As OdbcCommand, ByVal sbt As ServiceSBT)
 
         'フィールドに対するパラメータの値を設定
-        cmd.Parameters.Item("EXEDLLNAME").Value = sbt.strEexDllName
+        cmd.Parameters.Item("EXEDLLNAME").Value = sbt.strExeDllName
         cmd.Parameters.Item("VERSION").Value = sbt.strVersion
         cmd.Parameters.Item("SEQ").Value = sbt.lngSeq
         cmd.Parameters.Item("APPNAME").Value = sbt.strAppName
