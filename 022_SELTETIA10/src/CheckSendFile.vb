@@ -239,13 +239,13 @@ Option Explicit On
         mstrChkFile = Right(mstrPath_ChkFile, Len(mstrPath_ChkFile) - InStrRev(mstrPath_ChkFile, "\"))
         mstrPath_ErrListFile = pstrErrListFile
         mstrErrListFile = Right(mstrPath_ErrListFile, Len(mstrPath_ErrListFile) - InStrRev(mstrPath_ErrListFile, "\"))
-        Dim Work As Integer
+        Dim intAppPathLen As Integer
         ' The application path is the part of the error list path before "\FileS\Work\", matched
         ' without regard to case. Example: "C:\Sys\FileS\Work\E.csv" gives "C:\Sys". When the
         ' marker is missing or at the very start, the path stays empty.
-        Work = InStrRev(UCase(mstrPath_ErrListFile), UCase("\FileS\Work\")) - 1
-        If Work > 0 Then
-            gstrAppPath = Left(mstrPath_ErrListFile, Work)
+        intAppPathLen = InStrRev(UCase(mstrPath_ErrListFile), UCase("\FileS\Work\")) - 1
+        If intAppPathLen > 0 Then
+            gstrAppPath = Left(mstrPath_ErrListFile, intAppPathLen)
         End If
 
         'バッチ処理開始ログ
@@ -800,9 +800,9 @@ mfncChkRec_Err:
         ' True.
         On Error GoTo mfncChkCtrlRec_Err
 
-        Dim recFlg As Boolean
-        Dim intBlankCnt As Short      '設定ありと判定した項目の数（事業所、都道府県、市町村のブランクのチェック用）
-        Dim csvFlg As Boolean         '数字項目の事業所番号がゼロの場合
+        Dim blnYMBlank As Boolean
+        Dim intSetCnt As Short      '設定ありと判定した項目の数（事業所、都道府県、市町村のブランクのチェック用）
+        Dim blnJigyoshoZero As Boolean         '数字項目の事業所番号がゼロの場合
 
         mfncChkCtrlRec = False
 
@@ -877,20 +877,20 @@ mfncChkRec_Err:
                 ' empty and prefecture "13" passes.
                 If gfncLenB(.strShichosonNo) > 6 Then
                     '長さエラーの場合
-                    intBlankCnt = intBlankCnt + 1
+                    intSetCnt = intSetCnt + 1
                     If Not mfncOutData(mlngLineCnt, .strShichosonNo, SHICHOSONNO_NAME, "003", mstrLine) Then
                         Exit Function
                     End If
                 Else
                     If gfncChkNum(.strShichosonNo, "") = False Then
                         '数値エラーの場合
-                        intBlankCnt = intBlankCnt + 1
+                        intSetCnt = intSetCnt + 1
                         If Not mfncOutData(mlngLineCnt, .strShichosonNo, SHICHOSONNO_NAME, "004", mstrLine) Then
                             Exit Function
                         End If
                     Else
                         If CDbl(.strShichosonNo) > 0 Then
-                            intBlankCnt = intBlankCnt + 1
+                            intSetCnt = intSetCnt + 1
                             ' A set municipality number must be exactly 6 bytes, so "12345" fails
                             ' with 003.
                             If gfncLenB(.strShichosonNo) <> 6 Then
@@ -905,34 +905,34 @@ mfncChkRec_Err:
             End If
 
             '事業所番号のチェック
-            csvFlg = False
+            blnJigyoshoZero = False
             ' A numeric office number equal to zero is treated as blank. "0000000000" is not
             ' checked further and does not count as set.
             If IsNumeric(.strJigyoshoNo) Then
                 If CDbl(.strJigyoshoNo) = 0 Then
-                    csvFlg = True
+                    blnJigyoshoZero = True
                 End If
             End If
 
-            If .strJigyoshoNo.Equals(String.Empty) OrElse csvFlg Then
+            If .strJigyoshoNo.Equals(String.Empty) OrElse blnJigyoshoZero Then
                 ';ブランクチェックの為の処理
             Else
                 If gfncLenB(.strJigyoshoNo) > 10 Then
                     '長さエラーの場合
-                    intBlankCnt = intBlankCnt + 1
+                    intSetCnt = intSetCnt + 1
                     If Not mfncOutData(mlngLineCnt, .strJigyoshoNo, JIGYOSYONO_NAME, "003", mstrLine) Then
                         Exit Function
                     End If
                 Else
                     If gfncChkKes(.strJigyoshoNo) = False Then
                         '全桁数字チェックエラーの場合
-                        intBlankCnt = intBlankCnt + 1
+                        intSetCnt = intSetCnt + 1
                         If Not mfncOutData(mlngLineCnt, .strJigyoshoNo, JIGYOSYONO_NAME, "006", mstrLine) Then
                             Exit Function
                         End If
                     Else
                         If CDbl(.strJigyoshoNo) > 0 Then
-                            intBlankCnt = intBlankCnt + 1
+                            intSetCnt = intSetCnt + 1
                             ' A set office number must be exactly 10 bytes.
                             If (gfncLenB(.strJigyoshoNo) <> 10) Then
                                 '長さエラーの場合
@@ -951,20 +951,20 @@ mfncChkRec_Err:
             Else
                 If gfncLenB(.strTodoufukenNo) > 2 Then
                     '長さエラーの場合
-                    intBlankCnt = intBlankCnt + 1
+                    intSetCnt = intSetCnt + 1
                     If Not mfncOutData(mlngLineCnt, .strTodoufukenNo, TODOUFUKENNO_NAME, "003", mstrLine) Then
                         Exit Function
                     End If
                 Else
                     If gfncChkNum(.strTodoufukenNo, "") = False Then
                         '数値エラーの場合
-                        intBlankCnt = intBlankCnt + 1
+                        intSetCnt = intSetCnt + 1
                         If Not mfncOutData(mlngLineCnt, .strTodoufukenNo, TODOUFUKENNO_NAME, "004", mstrLine) Then
                             Exit Function
                         End If
                     Else
                         If CDbl(.strTodoufukenNo) > 0 Then
-                            intBlankCnt = intBlankCnt + 1
+                            intSetCnt = intSetCnt + 1
                             If gfncLenB(.strTodoufukenNo) <> 2 Then
                                 '長さエラーの場合
                                 If Not mfncOutData(mlngLineCnt, .strTodoufukenNo, TODOUFUKENNO_NAME, "003", mstrLine) Then
@@ -986,7 +986,7 @@ mfncChkRec_Err:
             End If
 
             '事業所番号、都道府県番号、市町村番号のブランクチェック
-            If intBlankCnt <> 1 Then
+            If intSetCnt <> 1 Then
                 'ブランクエラーの場合
                 If Not mfncOutData(mlngLineCnt, .strShichosonNo, SHICHOSONNO_NAME, "013", mstrLine) Then
                     Exit Function
@@ -1016,20 +1016,20 @@ mfncChkRec_Err:
             End If
 
             '処理対象年月のチェック
-            recFlg = False
+            blnYMBlank = False
             ' An empty value, or an all-zero value of up to 6 bytes, counts as missing (002). Any
             ' other value must be 6 bytes ("12345" gives 003) and pass gfncChkDate (015).
             If .strSyoritaisyouYM = "" Then
-                recFlg = True
+                blnYMBlank = True
             Else
                 If gfncLenB(.strSyoritaisyouYM) <= 6 And gfncChkNum(.strSyoritaisyouYM, "") = True Then
                     If CDbl(.strSyoritaisyouYM) = 0 Then
-                        recFlg = True
+                        blnYMBlank = True
                     End If
                 End If
             End If
 
-            If recFlg Then
+            If blnYMBlank Then
                 '必須エラーの場合
                 If Not mfncOutData(mlngLineCnt, .strSyoritaisyouYM, SYORITAISYOUYM_NAME, "002", mstrLine) Then
                     Exit Function
@@ -1120,7 +1120,7 @@ mfncChkCtrlRec_Err:
             strRecSbt = "00"
         Else
             'レコード種別の読込
-            strRecSbt = gfncGetItem(mstrLine, CInt(mKSkbtNo.strRecSbtPos) + 2 - 1, False)
+            strRecSbt = gfncGetItem(mstrLine, CInt(mKSkbtNo.strRecSbtPos) + KOUKAN_NO - 1, False)
             ' Table positions are turned into field indexes by adding 1, so position 1 reads field
             ' index 2 and position 3 reads index 4. Index 0 is the record type and index 1 the
             ' record number. The same mapping is used for every position read from the tables.
@@ -1185,7 +1185,7 @@ mfncChkCtrlRec_Err:
                 ' Only the year and month are taken and day 01 is added, so both "YYYYMMDD" and
                 ' "YYYYMM" become "YYYYMM01". A result that is not a date falls back to 99999999.
                 ' Subtype n uses entry n-1 of the KJNDATEPOS list.
-                strKjnDate = gfncGetItem(mstrLine, CInt(strKjnDatePos) + 2 - 1, False)
+                strKjnDate = gfncGetItem(mstrLine, CInt(strKjnDatePos) + KOUKAN_NO - 1, False)
                 '年月に日付"01"を付加する
                 strKjnDate = Left(strKjnDate, 6) & "01"
                 '日付として不正な場合
@@ -1300,7 +1300,7 @@ mfncChkDataRec_Err:
         Dim intCntColum As Short
         Dim blnFlag As Boolean
         Dim i As Short
-        Dim pguri As Boolean
+        Dim blnChk As Boolean
         Dim strItemFrom As String
         Dim strItemTo As String
         Dim strChkNum As String
@@ -1309,13 +1309,13 @@ mfncChkDataRec_Err:
         Dim strchk2 As String
         Dim intCnt2 As Short
         Dim intCnt3 As Short
-        Dim strRecSbtPos As String
+        Dim strRFtnKbn As String
 
         '戻り値（エラーの場合は-1、チェックエラーの場合は1、正常の場合は0）
         mfncChkDataRecItem = -1
 
         'データレコードの項目内容の取得
-        strData = gfncGetItem(mstrLine, CShort(mCheck.strItemPos) + 2 - 1, False)
+        strData = gfncGetItem(mstrLine, CShort(mCheck.strItemPos) + KOUKAN_NO - 1, False)
         strDataChk = strData
 
         'ゼロ＝ブランク処理
@@ -1367,7 +1367,7 @@ mfncChkDataRec_Err:
                 blnFlag = False
                 ' The case field is compared with each code in CASECHKCD as an exact string. At
                 ' least one entry is compared even when the list is empty.
-                strDatCaseChk = gfncGetItem(mstrLine, CShort(mCheck.strCaseChkPos) + 2 - 1, False)
+                strDatCaseChk = gfncGetItem(mstrLine, CShort(mCheck.strCaseChkPos) + KOUKAN_NO - 1, False)
                 intCntColum = gfncGetCsvColCnt(mCheck.strCaseChkCD)
                 If intCntColum = 0 Then
                     intCntColum = 1
@@ -1471,7 +1471,7 @@ mfncChkDataRec_Err:
                         intCnt2 = 1
                     End If
                     For intCnt3 = 1 To intCnt2
-                        strDatCaseChk = gfncGetItem(mstrLine, CShort(gfncGetItem(strItemFrom, intCnt3 - 1, False)) + 2 - 1, False)
+                        strDatCaseChk = gfncGetItem(mstrLine, CShort(gfncGetItem(strItemFrom, intCnt3 - 1, False)) + KOUKAN_NO - 1, False)
                         If gfncGetItem(strFugo, intCnt3 - 1, False) = "1" Then
                             If strDatCaseChk <> gfncGetItem(strItemTo, intCnt3 - 1, False) Then
                                 blnFlag = False
@@ -1632,20 +1632,20 @@ mfncChkDataRec_Err:
             ' when it equals HANICHKREIGAI. Example with a range of 1 to 12 and exception 99: "99"
             ' passes and "13" gives 005.
             If Not gfncChkNum(strDataChk, "") Then
-                pguri = False
+                blnChk = False
             Else
                 If CDbl(strDataChk) < CDbl(mCheck.strHaniChkMin) Or CDbl(strDataChk) > CDbl(mCheck.strHaniChkMax) Then
-                    pguri = False
+                    blnChk = False
                     If Not mCheck.strHaniChkReigai = "" Then
                         If CDbl(strDataChk) = CDbl(mCheck.strHaniChkReigai) Then
-                            pguri = True
+                            blnChk = True
                         End If
                     End If
                 Else
-                    pguri = True
+                    blnChk = True
                 End If
             End If
-            If pguri = False Then
+            If blnChk = False Then
                 '範囲外エラー
                 If mfncOutData(mlngLineCnt, strData, Trim(mCheck.strItemNm), "005", mstrLine) = False Then
                     Exit Function
@@ -1657,7 +1657,7 @@ mfncChkDataRec_Err:
 
         'コードチェック
         If strDataChk <> "" And mCheck.strCdChk <> "" Then
-            pguri = False
+            blnChk = False
             ' The value must equal one of the listed codes exactly as a string, so "1" does not
             ' match "01".
             intCntColum = gfncGetCsvColCnt(mCheck.strCdChk)
@@ -1666,12 +1666,12 @@ mfncChkDataRec_Err:
             End If
             For i = 1 To intCntColum
                 If strDataChk = gfncGetItem(mCheck.strCdChk, i - 1, False) Then
-                    pguri = True
+                    blnChk = True
                     Exit For
                 End If
             Next
 
-            If Not pguri Then
+            If Not blnChk Then
                 'コード値エラー
                 If mfncOutData(mlngLineCnt, strData, Trim(mCheck.strItemNm), "006", mstrLine) = False Then
                     Exit Function
@@ -1718,7 +1718,7 @@ mfncChkDataRec_Err:
             End If
             For i = 1 To intCntColum
                 strChkNum = gfncGetItem(mCheck.strCompareChk, i - 1, False)
-                strDataSrc = gfncGetItem(mstrLine, CShort(strChkNum) + 2 - 1, False)
+                strDataSrc = gfncGetItem(mstrLine, CShort(strChkNum) + KOUKAN_NO - 1, False)
                 If strDataChk = String.Empty Or strDataChk = Nothing Then
                     strDataChk = "0"
                 End If
@@ -1762,8 +1762,8 @@ mfncChkDataRec_Err:
         If strDataChk <> "" And mCheck.strRFTNGakuChk <> "" Then
             ' The kind comes from the field at RFTNGAKUCHK plus one. CInt on a non-numeric item
             ' goes to the handler and returns -1.
-            strRecSbtPos = gfncGetItem(mstrLine, CShort(mCheck.strRFTNGakuChk) + 2 - 1, False)
-            Select Case mfncChkRFtnGaku(strRecSbtPos, CInt(strDataChk))
+            strRFtnKbn = gfncGetItem(mstrLine, CShort(mCheck.strRFTNGakuChk) + KOUKAN_NO - 1, False)
+            Select Case mfncChkRFtnGaku(strRFtnKbn, CInt(strDataChk))
                 Case -1
                     Exit Function
                 Case 1
@@ -1895,7 +1895,7 @@ mfncChkEndRec_Err:
 
             'ソートする
             dv.Sort = "ErrLine Asc"
-            Dim ii_PrintPageCnt As Integer = 0
+            Dim intLineCnt As Integer = 0
             Dim intLineCnt_ChkData As Integer = 0
             Dim intErrCntLine As Integer = 0
             Dim intRowCnt_Next As Integer
@@ -1904,15 +1904,15 @@ mfncChkEndRec_Err:
             For i = 0 To intRowCnt_Next - 1
 
                 intErrCntLine = intErrCntLine + 1
-                ii_PrintPageCnt = ii_PrintPageCnt + 1
+                intLineCnt = intLineCnt + 1
                 ' The counter cycles from 1 to 18, so a page header goes before rows 1, 19, 37 and
                 ' so on of each group. Each page holds 18 error rows, and each group starts on a
                 ' new page. Page numbers carry on from one group to the next.
-                If ii_PrintPageCnt = 19 Then
-                    ii_PrintPageCnt = 1
+                If intLineCnt = 19 Then
+                    intLineCnt = 1
                 End If
 
-                If ii_PrintPageCnt = 1 Then
+                If intLineCnt = 1 Then
                     'ページ数のカウント
                     mintPageCnt = mintPageCnt + 1
                     strData = ""
@@ -2362,7 +2362,7 @@ mfncChkRecCnt_Err:
             Exit Function
         Else
             '制御レコード
-            If pstrRecSyubetu = "1" Then
+            If pstrRecSyubetu = REC_SYUBETU_CTRL Then
                 ' This sets the expected number from the control record. mfncChkRec adds 1 for
                 ' every non-blank line before it checks that line, whatever the line's type.
                 ' Example: a control record numbered 1 means the next non-blank line must carry 2

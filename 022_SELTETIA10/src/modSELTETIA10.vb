@@ -55,7 +55,7 @@ Public Module modSELTETIA10
     ''' Only gsubErrProc sets this to True and only gfncStartBat clears it, so callers can poll it
     ''' after any step to stop the batch.
     ''' </summary>
-    Public gblnAbEndFlg As Boolean '//エラーフラグ ※1/16
+    Public gblnAbEndFlg As Boolean '//エラーフラグ
 
     ''' <summary>
     ''' gstrAppPath must be set before this call. The System\Log folder under it must already exist,
@@ -207,7 +207,7 @@ Err_P:
     ''' </summary>
     Public Sub gsubErrProc(ByVal pProcNm As String, ByVal pMsg As String, Optional ByVal pLogSW As String = "")
 		'   ===============================================================================
-        '   引数      : ※1/16 0000346対応
+        '   引数      :
 		' エラーハンドラの設定
 		On Error Resume Next
 
@@ -353,8 +353,8 @@ Err_P:
 
 		Dim strNum As String ' チェック用変数
 		Dim lngLen As Integer ' 文字列の長さ
-		Dim lngLen_2 As Integer ' チェック用ループ変数
-        Dim intPos As Integer ' チェック位置
+		Dim lngPos As Integer ' チェック用ループ変数
+        Dim intAsc As Integer ' チェック文字コード
 
 
         On Error GoTo Err_P
@@ -374,21 +374,21 @@ Err_P:
         ' **********************************************************************
         ' パラメータに数値だけの文字列が入っているかをチェック
         ' **********************************************************************
-        For lngLen_2 = 1 To lngLen
+        For lngPos = 1 To lngLen
 
             ' Asc gives the ANSI code, so a double-byte character never falls in the digit range.
-            intPos = Asc(Mid(strNum, lngLen_2, 1))
+            intAsc = Asc(Mid(strNum, lngPos, 1))
 
-            If intPos >= 48 And intPos <= 57 Then
-            ElseIf intPos = 45 Then
+            If intAsc >= 48 And intAsc <= 57 Then
+            ElseIf intAsc = 45 Then
                 ' A minus anywhere but the first character fails the check, for example "12-3".
-                If lngLen_2 <> 1 Then
+                If lngPos <> 1 Then
                     Exit Function
                 End If
             Else
                 Exit Function
             End If
-        Next lngLen_2
+        Next lngPos
 
         ' **********************************************************************
 		' マイナス値は認めない
