@@ -229,11 +229,11 @@ Imports System.Globalization
         mstrErrListFile = Right(mstrPath_ErrListFile, Len(mstrPath_ErrListFile) - InStrRev(mstrPath_ErrListFile, "\"))
 
         ' The application path is everything before the "\MyNumber\" folder, matched without
-        ' regard to case. For "D:\App\MyNumber\x.csv" tmp is 6, giving "D:\App". If the folder is
-        ' absent, tmp is -1 and the path stays empty.
-        Dim tmp As Integer = InStrRev(UCase(mstrPath_ErrListFile), UCase("\MyNumber\")) - 1
-        If tmp > 0 Then
-            gstrAppPath = Left(mstrPath_ErrListFile, tmp)
+        ' regard to case. For "D:\App\MyNumber\x.csv" intAppPathLen is 6, giving "D:\App". If the
+        ' folder is absent, intAppPathLen is -1 and the path stays empty.
+        Dim intAppPathLen As Integer = InStrRev(UCase(mstrPath_ErrListFile), UCase("\MyNumber\")) - 1
+        If intAppPathLen > 0 Then
+            gstrAppPath = Left(mstrPath_ErrListFile, intAppPathLen)
         End If
 
         gstrUserID = pstrUserID
@@ -500,11 +500,11 @@ ExitSub:
                 If Not mfncOutData(mlngLineCnt, mstrCurRecSyubetu, RECSYUBETU_NAME, "002", mstrLine) Then
                     Exit Function
                 End If
-            Case "1"
+            Case REC_SYUBETU_CTRL
                 If Not mfncChkCtrlRec() Then
                     Exit Function
                 End If
-            Case "2"
+            Case REC_SYUBETU_DATA
                 ' These checks are skipped while mblnDataSbtErrFlg is set, and each control record
                 ' clears the flag.
                 If Not mblnDataSbtErrFlg Then
@@ -512,7 +512,7 @@ ExitSub:
                         Exit Function
                     End If
                 End If
-            Case "3"
+            Case REC_SYUBETU_END
                 If Not mblnDataSbtErrFlg Then
                     If Not mfncChkEndRec() Then
                         Exit Function
@@ -1457,7 +1457,6 @@ ExitFunction:
 
         End Select
 
-        '2020,11,10,追加,ステップAの改修策DB.xlsx START
         '必須チェック（２）の拡張（　　　<必須チェック条件2>　　　）
         '必須チェック２の条件が設定されている場合
         If mCheck.strHissuChk2 <> "" Then
@@ -1538,7 +1537,6 @@ ExitFunction:
                 End If
             Next l
         End If
-        '2020,11,10,追加,ステップAの改修策DB.xlsx  END
 
         If strSvcData <> "" And mCheck.strKetaChkMin <> "" And mCheck.strKetaChkMax <> "" Then
             ' The length rule applies only when both bounds are set, and it uses the value after
@@ -1802,7 +1800,7 @@ ExitFunction:
         Dim strHenshu As String
         Dim strWork As String
         Dim strErrName As String
-        Dim intCnt As Long
+        Dim intLineCnt_ChkData As Long
         Dim intLineCnt As Long
         Dim drd0060 As DataRow
         Dim idx As Long
@@ -1875,7 +1873,7 @@ ExitFunction:
             view.Sort = "ErrLine Asc"
 
             intLineCnt = 0
-            intCnt = 0
+            intLineCnt_ChkData = 0
             lngCnt = 0
             For idx = 0 To view.Count - 1
                 lngCnt = lngCnt + 1
@@ -1899,9 +1897,9 @@ ExitFunction:
                 ' The view is sorted by line, so counting changes of ErrLine gives the number of
                 ' distinct lines with errors. A line with three entries counts once. The final log
                 ' reports this total, so it has to run after the type-2 flush.
-                If lngCnt = 1 Or view(idx)("ErrLine") <> intCnt Then
+                If lngCnt = 1 Or view(idx)("ErrLine") <> intLineCnt_ChkData Then
                     mlngChkErrLineCnt = mlngChkErrLineCnt + 1
-                    intCnt = CType(view(idx)("ErrLine"), Long)
+                    intLineCnt_ChkData = CType(view(idx)("ErrLine"), Long)
                 End If
 
             Next
@@ -2366,7 +2364,7 @@ ExitFunction:
 
         ' A control record only sets the sequence. Data and end records must equal the counter
         ' that mfncChkRec has already advanced. Example: control 1, data 2 and 3, end 4.
-        If pstrRecSyubetu = "1" Then
+        If pstrRecSyubetu = REC_SYUBETU_CTRL Then
             mlngRecNoCnt = CType(pstrRecNo, Integer)
         Else
             If CType(pstrRecNo, Integer) <> mlngRecNoCnt Then
