@@ -433,7 +433,7 @@ ErrorHandler:
                         Loop
 
                         'レコード識別子 + データ種別コード
-                        SIKIBETU = CStr(StrConv(CVDATA(ccnt), vbUpperCase))
+                        SIKIBETU = StrConv(CVDATA(ccnt), vbUpperCase)
                         ' CVDATA(ccnt) is the identifier field after the common detail items. The
                         ' data kind is two fields later for the 111x, 113x and 114x groups and one
                         ' field later otherwise. The item loop below starts again at the
@@ -487,7 +487,7 @@ ErrorHandler:
                                 DATASBT = "D1"
                         End Select
 
-                        DATASBT = CStr(StrConv(DATASBT, vbUpperCase))
+                        DATASBT = StrConv(DATASBT, vbUpperCase)
                         PS_Z_CV_DEFREAD_CVDATA()
                         icnt = 1
                         ' This runs mcnt + 2 items. An index with no definition line keeps type 0
