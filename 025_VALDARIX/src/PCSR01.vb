@@ -38,7 +38,7 @@ Module PCSR01
         ' slots 0 to 20. Each counted line adds at most a page row and its own row. A missing
         ' second value, or writing past the bound, ends at ERR_.
         Dim lngArrMax As Integer = CInt(Val(strArr(1))) * 2
-        ReDim g_strInputCsv(CInt(lngArrMax))
+        ReDim g_strInputCsv(lngArrMax)
 
         Const strCSV As String = "XML_ID=""PCSR01"" XML_File="            'ヘッダー　設定
 

@@ -49,7 +49,7 @@ Module PCSR04
         ' "a,b,20" gives slots 0 to 40. A missing third value, or writing past the bound, ends at
         ' ERR_.
         Dim lngArrMax As Integer = CInt(Val(strArr(2))) * 2
-        ReDim g_strInputCsv(CInt(lngArrMax))
+        ReDim g_strInputCsv(lngArrMax)
 
         Const strCSV As String = "XML_ID=""PCSR04"" XML_File="            'ヘッダー　設定
         Dim strLine As String           'データを取得する

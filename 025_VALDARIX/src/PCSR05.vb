@@ -50,7 +50,7 @@ Module PCSR05
         ' "a,b,20" gives slots 0 to 40. A missing third value, or writing past the bound, ends at
         ' ERR_.
         Dim lngArrMax As Integer = CInt(Val(strArr(2))) * 2
-        ReDim g_strInputCsv(CInt(lngArrMax))
+        ReDim g_strInputCsv(lngArrMax)
 
         Dim strLine As String                                     'データを取得する
         Dim strPCSR05_F_D01 As String                  'HEADER　タイプ

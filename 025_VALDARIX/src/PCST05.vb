@@ -104,7 +104,7 @@ Module PCST05
             g_strInputCsv = Nothing
             Return False
         End If
-        If CCA_KetasuChanage(g_strInputCsv, "0401") = False Then
+        If CCA_KetasuChanage(g_strInputCsv, KBN0401) = False Then
             g_strCsvD1 = Nothing
             g_strCsvD2 = Nothing
             g_strInputCsv = Nothing
@@ -129,7 +129,7 @@ ErrHandler:
         g_strCsvD1 = Nothing
         g_strCsvD2 = Nothing
         g_strInputCsv = Nothing
-        MsgBox("NEL10E9999:例外。" & vbCrLf & "Err.Number=" & CInt(Err.Number) & vbCrLf & "Err.Description=" & Err.Description, MsgBoxStyle.Critical, "明細書印刷システムエラー")
+        MsgBox("NEL10E9999:例外。" & vbCrLf & "Err.Number=" & Err.Number & vbCrLf & "Err.Description=" & Err.Description, MsgBoxStyle.Critical, "明細書印刷システムエラー")
         PrintLogEndErr("ＣＳＶファイルへインポート処理", "NEL10E9999", Err.Description)
         Exit Function
     End Function
@@ -170,7 +170,7 @@ ErrHandler:
         strSETNAMES = "VALDARIX_02_REPORTNAME" & "," & "VALDARIX_02_XMLFILE"
         ' Fields come back in the order requested, so field 0 is the report name and field 1 is
         ' the XML name.
-        strSETNAME = GetPageInfo(strSETNAMES, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0401")
+        strSETNAME = GetPageInfo(strSETNAMES, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", KBN0401)
         ' Returning Nothing leaves g_strXmlNm and g_strPageName as they were.
         If IsNothing(strSETNAME) Or strSETNAME = "" Then Return Nothing
         g_strXmlNm = CCA_EditMojiForCSV_Proc1(CCA_Split(strSETNAME, 1))

@@ -268,7 +268,7 @@ L0:
 
         Do
             If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-            g_strInputCsv(g_lngInpuNW) = CStr(g_strHead)
+            g_strInputCsv(g_lngInpuNW) = g_strHead
             g_lngInpuNW = g_lngInpuNW + 1
 
             lngPageNum = lngPageNum + 1     'ページ追加
@@ -277,25 +277,25 @@ L0:
             For lngCount = g_lngD1BG To g_lngD1NW - 1
                 '基本行を書き込む
                 If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-                g_strInputCsv(g_lngInpuNW) = CStr(g_strCsvD1(lngCount))
+                g_strInputCsv(g_lngInpuNW) = g_strCsvD1(lngCount)
                 g_lngInpuNW = g_lngInpuNW + 1
             Next
 
-            For lngCount = g_lngD2BG + lngTempNW To CInt(g_lngD2NW - 1)
+            For lngCount = g_lngD2BG + lngTempNW To g_lngD2NW - 1
                 ' On a new key from ChangePage, or once 31 breakdown rows are on the page, the row
                 ' is not written and the page is closed. ChangePage has already stored that row's
                 ' key, so on the next page the same row compares equal and is written first.
                 If ChangePage(g_strCsvD2(lngCount)) = False And lngReturnCount < 31 Then
                     '内訳行を書き込む（31行まで）
                     If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-                    g_strInputCsv(g_lngInpuNW) = CStr(g_strCsvD2(lngCount))
+                    g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngCount)
                     g_lngInpuNW = g_lngInpuNW + 1
                     lngTempNW = lngTempNW + 1
                     lngReturnCount = lngReturnCount + 1
                 ElseIf ChangePage(g_strCsvD2(lngCount)) = True And lngReturnCount = 0 Then
                     ' D2の１レコード目の場合、出力する
                     If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-                    g_strInputCsv(g_lngInpuNW) = CStr(g_strCsvD2(lngCount))
+                    g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngCount)
 
                     g_lngInpuNW = g_lngInpuNW + 1
                     lngTempNW = lngTempNW + 1
@@ -311,7 +311,7 @@ L0:
             If lngTempNW = g_lngD2NW - g_lngD2BG Then Exit Do
 
             If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-            g_strInputCsv(g_lngInpuNW) = CStr("T1") '見出し行
+            g_strInputCsv(g_lngInpuNW) = "T1" '見出し行
             g_lngInpuNW = g_lngInpuNW + 1
 
         Loop
@@ -321,7 +321,7 @@ L0:
         For lngCount = g_lngD1BG To g_lngD1NW - 1
             '最終の基本行を書き込む
             If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
-            g_strInputCsv(g_lngInpuNW) = CStr("T1" & Replace(g_strCsvD1(lngCount), "D1", "", 1, 1))
+            g_strInputCsv(g_lngInpuNW) = "T1" & Replace(g_strCsvD1(lngCount), "D1", "", 1, 1)
 
             g_lngInpuNW = g_lngInpuNW + 1
         Next

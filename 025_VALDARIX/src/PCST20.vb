@@ -139,7 +139,7 @@ Err_Renamed:
         g_strCsvD2 = Nothing
         g_strInputCsv = Nothing
         MsgBox("NEL10E9999:例外。" & vbCrLf & "Err.Number=" & CStr(Err.Number) & vbCrLf & _
-        "Err.Description=" & CStr(Err.Description), vbOKOnly + MsgBoxStyle.Critical, "明細書印刷システムエラー")
+        "Err.Description=" & Err.Description, vbOKOnly + MsgBoxStyle.Critical, "明細書印刷システムエラー")
 
         '例外が発生した時の処理
         PrintLogEndErr("ＣＳＶファイルへインポート処理", "NEL10E9999", Err.Description)
