@@ -526,7 +526,7 @@ L0:
         ' input order was.
         Dim strPageHead As String
         Dim lngPageSum As Integer
-        'P3.件数ログ
+        '件数ログ
         If DicPageHead.ContainsKey("E751J121") Then
             strPageHead = DicPageHead.Item("E751J121")
             If CInt(DicPageSum("E751J121")) > 0 Then

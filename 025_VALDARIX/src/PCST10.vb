@@ -12,8 +12,8 @@ Module PCST10
     Private g_lngD2BG As Integer             'データCSV格納カウンタb/g
     Private g_lngD1NW As Integer             'データCSV格納カウンタnow
     Private g_lngD2NW As Integer             'データCSV格納カウンタnow
-    Private Const E751 As String = "E751"   '#31madd 2011/12/30　サービス提供年月（様式9のタグは"E751"
-    Private Const J611 As String = "J611"   ' #48 2012/03/16 宣言追加
+    Private Const E751 As String = "E751"   'サービス提供年月（様式9のタグは"E751"
+    Private Const J611 As String = "J611"
     Private Const YOSHIKI As String = "0901"
     Private Const REPORTID As String = "PCST10"
     Private Const REPORTNM As String = "施設入所支援サービス提供実績記録票（様式９）"
@@ -37,16 +37,14 @@ Module PCST10
         Dim strTEKIYO As String
         Dim strPCST10_F_D01 As String
 
-        '#62 2012/05/24 Autocount機能
         Const strProgName As String = "ＣＳＶファイルへインポート処理"
         Const strCharErr2 As String = "NEL10E9999"
-        '#62 終了
 
         Dim i As Integer
         Call Inizialinfo()
 
         Dim arrMAX() As String
-        Dim g_strXmlID As String
+        Dim strXmlID As String
 
         ' strArrMax needs at least two comma-separated counts. Otherwise the next lines raise an
         ' error and the error handler runs.
@@ -57,7 +55,7 @@ Module PCST10
         ' This is only a starting capacity. Every write grows the array with ReDim Preserve when
         ' the index passes its bound.
         ReDim g_strInputCsv(CInt(Val(arrMAX(0) + Val(arrMAX(1))) * 2 + 3))
-        g_strXmlID = "XML_ID=""PCST10"" XML_File="""
+        strXmlID = "XML_ID=""PCST10"" XML_File="""
 
 
         '１行ずつデータをセットする
@@ -71,16 +69,13 @@ Module PCST10
                 strBUF3 = CCA_Split(str行, 2)
 
                 'サービス提供年月を見るニャー
-                '#31madd 2011/12/30　
                 If strBUF3 <> E751 Then
                     GoTo NextProc
                 End If
-                ' #48 2012/03/16　修正開始
                 strNYURYOKU = CCA_Split(str行, 3)
                 If strNYURYOKU <> J611 Then
                     GoTo NextProc
                 End If
-                ' #48 2012/03/16　修正終了
 
                 strBUF4 = CCA_Split(str行, 4)
                 strBUF9 = CCA_GetItem(str行, 9, True)
@@ -112,7 +107,7 @@ Module PCST10
                     ' written only once per run.
                     If boolFlg = False Then
                         'ヘッダを差し込む
-                        g_strInputCsv(g_lngInpuNW) = g_strXmlID & strXMLNM & """"
+                        g_strInputCsv(g_lngInpuNW) = strXmlID & strXMLNM & """"
                         g_lngInpuNW = g_lngInpuNW + 1
                         boolFlg = True
                     End If
@@ -206,7 +201,7 @@ Err_Renamed:
         strArray(4) = "日作成"
         strVALUE = Join(strArray, "")
 
-        strNENDO = GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0901")
+        strNENDO = GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", YOSHIKI)
 
         'リターン値の変更開始　2005/10/13
         If IsNothing(strNENDO) = True Or strNENDO = "" Then

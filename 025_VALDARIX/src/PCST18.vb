@@ -290,7 +290,7 @@ ErrTrap:
                 g_lngInpuNW = g_lngInpuNW + 1
             Next
 
-            'Phase5 D2のデータを記録する、前回のnwの後から、
+            'D2のデータを記録する、前回のnwの後から、
             ' ※D1の場所は26の場所
             For i = (g_lngD2BG + lngD2_nw) To g_lngD2NW - 1
                 '26の場所が前のページか判断する
