@@ -25,7 +25,7 @@ Module PCST03
 
     Private Const E751 As String = "E751"       '取り込み項目名
     Private Const J611 As String = "J611"       '帳票＿帳票No
-    Private Const b As String = "0301"          '取り込みデータ区分
+    Private Const C0301 As String = "0301"          '取り込みデータ区分
     Private Const dblQuote As String = """"     '二重引用符
 
     Private g_strPageName As String             '帳票名称
@@ -53,11 +53,11 @@ Module PCST03
 
         Dim strID As String                 '項目名のＩＤ
         Dim strSyubetsu As String
-        Dim strPageNo As String             'ページＮｏ
-        Dim strPageCode As String           'ページＣＯＤ
         Dim strDATAKBN As String            'データ区分
+        Dim strPageCode As String           'ページＣＯＤ
+        Dim strYousiki As String            '様式番号
 
-        Dim strRowNo As String
+        Dim strText As String
 
 
         ' 初期化
@@ -93,12 +93,12 @@ Module PCST03
             If strSyubetsu <> J611 Then Continue For
 
             'ページＮＯを取得
-            strPageNo = CCA_Split(strLine, 4)
-            strDATAKBN = CCA_GetItem(strLine, 9, True)
+            strDATAKBN = CCA_Split(strLine, 4)
+            strYousiki = CCA_GetItem(strLine, 9, True)
 
             '取込データ区分が"0301"の場合、取込順序と取込項目列を読む
             '取り込みデータ区分
-            If strDATAKBN <> b Then Continue For
+            If strYousiki <> C0301 Then Continue For
 
 
             ' A page "01" row after buffered rows starts a new group. The previous group must be
@@ -106,7 +106,7 @@ Module PCST03
             ' that header on every page of the old group.
             If g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG Then
 
-                If strPageNo = "01" Then
+                If strDATAKBN = "01" Then
 
                     '行ポインターのリセットTH挿入
                     Call Change()
@@ -115,7 +115,7 @@ Module PCST03
             End If
 
             '01ページの場合
-            If strPageNo = "01" Then
+            If strDATAKBN = "01" Then
                 'ヘッドデータの取得
                 strPageCode = CCA_Split(strLine, 5)
                 g_strHead = GetHeadInfo(strID, strSyubetsu, strPageCode)
@@ -140,9 +140,9 @@ Module PCST03
             End If
 
             'STEP2行を項目読み取り　給与データ作成
-            strRowNo = CCA_ChangeLineFirst(strPageNo, strLine)
+            strText = CCA_ChangeLineFirst(strDATAKBN, strLine)
             '給与・賞与明細書データファイルへインポートする
-            Call InSertDataToArr(strPageNo, strRowNo)
+            Call InSertDataToArr(strDATAKBN, strText)
         Next
 
         '給与データ作成
@@ -159,7 +159,7 @@ Module PCST03
             Return False
         End If
 
-        If Not CCA_KetasuChanage(g_strInputCsv, b) Then
+        If Not CCA_KetasuChanage(g_strInputCsv, C0301) Then
             g_strCsvD1 = Nothing
             g_strCsvD2 = Nothing
             g_strInputCsv = Nothing
@@ -233,7 +233,7 @@ Err_Renamed:
         '日付処理
         strDate = CCA_GetWaNendo(CStr(Year(Date.Now))) & Month(Date.Now) & "月" & Day(Date.Now) & "日作成"
         Dim strSeq As String = "VALDARIX_02_REPORTNAME" & "," & "VALDARIX_02_XMLFILE"
-        strArrPageInfo = GetPageInfo(strSeq, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", b)
+        strArrPageInfo = GetPageInfo(strSeq, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0301)
         If IsNothing(strArrPageInfo) Or strArrPageInfo = "" Then
             Return Nothing
         Else

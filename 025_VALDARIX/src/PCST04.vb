@@ -26,7 +26,7 @@ Module PCST04
     Private g_strNenGatu As String
     Private Const E751 As String = "E751"
     Private Const J611 As String = "J611"
-    Private Const c As String = "0302"
+    Private Const C0302 As String = "0302"
     Private g_strPageName As String
     '*******************************************************************************
     ' 機能     : PCST04関数
@@ -48,9 +48,9 @@ Module PCST04
         Dim blnRet As Boolean
         Dim strBuf As String
         Dim strInfo As String
-        Dim strKOKANSIKIBETUKETA As String
-        Dim strTEKIYOU As String
-        Dim strBidCD As String
+        Dim strTEKIYO As String
+        Dim strKOKANSIKIBETU As String
+        Dim strNYURYOKUSIKIBETU As String
         Dim strRecLen As String
         Dim lngArrCount As Integer
         Dim lngArrMaxCnt() As String
@@ -76,19 +76,19 @@ Module PCST04
             ' Only lines whose first non-blank character is "2" are read; all others are skipped.
             If Left(LTrim(strInfo), 1) = "2" Then
                 'テーブル識別       (E751)
-                strTEKIYOU = CCA_Split(strInfo, 2)
-                If strTEKIYOU = E751 Then
+                strKOKANSIKIBETU = CCA_Split(strInfo, 2)
+                If strKOKANSIKIBETU = E751 Then
 
                     'レコード識別       (J611)
-                    strBidCD = CCA_Split(strInfo, 3)
-                    If strBidCD = J611 Then
+                    strNYURYOKUSIKIBETU = CCA_Split(strInfo, 3)
+                    If strNYURYOKUSIKIBETU = J611 Then
 
                         'レコード通番       (00001)
                         strBuf = CCA_Split(strInfo, 4)
 
                         'レコード長         (0302)
                         strRecLen = CCA_GetItem(strInfo, 9, True)
-                        If strRecLen = c Then
+                        If strRecLen = C0302 Then
 
                             ' Flush the previous group before GetHeadInfo replaces g_strHead,
                             ' because Change writes g_strHead as the header of each page of that
@@ -102,8 +102,8 @@ Module PCST04
 
                                 '項目情報テーブル(年度他)
                                 'KOKANSIKIBETU KETA N (01 ～ * )
-                                strKOKANSIKIBETUKETA = CCA_Split(strInfo, 5)
-                                g_strHead = GetHeadInfo(strTEKIYOU, strBidCD, strKOKANSIKIBETUKETA)
+                                strTEKIYO = CCA_Split(strInfo, 5)
+                                g_strHead = GetHeadInfo(strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO)
                                 ' The XML_ID line is written once, at index 0, using the file name
                                 ' that GetHeadInfo has just set.
                                 If g_lngInpuNW = 0 Then
@@ -148,7 +148,7 @@ Module PCST04
 
         ' 1.桁数変更
         '1.1 桁数を変更する
-        blnRet = CCA_KetasuChanage(g_strInputCsv, c)
+        blnRet = CCA_KetasuChanage(g_strInputCsv, C0302)
         ' Error
         If Not blnRet Then
             g_strCsvD1 = Nothing
@@ -237,7 +237,7 @@ err_exit:
         strPrintDate = String.Concat(strPrintDatemd)
 
         strXML = "VALDARIX_02_REPORTNAME" & "," & "VALDARIX_02_XMLFILE"
-        strReportNo = GetPageInfo(strXML, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", c)
+        strReportNo = GetPageInfo(strXML, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0302)
         ' Field 0 of the result is the page name and field 1 is the XML file name.
         If IsNothing(strReportNo) Or strReportNo = "" Then
             Return Nothing

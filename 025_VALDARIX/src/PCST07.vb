@@ -149,7 +149,7 @@ EndErr:
         ' Era year, month and day without zero padding, e.g. month 3, day 5 gives "3月5日作成".
         str作成年月日冒頭 = VALDARIX_COMFUNC.CCA_GetWaNendo(CStr(Year(Now))) & Month(Now) & "月" & Day(Now) & "日作成"
         strReportNM = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
-        strPageInfo = VALDARIX_COMFUNC.GetPageInfo(strReportNM, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0601")
+        strPageInfo = VALDARIX_COMFUNC.GetPageInfo(strReportNM, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", TEKIYO_CD)
         If IsNothing(strPageInfo) Or strPageInfo = "" Then
             GetHeadInfo = Nothing
             Exit Function

@@ -23,7 +23,7 @@ Module PCST08
         ' Any runtime error shows a message box, is logged, frees the arrays and returns False.
         On Error GoTo ErrorProc
         Call Inizialinfo()
-        Dim strLeft As String, strKOKANSIKIBETU As String, strNYURYOKUSIKIBETU As String
+        Dim strLine As String, strKOKANSIKIBETU As String, strNYURYOKUSIKIBETU As String
         Dim strTEKIYO As String, strPCST08_F_D01 As String, strText As String
         Dim strKEY As String
         Dim strArr() As String = Split(strArrMax, ",")
@@ -34,25 +34,25 @@ Module PCST08
         ReDim g_strInputCsv(CInt(Val(CStr(CDbl(strArr(0)) + Val(strArr(1)))) * 2 + 3))
         strKEY = "XML_ID=""PCST08"" XML_File="""
         For lngCnt As Integer = 0 To UBound(arr)
-            strLeft = arr(lngCnt)
+            strLine = arr(lngCnt)
             ' Only records whose first non-space character is "2" are used.
-            If Left(LTrim(strLeft), 1) <> "2" Then
+            If Left(LTrim(strLine), 1) <> "2" Then
                 Continue For
             End If
-            strKOKANSIKIBETU = CCA_Split(strLeft, 2)
+            strKOKANSIKIBETU = CCA_Split(strLine, 2)
             If strKOKANSIKIBETU <> E751 Then
                 Continue For
             End If
-            strNYURYOKUSIKIBETU = CCA_Split(strLeft, 3)
+            strNYURYOKUSIKIBETU = CCA_Split(strLine, 3)
             If strNYURYOKUSIKIBETU <> J611 Then
                 Continue For
             End If
-            strPCST08_F_D01 = CCA_Split(strLeft, 4)
+            strPCST08_F_D01 = CCA_Split(strLine, 4)
             ' Only service type 0701 is kept.
-            If CCA_GetItem(strLeft, 9, True) <> "0701" Then
+            If CCA_GetItem(strLine, 9, True) <> C0701 Then
                 Continue For
             End If
-            strTEKIYO = CCA_Split(strLeft, 5)
+            strTEKIYO = CCA_Split(strLine, 5)
             ' The flush must run before GetHeadInfo below, because Change pages the buffered group
             ' with the current g_strHead. The new "01" record then replaces it for the next group.
             If ((g_lngD1NW > g_lngD1BG) Or (g_lngD2NW > g_lngD2BG)) And (strPCST08_F_D01 = "01") Then
@@ -80,7 +80,7 @@ Module PCST08
                     boolFlg = True
                 End If
             End If
-            strText = CCA_ChangeLineFirst(strPCST08_F_D01, strLeft)
+            strText = CCA_ChangeLineFirst(strPCST08_F_D01, strLine)
             Call InSertDataToArr(strPCST08_F_D01, strText)
         Next
         ' Flushes the last group. When no record matched, nothing is paged.
@@ -141,7 +141,7 @@ ErrorProc:
         strDate = CCA_GetWaNendo(CStr(Year(Now))) & Month(Now) &
                   "月" & Day(Now) & "日作成"
         strKEYNM1 = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
-        strGETNM01 = GetPageInfo(strKEYNM1, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0701")
+        strGETNM01 = GetPageInfo(strKEYNM1, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0701)
         If (IsNothing(strGETNM01)) Or (strGETNM01 = "") Then
             Return (Nothing)
         Else

@@ -13,7 +13,7 @@ Module PCST09
     '1．レコード型名を参照するための定数　※変更時は桁（開始、長さ）を中心に見直しの必要あり
     Private Const E751 As String = "E751"        '年月
     Private Const J611 As String = "J611"        '事業所
-    Private Const h As String = "0801"           '帳票種類
+    Private Const C0801 As String = "0801"           '帳票種類
     '消すなよ！††††††††††††††††††††††††††††††††††††††††††
     Const REPORTID As String = "PCST09"    ' 標準レイアウト ID
     Const REPORTNM As String = "共同生活介護サービス提供実績記録票（様式８）"    ' 標準レイアウト名称
@@ -54,9 +54,9 @@ Module PCST09
         ReDim g_strCsvD2(Val(rowcountmax(1)))  '1頁に付き、最大行数だけ確保
         ReDim g_strInputCsv((Val(rowcountmax(0) + Val(rowcountmax(1))) * 2) + 3)
 
-        strText = XMLID & "PCST09" & XMLFILE
+        strText = XMLID & REPORTID & XMLFILE
         For i = 0 To UBound(arr)
-            b_row = CStr(arr(i))
+            b_row = arr(i)
             ' Only rows whose first non-blank character is "2" are detail rows. The rest are
             ' skipped.
             If Left(LTrim(b_row), 1) <> "2" Then
@@ -81,7 +81,7 @@ Module PCST09
             strRecordType = CCA_Split(b_row, 4)
             strRcd = CCA_GetItem(b_row, 9, True)
 
-            If strRcd <> h Then GoTo nextrow
+            If strRcd <> C0801 Then GoTo nextrow
 
             TEKIYOU = CCA_Split(b_row, 5)   '項目２（摘要）の切り取り
             ' Buffered D1 or D2 rows belong to the previous form. A new "01" row flushes them
@@ -212,7 +212,7 @@ err_proc:
         Dim xmlAttr As String   '取得属性’
         xmlAttr = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
 
-        TmpStr = GetPageInfo(xmlAttr, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", h)
+        TmpStr = GetPageInfo(xmlAttr, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0801)
         ' An empty lookup makes FuncPCST09 stop and return False.
         If IsNothing(TmpStr) Or TmpStr = "" Then Return Nothing
         ' Field 1 of the lookup is the XML file name and field 0 is the report title.

@@ -216,7 +216,7 @@ ErrorHand:
         'POINT:VALDARIX_02_XMLFILE取得
         '----------------
         Dim strPageInfo As String
-        strPageInfo = VALDARIX_COMFUNC.GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "1101")
+        strPageInfo = VALDARIX_COMFUNC.GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C1101)
         ' Nothing or an empty result makes the caller stop the run. The module-level names keep
         ' their earlier values in that case.
         If IsNothing(strPageInfo) Or strPageInfo = "" Then

@@ -48,8 +48,8 @@ Module PCST21
         Inizialinfo()
         Dim strTempNo As String
 
-        Dim TYPE_HEAD As String
         Dim KOKANSIKIBETU As String
+        Dim NYURYOKUSIKIBETU As String
         Dim strBetu As String
         Dim strTekiyou As String
 
@@ -83,20 +83,20 @@ Module PCST21
             If Not (strBuff = B731) Then
                 Continue For
             Else
-                TYPE_HEAD = strBuff
+                KOKANSIKIBETU = strBuff
             End If
             'Ｗ入力識別
             strBuff = CCA_Split(strWk, 3)
             If Not (strBuff = K611) Then
                 Continue For
             Else
-                KOKANSIKIBETU = strBuff
+                NYURYOKUSIKIBETU = strBuff
             End If
 
             'Ｗ摘要情報区分
             '^指定された摘要区分を取得選択
             strBuff = CCA_GetItem(strWk, 9, True)
-            If Not (strBuff = "0101") Then
+            If Not (strBuff = C0101) Then
                 Continue For
             Else
                 strBetu = strBuff
@@ -116,7 +116,7 @@ Module PCST21
                 strTekiyou = CCA_Split(strWk, 5)
                 ' The header is rebuilt for every "01" row, so the title, file name and date come
                 ' from the latest group.
-                g_strHead = GetHeadInfo(TYPE_HEAD, KOKANSIKIBETU, strTekiyou)
+                g_strHead = GetHeadInfo(KOKANSIKIBETU, NYURYOKUSIKIBETU, strTekiyou)
 
                 ' The XML_ID line is written once, as the very first output line, using the file
                 ' name that GetHeadInfo has just set.

@@ -42,7 +42,7 @@ Module PCST22
 
     Private Const B731 As String = "B731"
     Private Const K611 As String = "K611"
-    Private Const j As String = "0201"
+    Private Const C0201 As String = "0201"
 
     Private g_strPageName As String
 
@@ -95,9 +95,9 @@ Module PCST22
             Dim strTenshu As String
             strTenshu = CCA_Split(strLine, 4)
 
-            Dim nyuryoku As String
-            nyuryoku = CCA_GetItem(strLine, 9, True)
-            If nyuryoku <> "0201" Then
+            Dim strYousiki As String
+            strYousiki = CCA_GetItem(strLine, 9, True)
+            If strYousiki <> C0201 Then
                 Continue For
             End If
 
@@ -217,15 +217,15 @@ ExitErr:
 
         'HEADER部の作成
         Dim tmpStr As String
-        Dim arrNyuryoku(4) As String
+        Dim arrDate(4) As String
         Dim strChohyoTime As String
         '帳票タイムスタンプ
-        arrNyuryoku(0) = CCA_GetWaNendo(Year(Now))
-        arrNyuryoku(1) = Month(Now)
-        arrNyuryoku(2) = "月"
-        arrNyuryoku(3) = Day(Now)
-        arrNyuryoku(4) = "日作成"
-        strChohyoTime = Join(arrNyuryoku, "")
+        arrDate(0) = CCA_GetWaNendo(Year(Now))
+        arrDate(1) = Month(Now)
+        arrDate(2) = "月"
+        arrDate(3) = Day(Now)
+        arrDate(4) = "日作成"
+        strChohyoTime = Join(arrDate, "")
 
 
 
@@ -233,7 +233,7 @@ ExitErr:
         Dim strXmlHead As String
 
         strXmlHead = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
-        tmpStr = GetPageInfo(strXmlHead, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", j)
+        tmpStr = GetPageInfo(strXmlHead, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0201)
 
         If IsNothing(tmpStr) Or tmpStr = "" Then
             Return Nothing

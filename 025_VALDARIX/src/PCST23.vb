@@ -151,16 +151,16 @@ ErrorHandle:                                                            '例外�
     End Sub
     Private Function GetHeadInfo(strKOKANSIKIBETU As String, strNYURYOKUSIKIBETU As String, strTEKIYO As String) As String
 
-        Dim strsql As String
+        Dim strHead As String
         Dim strDate As String
         Dim strPrintInfo As String
         strDate = VALDARIX_COMFUNC.CCA_GetWaNendo(CStr(Year(Now))) & CStr(Month(Now)) & "月" & CStr(Microsoft.VisualBasic.Day(Now)) & "日作成"
-        strPrintInfo = VALDARIX_COMFUNC.GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", "0301")
+        strPrintInfo = VALDARIX_COMFUNC.GetPageInfo("VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE", strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C0301)
         g_strXmlNm = VALDARIX_COMFUNC.CCA_EditMojiForCSV_Proc1(VALDARIX_COMFUNC.CCA_Split(strPrintInfo, 1))
         g_strPcst23Nm = VALDARIX_COMFUNC.CCA_EditMojiForCSV_Proc1(VALDARIX_COMFUNC.CCA_Split(strPrintInfo, 0))
         ' Page total and page number are appended later in PCST23_F_D02.
-        strsql = "H1," & Chr(34) & g_strPcst23Nm & Chr(34) & "," & Chr(34) & VALDARIX_COMFUNC.CCA_EditMojiForCSV_Proc1(strDate) & Chr(34)
-        GetHeadInfo = strsql
+        strHead = "H1," & Chr(34) & g_strPcst23Nm & Chr(34) & "," & Chr(34) & VALDARIX_COMFUNC.CCA_EditMojiForCSV_Proc1(strDate) & Chr(34)
+        GetHeadInfo = strHead
     End Function
     Private Sub InSertDataToArr(strPCST23_F_D01 As String, strText As String)
         ' Record types other than 01 and 02 are dropped.
