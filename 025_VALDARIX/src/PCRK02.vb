@@ -56,8 +56,8 @@ Module PCRK02
         Dim strText As String
         Dim i As Integer
         '様式種別
-        Dim strKarake As String
-        Dim strYousikiSyubetu As String
+        Dim strKokanSikibetu As String
+        Dim strNyuryokuSikibetu As String
         '項目種別
         Dim strPCRK02_F_D01 As String
         Dim strNW_XMLNM As String
@@ -87,15 +87,15 @@ Module PCRK02
 
             '[帳票制御情報]
             'データ区分・様式番号
-            strKarake = CCA_Split(strText, 2)
-            If (strKarake) <> E751 And (strKarake) <> B731 Then
+            strKokanSikibetu = CCA_Split(strText, 2)
+            If (strKokanSikibetu) <> E751 And (strKokanSikibetu) <> B731 Then
                 Continue For
             End If
 
             'データ区分・様式番号
-            strYousikiSyubetu = CCA_Split(strText, 3)
+            strNyuryokuSikibetu = CCA_Split(strText, 3)
             ' 334 or 436 以外の時
-            If (strYousikiSyubetu <> J421 And strYousikiSyubetu <> K421) Then
+            If (strNyuryokuSikibetu <> J421 And strNyuryokuSikibetu <> K421) Then
                 Continue For
             End If
 
@@ -111,7 +111,7 @@ Module PCRK02
                 End If
                 Dim strSI As String
                 strSI = CCA_Split(strText, 5)
-                g_strHead = GetHeadInfo(strKarake, strYousikiSyubetu, strSI)
+                g_strHead = GetHeadInfo(strKokanSikibetu, strNyuryokuSikibetu, strSI)
                 ' With no header for this record, the whole run fails and the buffered rows are
                 ' dropped.
                 If IsNothing(g_strHead) Or g_strHead = "" Then
@@ -293,10 +293,10 @@ err_exit:
         Dim cnt As Integer
         Dim D2_NowID As Integer
         Dim lJCount As Integer
-        Dim lngD1CNT As Integer
+        Dim lngPageCnt As Integer
 
         cnt = 0
-        lngD1CNT = 0
+        lngPageCnt = 0
         lJCount = 0
 
         'ヘッダー出力
@@ -306,7 +306,7 @@ err_exit:
             End If
             g_strInputCsv(g_lngInpuNW) = g_strHead
             g_lngInpuNW = g_lngInpuNW + 1
-            lngD1CNT = lngD1CNT + 1
+            lngPageCnt = lngPageCnt + 1
 
             For i = g_lngD1BG To g_lngD1NW - 1
                 If UBound(g_strInputCsv) < g_lngInpuNW Then
@@ -376,12 +376,12 @@ err_exit:
                 lngPage = 1
             End If
             If Left(g_strInputCsv(i), 2) = "H1" Then
-                g_strInputCsv(i) = g_strInputCsv(i) & "," & CStr(lngD1CNT) & "," & CStr(lngPage)
+                g_strInputCsv(i) = g_strInputCsv(i) & "," & CStr(lngPageCnt) & "," & CStr(lngPage)
                 lngPage = lngPage + 1
             End If
         Next
-        ' lngD1CNT counts pages written for this group. The run total goes to the log.
-        g_lngPageCount = g_lngPageCount + lngD1CNT
+        ' lngPageCnt counts pages written for this group. The run total goes to the log.
+        g_lngPageCount = g_lngPageCount + lngPageCnt
     End Sub
 
 

@@ -82,10 +82,10 @@ Module PCSM02
         On Error GoTo Err_Renamed
 
         Dim strSourceLine As String     '/* 読込んだファイル行              */
-        Dim strKaikei As String         '/* 会計年度                        */
-        Dim strTetuzuki As String       '/* 手続きコード                    */
-        Dim strNyuryoku As String       '/* 入力識別                        */
-        Dim strID As String             '/* 個別データID                    */
+        Dim strKokanSikibetu As String  '/* 交換識別                        */
+        Dim strNyuryokuSikibetu As String '/* 入力識別                      */
+        Dim strDataKbn As String        '/* データ区分                      */
+        Dim strTEKIYO As String         '/* 摘要                            */
         Call Inizialinfo()
         Dim existXML As String = "XML_ID=""PCSM02"" XML_File="
         Dim strMax As String = strArrMax
@@ -116,32 +116,32 @@ Module PCSM02
             End If
             '/*------------------------------*/
             '会計年度
-            strKaikei = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 2)
+            strKokanSikibetu = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 2)
 
-            If strKaikei <> E751 Then
+            If strKokanSikibetu <> E751 Then
                 Continue For
             End If
             '/*------------------------------*/
 
             '/*------------------------------*/
-            strTetuzuki = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 3)
+            strNyuryokuSikibetu = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 3)
             ' Only procedure codes J121, J131 and J221 are kept.
-            If strKaikei = E751 And strTetuzuki <> "J121" And strTetuzuki <> "J131" And strTetuzuki <> "J221" Then
+            If strKokanSikibetu = E751 And strNyuryokuSikibetu <> J121 And strNyuryokuSikibetu <> J131 And strNyuryokuSikibetu <> J221 Then
                 Continue For
             End If
             '/*------------------------------*/
             If (IsNothing(g_strKokanSikiBetu) Or g_strKokanSikiBetu = "") And (IsNothing(g_strNyuRyokuSikiBetu) Or g_strNyuRyokuSikiBetu = "") Then
 
                 ' The first accepted record sets the current report key.
-                g_strKokanSikiBetu = strKaikei
-                g_strNyuRyokuSikiBetu = strTetuzuki
+                g_strKokanSikiBetu = strKokanSikibetu
+                g_strNyuRyokuSikiBetu = strNyuryokuSikibetu
             End If
 
             '/*------------------------------*/
-            strNyuryoku = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 4)
+            strDataKbn = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 4)
 
             '/*------------------------------*/
-            If (g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG Or g_lngD3NW > g_lngD3BG Or g_lngD4NW > g_lngD4BG Or g_lngD5NW > g_lngD5BG) And strNyuryoku = "01" Then
+            If (g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG Or g_lngD3NW > g_lngD3BG Or g_lngD4NW > g_lngD4BG Or g_lngD5NW > g_lngD5BG) And strDataKbn = "01" Then
                 ' A new "01" record starts a new statement, so the lines collected for the
                 ' previous one are paged out first; this must run before the key check below so
                 ' those pages are counted under the previous report key.
@@ -151,19 +151,19 @@ Module PCSM02
 
             ' When the report key changes, the page count gathered so far is stored under the old
             ' key and counting restarts for the new one.
-            If g_strKokanSikiBetu <> strKaikei Or g_strNyuRyokuSikiBetu <> strTetuzuki Then
+            If g_strKokanSikiBetu <> strKokanSikibetu Or g_strNyuRyokuSikiBetu <> strNyuryokuSikibetu Then
                 '合計1ページ数を保存
                 GetDicPageSum()
-                g_strKokanSikiBetu = strKaikei
-                g_strNyuRyokuSikiBetu = strTetuzuki
+                g_strKokanSikiBetu = strKokanSikibetu
+                g_strNyuRyokuSikiBetu = strNyuryokuSikibetu
                 g_lngPageCount = 0
             End If
 
 
             'REPORT NAME
-            If strNyuryoku = "01" Then
-                strID = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 8)
-                g_strHead = GetHeadInfo(strKaikei, strTetuzuki, strID)
+            If strDataKbn = "01" Then
+                strTEKIYO = VALDARIX_COMFUNC.CCA_Split(strSourceLine, 8)
+                g_strHead = GetHeadInfo(strKokanSikibetu, strNyuryokuSikibetu, strTEKIYO)
 
                 ' The XML_ID line is written only once, as the very first output line; it relies
                 ' on g_strXmlNm, which GetHeadInfo has just set.
@@ -195,7 +195,7 @@ Module PCSM02
             '/*------------------------------*/
 
             '行データ詰め込む
-            Call InSertDataToArr(strNyuryoku, CCA_ChangeLineFirst(strNyuryoku, strSourceLine))
+            Call InSertDataToArr(strDataKbn, CCA_ChangeLineFirst(strDataKbn, strSourceLine))
 
         Next
         ' Pages out the lines of the last statement, which no following "01" record triggered.

@@ -55,7 +55,7 @@ Module PCST02
         Dim strReadLine As String
         Dim strD1 As String
         Dim strD2 As String
-        Dim intD1lngD1GyouCnn As String
+        Dim strDataKbn As String
         Dim strArr() As String
         Dim lngTh As Integer
         Dim strText As String
@@ -77,12 +77,12 @@ Module PCST02
                 strD2 = CCA_Split(strReadLine, 3)
                 If strD2 <> J611 Then Continue For
                 If CCA_GetItem(strReadLine, 9, True) <> C0201 Then Continue For
-                intD1lngD1GyouCnn = CCA_Split(strReadLine, 4)
+                strDataKbn = CCA_Split(strReadLine, 4)
 
                 If g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG Then
-                    If intD1lngD1GyouCnn = "01" Then Change()
+                    If strDataKbn = "01" Then Change()
                 End If
-                If intD1lngD1GyouCnn = "01" Then
+                If strDataKbn = "01" Then
                     Dim tekiyou As String = CCA_Split(strReadLine, 5)
                     g_strHead = GetHeadInfo(strD1, strD2, tekiyou)
 
@@ -105,8 +105,8 @@ Module PCST02
                         Exit Function
                     End If
                 End If
-                strText = CCA_ChangeLineFirst(intD1lngD1GyouCnn, strReadLine)
-                InSertDataToArr(intD1lngD1GyouCnn, strText)
+                strText = CCA_ChangeLineFirst(strDataKbn, strReadLine)
+                InSertDataToArr(strDataKbn, strText)
             End If
         Next
 

@@ -226,12 +226,12 @@ CCA_Err:
         Dim lngForJ As Integer
         Dim lngForK As Integer
         Dim lngD2C As Integer
-        Dim lngD1C As Integer
+        Dim lngPageCnt As Integer
         Dim lngHC As Integer
         Dim lngDC As Integer
-        Dim lngPageCount As Integer
+        Dim lngPageLine As Integer
         lngD2C = 0
-        lngD1C = 0
+        lngPageCnt = 0
         lngHC = 0
         lngDC = 0
 Nextp:
@@ -240,7 +240,7 @@ Nextp:
         End If
         g_strInputCsv(g_lngInpuNW) = g_strHead
         g_lngInpuNW = g_lngInpuNW + 1
-        lngD1C = lngD1C + 1
+        lngPageCnt = lngPageCnt + 1
         For lngForK = g_lngD1BG To (g_lngD1NW - 1)
             If UBound(g_strInputCsv) < g_lngInpuNW Then
                 ReDim Preserve g_strInputCsv(g_lngInpuNW)
@@ -252,28 +252,28 @@ Nextp:
             ' ChangePage stores the new key when it reports a change. So the line that forced the
             ' break compares as unchanged when the next page restarts the loop at it, and is
             ' placed first on that page.
-            If ChangePage(g_strCsvD2(lngForI)) = False And lngPageCount < 31 Then
+            If ChangePage(g_strCsvD2(lngForI)) = False And lngPageLine < 31 Then
                 If UBound(g_strInputCsv) < g_lngInpuNW Then
                     ReDim Preserve g_strInputCsv(g_lngInpuNW)
                 End If
                 g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngForI)
                 g_lngInpuNW = g_lngInpuNW + 1
                 lngD2C = lngD2C + 1
-                lngPageCount = lngPageCount + 1
-            ElseIf ChangePage(g_strCsvD2(lngForI)) = True And lngPageCount = 0 Then
+                lngPageLine = lngPageLine + 1
+            ElseIf ChangePage(g_strCsvD2(lngForI)) = True And lngPageLine = 0 Then
                 If UBound(g_strInputCsv) < g_lngInpuNW Then
                     ReDim Preserve g_strInputCsv(g_lngInpuNW)
                 End If
                 g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngForI)
                 g_lngInpuNW = g_lngInpuNW + 1
                 lngD2C = lngD2C + 1
-                lngPageCount = lngPageCount + 1
+                lngPageLine = lngPageLine + 1
             Else
-                lngPageCount = 0
+                lngPageLine = 0
                 Exit For
             End If
         Next
-        ' Lines left over mean another page is needed. lngD1C counts the pages of this group.
+        ' Lines left over mean another page is needed. lngPageCnt counts the pages of this group.
         If lngD2C <> g_lngD2NW - g_lngD2BG Then
             If UBound(g_strInputCsv) < g_lngInpuNW Then
                 ReDim Preserve g_strInputCsv(g_lngInpuNW)
@@ -298,11 +298,11 @@ Nextp:
                 lngHC = 1
             End If
             If Microsoft.VisualBasic.Left(g_strInputCsv(lngForI), 2) = "H1" Then
-                g_strInputCsv(lngForI) = g_strInputCsv(lngForI) & "," & lngD1C & "," & lngHC
+                g_strInputCsv(lngForI) = g_strInputCsv(lngForI) & "," & lngPageCnt & "," & lngHC
                 lngHC = lngHC + 1
             End If
         Next
-        g_lngPageCount = g_lngPageCount + lngD1C
+        g_lngPageCount = g_lngPageCount + lngPageCnt
     End Sub
     ''' <summary>
     ''' The break key is fields 2 and 4 to 8. The first call after a reset seeds the key and returns

@@ -65,9 +65,9 @@ Module PCST17
                             If IsNothing(g_Temp) Or g_Temp = "" Then
                                 g_Temp = strCODE
                             End If
-                            Dim TEKIYO As String = CCA_Split(strNewLine, 4)
+                            Dim strDataKbn As String = CCA_Split(strNewLine, 4)
 
-                            If (g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG) And TEKIYO = "01" Then
+                            If (g_lngD1NW > g_lngD1BG Or g_lngD2NW > g_lngD2BG) And strDataKbn = "01" Then
                                 Call Change()
                             End If
                             If g_Temp <> strCODE Then
@@ -78,9 +78,9 @@ Module PCST17
                                 g_lngPageCount = 0
                             End If
 
-                            If TEKIYO = "01" Then
-                                Dim FORMAT As String = CCA_Split(strNewLine, 5)
-                                g_strHead = GetHeadInfo(KOKANSIKIBETU, NYURYOKUSIKIBETU, FORMAT, strCODE)
+                            If strDataKbn = "01" Then
+                                Dim strTEKIYO As String = CCA_Split(strNewLine, 5)
+                                g_strHead = GetHeadInfo(KOKANSIKIBETU, NYURYOKUSIKIBETU, strTEKIYO, strCODE)
                                 If g_lngInpuNW = 0 Then
                                     If UBound(g_strInputCsv) < g_lngInpuNW Then
                                         ReDim Preserve g_strInputCsv(g_lngInpuNW)
@@ -97,7 +97,7 @@ Module PCST17
                                 End If
                             End If
 
-                            Call InSertDataToArr(TEKIYO, CCA_ChangeLineFirst(TEKIYO, strNewLine))
+                            Call InSertDataToArr(strDataKbn, CCA_ChangeLineFirst(strDataKbn, strNewLine))
                         End If
                     End If
                 End If

@@ -36,7 +36,7 @@ Module PCST24
         On Error GoTo Err_FuncPCST24
 
         Dim strArr() As String
-        Dim strName As String
+        Dim strLine As String
         Dim Str1 As String
         Dim Str2 As String '交換識別
         Dim Str3 As String '入力識別
@@ -59,16 +59,16 @@ Module PCST24
         Str7 = "XML_ID=""PCST24"" XML_File="
         '項目内容
         For i = 0 To UBound(arr)
-            strName = arr(i)
-            If Left$(LTrim(strName), 1) = "2" Then   ''1:ヘッダー　2:明細
+            strLine = arr(i)
+            If Left$(LTrim(strLine), 1) = "2" Then   ''1:ヘッダー　2:明細
                 '伝票識別ごとに追加
-                Str1 = VALDARIX_COMFUNC.CCA_Split(strName, 2)   '交換識別
+                Str1 = VALDARIX_COMFUNC.CCA_Split(strLine, 2)   '交換識別
                 If Str1 = B731 Then
-                    Str2 = VALDARIX_COMFUNC.CCA_Split(strName, 3)   '入力識別
+                    Str2 = VALDARIX_COMFUNC.CCA_Split(strLine, 3)   '入力識別
                     If Str2 = K611 Then
-                        Str3 = VALDARIX_COMFUNC.CCA_GetItem(strName, 9, True)  ''01.帳票内容レイアウト
+                        Str3 = VALDARIX_COMFUNC.CCA_GetItem(strLine, 9, True)  ''01.帳票内容レイアウト
                         If Str3 = C0401 Then
-                            Str4 = VALDARIX_COMFUNC.CCA_Split(strName, 4)   '伝票項目枝番
+                            Str4 = VALDARIX_COMFUNC.CCA_Split(strLine, 4)   '伝票項目枝番
                             ' A new "01" line while lines of the previous group are buffered
                             ' closes that group first. This must run before GetHeadInfo below,
                             ' because PCST24_F_D02 writes the current g_strHead into every page of
@@ -78,7 +78,7 @@ Module PCST24
                             End If
 
                             If Str4 = "01" Then
-                                Str5 = VALDARIX_COMFUNC.CCA_Split(strName, 5)   '摘要
+                                Str5 = VALDARIX_COMFUNC.CCA_Split(strLine, 5)   '摘要
                                 '''ヘッダー項目取得
                                 g_strHead = GetHeadInfo(Str1, Str2, Str5)
                                 ' The XML_ID line is written once, at index 0, using g_strXmlNm
@@ -102,7 +102,7 @@ Module PCST24
                                     Exit Function
                                 End If
                             End If
-                            Call InSertDataToArr(Str4, VALDARIX_COMFUNC.CCA_ChangeLineFirst(Str4, strName))
+                            Call InSertDataToArr(Str4, VALDARIX_COMFUNC.CCA_ChangeLineFirst(Str4, strLine))
                         End If
                     End If
                 End If

@@ -196,15 +196,15 @@ err_proc:
     '''''
     Private Function GetHeadInfo(ByVal strKOKANSIKIBETU As String, ByVal strNYURYOKUSIKIBETU As String, _
                                  ByVal strTEKIYO As String) As String
-        Dim strDATA, strKakushu, strXmlId, strPageInfo As String
-        Dim strSengetu As String() = New String(4) {}
+        Dim strDATA, strKakushu, strHead, strPageInfo As String
+        Dim strDateParts As String() = New String(4) {}
 
-        strSengetu(0) = CCA_GetWaNendo(CStr(Year(Now())))
-        strSengetu(1) = Month(Now())
-        strSengetu(2) = "月"
-        strSengetu(3) = Day(Now())
-        strSengetu(4) = "日作成"
-        strDATA = String.Concat(strSengetu)
+        strDateParts(0) = CCA_GetWaNendo(CStr(Year(Now())))
+        strDateParts(1) = Month(Now())
+        strDateParts(2) = "月"
+        strDateParts(3) = Day(Now())
+        strDateParts(4) = "日作成"
+        strDATA = String.Concat(strDateParts)
 
         'XMLファイル名を取得する
         strKakushu = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
@@ -219,9 +219,9 @@ err_proc:
         g_strXmlNm = CCA_EditMojiForCSV_Proc1(CCA_Split(strPageInfo, 1))
         g_strPCST27Nm = CCA_EditMojiForCSV_Proc1(CCA_Split(strPageInfo, 0))
 
-        strXmlId = "H1,""" + g_strPCST27Nm + """,""" + CCA_EditMojiForCSV_Proc1(strDATA) + """"
+        strHead = "H1,""" + g_strPCST27Nm + """,""" + CCA_EditMojiForCSV_Proc1(strDATA) + """"
 
-        Return strXmlId
+        Return strHead
     End Function
     '''''
     '関数名:InSertDataToArr(ByVal strPCST27_F_D01 As String, ByVal strText As String)

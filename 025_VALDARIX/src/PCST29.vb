@@ -172,7 +172,7 @@ L0:
         End Select
     End Sub
     Private Sub PCST29_F_D02()
-        Dim lngIdx As Integer, lngMOJIRETUID As Integer, strMOJIRETUID As String, strPMDCODEUMU As String
+        Dim lngIdx As Integer, lngPageNo As Integer, strMOJIRETUID As String, strPMDCODEUMU As String
         Dim L1 As Integer, L2 As Integer, L4 As Integer
         Dim l3 As Integer, l5 As Integer
 
@@ -234,14 +234,14 @@ L0:
         Next
 
         '・D1～D2を処理する
-        lngMOJIRETUID = 1
+        lngPageNo = 1
         ' Each H1 of this group gets the group's page total and its page number, e.g. ",3,1" to
         ' ",3,3"; numbering restarts at 1 for every group.
         For lngIdx = g_lngInpuBG To g_lngInpuNW - 1
-            If Left(g_strInputCsv(lngIdx), 6) = "XML_ID" Then lngMOJIRETUID = 1
+            If Left(g_strInputCsv(lngIdx), 6) = "XML_ID" Then lngPageNo = 1
             If Left(g_strInputCsv(lngIdx), 2) = "H1" Then
-                g_strInputCsv(lngIdx) = g_strInputCsv(lngIdx) & "," & L2 & "," & lngMOJIRETUID
-                lngMOJIRETUID = lngMOJIRETUID + 1
+                g_strInputCsv(lngIdx) = g_strInputCsv(lngIdx) & "," & L2 & "," & lngPageNo
+                lngPageNo = lngPageNo + 1
             End If
         Next
         ' The logged page count is the sum of every group's pages.

@@ -29,7 +29,7 @@ Module PCST51
         Dim strDatKoku As String
         Dim strDatKBN As String
         Dim strNO As String
-        Dim strHMHM12 As String
+        Dim strYousiki As String
         Dim XMLID As String
 
         On Error GoTo ErrorSB
@@ -64,8 +64,8 @@ Module PCST51
                 Continue For
             End If
 
-            strHMHM12 = CCA_GetItem(strLine, 9, True)
-            If strHMHM12 <> C2101 Then
+            strYousiki = CCA_GetItem(strLine, 9, True)
+            If strYousiki <> C2101 Then
 
                 Continue For
             End If

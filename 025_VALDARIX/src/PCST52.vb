@@ -300,8 +300,8 @@ ErrionHandle:
         Dim lngD1Count As Integer               '02行目の数(すでに出力した)
         Dim lngD2Count As Integer               '02行目の数(すでに出力した)
         Dim lngLoopT1 As Integer                '01行は何番目だが
-        Dim bytStrCpy As Integer
-        Dim bytXmlCpyFlg As Integer
+        Dim lngPageLine As Integer
+        Dim lngPageNo As Integer
 
         lngD1Count = 0
         lngD2Count = 0
@@ -331,7 +331,7 @@ ErrionHandle:
             '変更前のページと変国後ページがまったく一緒かをチェックする
             For lngLoopD2 = g_lngD2BG + lngD2Count To g_lngD2NW - 1
                 'ページの詳細情報
-                If Not ChangePage(g_strCsvD2(lngLoopD2)) And bytStrCpy < 31 Then
+                If Not ChangePage(g_strCsvD2(lngLoopD2)) And lngPageLine < 31 Then
                     '行数をチェックする
                     If UBound(g_strInputCsv) < g_lngInpuNW Then
                         ReDim Preserve g_strInputCsv(g_lngInpuNW)
@@ -339,9 +339,9 @@ ErrionHandle:
                     g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngLoopD2)
                     g_lngInpuNW = g_lngInpuNW + 1
                     lngD2Count = lngD2Count + 1
-                    bytStrCpy = bytStrCpy + 1
+                    lngPageLine = lngPageLine + 1
                 Else
-                    If ChangePage(g_strCsvD2(lngLoopD2)) And bytStrCpy = 0 Then
+                    If ChangePage(g_strCsvD2(lngLoopD2)) And lngPageLine = 0 Then
                         '行数をチェックする
                         If UBound(g_strInputCsv) < g_lngInpuNW Then
                             ReDim Preserve g_strInputCsv(g_lngInpuNW)
@@ -349,11 +349,11 @@ ErrionHandle:
                         g_strInputCsv(g_lngInpuNW) = g_strCsvD2(lngLoopD2)
                         g_lngInpuNW = g_lngInpuNW + 1
                         lngD2Count = lngD2Count + 1
-                        bytStrCpy = bytStrCpy + 1
+                        lngPageLine = lngPageLine + 1
                     Else
                         ' A page ends at 31 lines or at a key change. The counter is reset for the
                         ' next page.
-                        bytStrCpy = 0
+                        lngPageLine = 0
                         Exit For
                     End If
                 End If
@@ -386,17 +386,17 @@ ErrionHandle:
         Next
 
         'ページ数を求める
-        bytXmlCpyFlg = 1
+        lngPageNo = 1
         ' Each H1 line of this group gets the group's page total and a running index. With 3 pages
         ' the lines end in ",3,1", ",3,2" and ",3,3". The index restarts at 1 after an XML_ID
         ' line.
         For lngLoopD1 = g_lngInpuBG To g_lngInpuNW - 1
             If Left(g_strInputCsv(lngLoopD1), 6) = "XML_ID" Then
-                bytXmlCpyFlg = 1
+                lngPageNo = 1
             End If
             If Left(g_strInputCsv(lngLoopD1), 2) = "H1" Then
-                g_strInputCsv(lngLoopD1) = g_strInputCsv(lngLoopD1) & "," & lngLoopT1 & "," & bytXmlCpyFlg
-                bytXmlCpyFlg = bytXmlCpyFlg + 1
+                g_strInputCsv(lngLoopD1) = g_strInputCsv(lngLoopD1) & "," & lngLoopT1 & "," & lngPageNo
+                lngPageNo = lngPageNo + 1
             End If
         Next
 

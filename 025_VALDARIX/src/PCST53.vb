@@ -141,22 +141,22 @@ ErrorHandler:
     End Sub
 
     Private Function GetHeadInfo(ByVal strKOKANSIKIBETU As String, ByVal strNYURYOKUSIKIBETU As String, ByVal strTEKIYO As String) As String
-        Dim strHEAD As String
-        Dim strHEADINFO As String
+        Dim strPageInfo As String
         Dim strDATE As String
-        strHEADINFO = CCA_GetWaNendo(CStr(Year(Now))) & Month(Now) & "月" & Day(Now) & "日作成"
-        strDATE = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
-        strHEAD = GetPageInfo(strDATE, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C2301)
+        Dim strColumns As String
+        strDATE = CCA_GetWaNendo(CStr(Year(Now))) & Month(Now) & "月" & Day(Now) & "日作成"
+        strColumns = "VALDARIX_02_REPORTNAME,VALDARIX_02_XMLFILE"
+        strPageInfo = GetPageInfo(strColumns, strKOKANSIKIBETU, strNYURYOKUSIKIBETU, strTEKIYO, "01", C2301)
         ' Nothing here makes FuncPCST53 abort the run.
-        If IsNothing(strHEAD) Or strHEAD = "" Then
+        If IsNothing(strPageInfo) Or strPageInfo = "" Then
             Return Nothing
         Else
-            g_strXmlNm = CCA_EditMojiForCSV_Proc1(CCA_Split(strHEAD, 1))
+            g_strXmlNm = CCA_EditMojiForCSV_Proc1(CCA_Split(strPageInfo, 1))
             'ログ出力用に帳票名
-            g_strPCST53Nm = CCA_EditMojiForCSV_Proc1(CCA_Split(strHEAD, 0))
+            g_strPCST53Nm = CCA_EditMojiForCSV_Proc1(CCA_Split(strPageInfo, 0))
             ' Header record: H1, report name, creation date. Page total and number are appended
             ' when pages are built.
-            GetHeadInfo = "H1,""" & g_strPCST53Nm & """,""" & CCA_EditMojiForCSV_Proc1(strHEADINFO) & """"
+            GetHeadInfo = "H1,""" & g_strPCST53Nm & """,""" & CCA_EditMojiForCSV_Proc1(strDATE) & """"
         End If
     End Function
 

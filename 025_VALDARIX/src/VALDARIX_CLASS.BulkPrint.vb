@@ -909,7 +909,7 @@ ERR_CreatCsvFile:
 
         Dim strCsvFileName As String
         Dim strTemplateFilePath As String
-        Dim strReportId As String = ""
+        Dim strTemplateFile As String = ""
 
         ' Templates are read from System\PrintCsvXml under the startup folder.
         strTemplateFilePath = System.Windows.Forms.Application.StartupPath & "\\System\PrintCsvXml\"
@@ -933,14 +933,14 @@ ERR_CreatCsvFile:
         Dim strXmlLine As String
         For i As Integer = 0 To lngIdCount - 1
 
-            ' If a slot has no template name, strReportId is still "" and FileExists fails, so the
+            ' If a slot has no template name, strTemplateFile is still "" and FileExists fails, so the
             ' run stops with NEL10E0008.
             If Trim(arr_ID(i).VALDARIX_02_XMLFILE) <> "" Then
-                strReportId = strTemplateFilePath & arr_ID(i).VALDARIX_02_XMLFILE
+                strTemplateFile = strTemplateFilePath & arr_ID(i).VALDARIX_02_XMLFILE
             End If
 
             '処理対象XMLテンプレートのオープン
-            If objFso.FileExists(strReportId) = False Then
+            If objFso.FileExists(strTemplateFile) = False Then
                 FileClose(FNum_SW)
 
                 MsgBox("NEL10E0008:XMLテンプレートのオープンに失敗しました。", MsgBoxStyle.Critical, "明細書印刷システムエラー")
@@ -949,10 +949,10 @@ ERR_CreatCsvFile:
             End If
 
             FNum_W = FreeFile()
-            FileOpen(FNum_W, strReportId, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
+            FileOpen(FNum_W, strTemplateFile, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
 
             'XMLテンプレートの読込み
-            strReportId = ""
+            strTemplateFile = ""
             flgTempFile = False     'ルート要素出力フラグ（初期化）
             Do Until EOF(FNum_W)
                 strOneLine = LineInput(FNum_W)
@@ -1007,7 +1007,7 @@ ERR_CreatXmlFile:
         CreatXmlFile = False
 
         If Err.Number = 70 Then
-            If strReportId <> "" Then
+            If strTemplateFile <> "" Then
                 'XMLテンプレートのオープンに失敗しました
                 MsgBox("NEL10E0008:XMLテンプレートのオープンに失敗しました。", MsgBoxStyle.Critical, "明細書印刷システムエラー")
                 VALDARIX_LOG.PrintLogEndErr("カプセル化ＸＭＬファイルを作成処理", "NEL10E0008", "XMLテンプレートのオープンに失敗しました｡")

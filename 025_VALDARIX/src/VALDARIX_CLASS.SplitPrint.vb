@@ -783,7 +783,7 @@ ERR_InitialDataP:
 
         Dim strCsvFileName As String
         Dim strTemplateFilePath As String
-        Dim strReportId As String = ""
+        Dim strTemplateFile As String = ""
 
         strTemplateFilePath = System.Windows.Forms.Application.StartupPath & "\\System\PrintCsvXml\"
 
@@ -808,11 +808,11 @@ ERR_InitialDataP:
         For i = 0 To Pcount - 1
 
             If Trim(PIDname(i).ToString()) <> "" Then
-                strReportId = strTemplateFilePath & PIDname(i).ToString()
+                strTemplateFile = strTemplateFilePath & PIDname(i).ToString()
             End If
 
             '処理対象XMLテンプレートのオープン
-            If objFso.FileExists(strReportId) = False Then
+            If objFso.FileExists(strTemplateFile) = False Then
                 FileClose(FNum_SW)
 
                 MsgBox("NEL10E0008:XMLテンプレートのオープンに失敗しました。", MsgBoxStyle.Critical, "明細書印刷システムエラー")
@@ -821,10 +821,10 @@ ERR_InitialDataP:
             End If
 
             FNum_W = FreeFile()
-            FileOpen(FNum_W, strReportId, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
+            FileOpen(FNum_W, strTemplateFile, OpenMode.Input, OpenAccess.Read, OpenShare.LockReadWrite)
 
             'XMLテンプレートの読込み
-            strReportId = ""
+            strTemplateFile = ""
             flgTempFile = False     'ルート要素出力フラグ（初期化）
             Do Until EOF(FNum_W)
                 strOneLine = LineInput(FNum_W)
@@ -877,7 +877,7 @@ ERR_CreatXmlFileP:
         CreatXmlFileP = False
 
         If Err.Number = 70 Then
-            If strReportId <> "" Then
+            If strTemplateFile <> "" Then
                 MsgBox("NEL10E0008:XMLテンプレートのオープンに失敗しました。", MsgBoxStyle.Critical, "明細書印刷システムエラー")
                 VALDARIX_LOG.PrintLogEndErr("カプセル化ＸＭＬファイルを作成処理(PART)", "NEL10E0008", "XMLテンプレートのオープンに失敗しました｡")
             ElseIf strCsvFileName <> "" Then

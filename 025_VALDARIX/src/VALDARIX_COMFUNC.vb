@@ -507,7 +507,7 @@ L2:
 		Dim vwork() As String
 		Dim i As Integer
 		Dim strKanni As String
-		Dim strKeitai As String
+		Dim strServiceCodeIdx As String
 		Dim ds1(-1) As String
 		Dim strItem1 As String
         Dim strItem2 As String
@@ -515,8 +515,8 @@ L2:
         Dim strItem4 As String
         Dim strItem5 As String
         Dim strYm As String
-        Dim strSym As String
-        Dim strF8 As String
+        Dim strServiceTypeIdx As String
+        Dim strOrgRecord As String
         Dim strF9 As String
         Dim setData As New Dictionary(Of String, DataTable)
 		Dim storedData As New Dictionary(Of String, String)
@@ -542,8 +542,8 @@ L2:
             ' Reset for each record, because CCA_SetItem only ever sets these flags to True.
             g_bServiceCode = False
 			g_bServiceType = False
-			strKeitai = Nothing
-			strSym = Nothing
+			strServiceCodeIdx = Nothing
+			strServiceTypeIdx = Nothing
 			If Len(strRecord(i)) = 0 Then
 				Exit For
 			End If
@@ -559,8 +559,8 @@ L2:
 				' entries 3 and 4 are read with the quote-aware CCA_GetItem, and entries 5 and 6
 				' are the field indexes of the service code and type. A value of 0 skips that
 				' entry.
-				strKeitai = vwork(5)
-				strSym = vwork(6)
+				strServiceCodeIdx = vwork(5)
+				strServiceTypeIdx = vwork(6)
 				g_ServiceCode = Nothing
 				g_ServiceType = Nothing
 				'レコードのキー情報を取得
@@ -625,17 +625,17 @@ L2:
 							' The cache is keyed by the full input line, so identical lines get
 							' the same output without being parsed again.
 							If Not storedData.ContainsKey(strRecord(i)) Then
-								strF8 = strRecord(i)
+								strOrgRecord = strRecord(i)
 								'編集項目を返す
-								strRecord(i) = CCA_SetItem(strRecord(i), ds, strYm, strKeitai, strSym)
+								strRecord(i) = CCA_SetItem(strRecord(i), ds, strYm, strServiceCodeIdx, strServiceTypeIdx)
 								If g_bServiceCode Then
 									strRecord(i) = strRecord(i) & ",""" & g_ServiceCode & """"
 								End If
 								If g_bServiceType Then
 									strRecord(i) = strRecord(i) & ",""" & g_ServiceType & """"
 								End If
-								storedData.Add(strF8, strRecord(i))
-								strF8 = Nothing
+								storedData.Add(strOrgRecord, strRecord(i))
+								strOrgRecord = Nothing
 							Else
 								strRecord(i) = storedData.Item(strRecord(i))
 							End If
@@ -644,17 +644,17 @@ L2:
 						'設定済み
 						If setData(strKanni).Rows.Count > 0 Then
 							If Not storedData.ContainsKey(strRecord(i)) Then
-								strF8 = strRecord(i)
+								strOrgRecord = strRecord(i)
 								'編集項目を返す
-                                strRecord(i) = CCA_SetItem(strRecord(i), setData(strKanni), strYm, strKeitai, strSym)
+                                strRecord(i) = CCA_SetItem(strRecord(i), setData(strKanni), strYm, strServiceCodeIdx, strServiceTypeIdx)
                                 If g_bServiceCode Then
 									strRecord(i) = strRecord(i) & ",""" & g_ServiceCode & """"
 								End If
 								If g_bServiceType Then
 									strRecord(i) = strRecord(i) & ",""" & g_ServiceType & """"
 								End If
-								storedData.Add(strF8, strRecord(i))
-								strF8 = Nothing
+								storedData.Add(strOrgRecord, strRecord(i))
+								strOrgRecord = Nothing
 							Else
 								strRecord(i) = storedData.Item(strRecord(i))
 							End If
