@@ -80,12 +80,12 @@ namespace PUC71
                 // item-error header.
                 DataCount = rHdData.NormalRecordCount + rHdData.ErrRecordCount;
 
-                using (sReader = new StreamReader(Application.StartupPath + @"\System\ChkErrXml\" + "PRR01.xml", Encoding.Default))
+                using (sReader = new StreamReader(Application.StartupPath + XML_FILE_PATH + FILE_XML_PRR01, Encoding.Default))
                 {
                     xmlData = sReader.ReadToEnd();
                 }
 
-                using (sReader2 = new StreamReader(Application.StartupPath + @"\System\ChkErrXml\" + "PRR02.xml", Encoding.Default))
+                using (sReader2 = new StreamReader(Application.StartupPath + XML_FILE_PATH + FILE_XML_PRR02, Encoding.Default))
                 {
                     xmlData2 = sReader2.ReadToEnd();
                 }

@@ -89,7 +89,7 @@ namespace PUC71
             {
                 // The log file name takes today's date, so a run that crosses midnight keeps
                 // writing to the file named when it started.
-                PUC71ComUtil CU = new PUC71ComUtil(System.Windows.Forms.Application.StartupPath + "\\System\\Log\\" + DateTime.Now.ToString("yyyyMMdd") + "_PUC.log");
+                PUC71ComUtil CU = new PUC71ComUtil(System.Windows.Forms.Application.StartupPath + PUC71Com.LOG_FILE_PATH + DateTime.Now.ToString("yyyyMMdd") + PUC71Com.LOG_FILE_NAME);
                 PUC71ComUtil.MsgLog("受付チェック(PUC71)処理が開始しました。");
                 PUC71ComUtil.MsgLog("In Parameter>>>コード変換前データファイルパス:" + TemporaryFilePath
                     + " 帳票ファイル保存フォルダパス:" + ReportFolder 
@@ -181,7 +181,7 @@ namespace PUC71
                 // The temporary error file sits in the parent of ReportFolder, not inside it. For
                 // "C:\out\rep" this gives "C:\out\errorTemp.txt". The finally block deletes it on
                 // every exit path.
-                errTmpFile = System.IO.Path.GetDirectoryName(ReportFolder) + "\\" + "errorTemp.txt";
+                errTmpFile = System.IO.Path.GetDirectoryName(ReportFolder) + "\\" + PUC71Com.TEMPFILENAME;
 
                 // The form has to be visible, with its messages pumped, before FileCheck starts,
                 // because FileCheck receives it by ref to drive progress and cancellation.

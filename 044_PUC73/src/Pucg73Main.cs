@@ -65,11 +65,11 @@ namespace PUC73 {
 				var allRecordCount = rHdData.NormalRecordCount + rHdData.ErrRecordCount;
 
 				// EXtensible Capsuleテンプレート読み込み処理
-				chkXmlPath = Application.StartupPath + "\\System\\ChkErrXml\\";
-				using (fR01 = new StreamReader(chkXmlPath + "PRR01.xml", System.Text.Encoding.Default)) {
+				chkXmlPath = Application.StartupPath + XML_FILE_PATH;
+				using (fR01 = new StreamReader(chkXmlPath + FILE_XML_PRR01, System.Text.Encoding.Default)) {
 					pr01Buf = fR01.ReadToEnd();
 				}
-				using (fR02 = new StreamReader(chkXmlPath + "PRR02.xml", System.Text.Encoding.Default)) {
+				using (fR02 = new StreamReader(chkXmlPath + FILE_XML_PRR02, System.Text.Encoding.Default)) {
 					pr02Buf = fR02.ReadToEnd();
 				}
 

@@ -136,7 +136,7 @@ namespace PUC73
             try
             {
                 //ログファイル名作成
-                PUC73ComUtil csComUtil = new PUC73ComUtil(Application.StartupPath + @"\System\Log\" + DateTime.Now.ToString("yyyyMMdd") + "_PUC.log");
+                PUC73ComUtil csComUtil = new PUC73ComUtil(Application.StartupPath + PUC73Com.LOG_FILE_PATH + DateTime.Now.ToString("yyyyMMdd") + PUC73Com.LOG_FILE_NAME);
 
                 //ログメッセージ表示(送信データパス名)
                 PUC73ComUtil.MsgLog("受付チェック(PUC73)処理が開始しました。");
@@ -232,7 +232,7 @@ namespace PUC73
                 }
 
                 //エラー情報一時出力ファイルパス作成
-                tmpErrFile = System.IO.Path.GetDirectoryName(ReportFolder) + @"\errorTemp.txt";
+                tmpErrFile = System.IO.Path.GetDirectoryName(ReportFolder) + "\\" + PUC73Com.TEMPFILENAME;
 
                 //ファイルチェック処理
                 frmProgress.Show();
