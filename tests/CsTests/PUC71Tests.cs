@@ -57,6 +57,14 @@ public static class Puc
     /// <summary>The report's lines, Shift_JIS.</summary>
     public static string[] Report(string path) => System.IO.File.ReadAllLines(path, Suite.Sjis);
 
+    /// <summary>Runs scenario in FormHost with a result list of count lines; returns the report's H1 kinds and D1 notice codes in order.</summary>
+    public static string[] ListPages(string scenario, int count)
+    {
+        string xcp = Path.Combine(Suite.TempDir(), "REPORT.xcp");
+        Host(scenario, xcp, count);
+        return Report(xcp).Where(l => l.StartsWith("\"H1\"") || l.StartsWith("\"D1\"")).Select(l => l.Split(',')[1].Trim('"')).ToArray();
+    }
+
     /// <summary>Error codes of the PRR02 D1 lines (after the PRR02 XML_ID line).</summary>
     public static string[] ItemErrors(string[] report) =>
         report.SkipWhile(l => !l.StartsWith("XML_ID=\"PRR02\"")).Where(l => l.StartsWith("\"D1\"")).Select(l => l.Split(',')[7].Trim('"')).ToArray();
@@ -152,10 +160,8 @@ public class PUC71Tests
     [Fact]
     public void ResultListStartsAPageEveryEightLines()
     {
-        string xcp = Path.Combine(Suite.TempDir(), "REPORT.xcp");
-        Puc.Host("PUC71Tests.ListScenario", xcp, 17);
-        string[] pages = Puc.Report(xcp).Where(l => l.StartsWith("\"H1\"") || l.StartsWith("\"D1\"")).Select(l => l.Split(',')[1].Trim('"')).ToArray();
-        Assert.Equal(new[] { "介護年次", "01", "02", "03", "04", "05", "06", "07", "08", "介護年次", "09", "10", "11", "12", "13", "14", "15", "16", "介護年次", "17" }, pages);
+        Assert.Equal(new[] { "介護年次", "01", "02", "03", "04", "05", "06", "07", "08", "介護年次", "09", "10", "11", "12", "13", "14", "15", "16", "介護年次", "17" },
+            Puc.ListPages("PUC71Tests.ListScenario", 17));
     }
 
     [Fact]

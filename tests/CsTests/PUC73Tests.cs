@@ -104,10 +104,8 @@ public class PUC73Tests
     [Fact]
     public void ResultListStartsAPageEveryEightLines()
     {
-        string xcp = Path.Combine(Suite.TempDir(), "REPORT.xcp");
-        Puc.Host("PUC73Tests.ListScenario", xcp, 17);
-        string[] pages = Puc.Report(xcp).Where(l => l.StartsWith("\"H1\"") || l.StartsWith("\"D1\"")).Select(l => l.Split(',')[1].Trim('"')).ToArray();
-        Assert.Equal(new[] { "支援給付金", "01", "02", "03", "04", "05", "06", "07", "08", "支援給付金", "09", "10", "11", "12", "13", "14", "15", "16", "支援給付金", "17" }, pages);
+        Assert.Equal(new[] { "支援給付金", "01", "02", "03", "04", "05", "06", "07", "08", "支援給付金", "09", "10", "11", "12", "13", "14", "15", "16", "支援給付金", "17" },
+            Puc.ListPages("PUC73Tests.ListScenario", 17));
     }
 
     [Fact]
