@@ -44,12 +44,12 @@ Public Class ENCS01C02
             End If
 
             ' The buffer grows by 4092 characters (4092, 8184, 12276 and so on) while the returned
-            ' length equals nSize minus 2.
+            ' length equals nSize minus 1.
             Do
                 nSize += 4092
                 strReturn = New String(Chr(0), nSize)
                 nResult = GetPrivateProfileString(IniSection, IniKeyWord, "", strReturn, nSize, IniFilePath)
-            Loop Until nSize <> nResult + 2
+            Loop Until nSize <> nResult + 1
 
             ' Drops the unused null padding of the buffer.
             strReturn = strReturn.TrimEnd(Chr(0))
@@ -115,9 +115,10 @@ Public Class ENCS01C02
 
                 '行の作成
                 ReadRecode = Iniinfo.NewRow
-                ' An empty section or a line without "=" makes ReadKey(1) throw; "a=b=c" stores
-                ' KEY "a" and VALUE "b".
-                ReadKey = GetLine.Split("=")
+                ' An empty section or a line without "=" is skipped; "a=b=c" stores
+                ' KEY "a" and VALUE "b=c".
+                ReadKey = GetLine.Split(New Char() {"="c}, 2)
+                If ReadKey.Length < 2 Then Continue For
                 ReadRecode("KEY") = ReadKey(0)
                 ReadRecode("VALUE") = ReadKey(1)
 
