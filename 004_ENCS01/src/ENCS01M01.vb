@@ -12,6 +12,7 @@ Module ENCS01M01
 
         m_objADOCn = New ADODB.Connection
         m_objADOCn.Open(m_strConnect, "", "", -1)
+        Try
         ' Every occurrence of the DSN name is removed from DefaultDatabase before its folder part
         ' is taken.
         strCdName = m_objADOCn.DefaultDatabase.Replace("N_ValderiaDB", "")
@@ -24,6 +25,9 @@ Module ENCS01M01
 
         ' Empty when the name is empty or its folder does not exist.
         Return String.Empty
+        Finally
+            m_objADOCn.Close()
+        End Try
     End Function
 
 End Module
