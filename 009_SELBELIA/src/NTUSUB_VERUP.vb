@@ -63,6 +63,11 @@ Module NTUSUB_VERUP
 
         m_objADOCn = New ADODB.Connection
         m_objADOCn.Open(strObjADOCn1)
+        If Err.Number <> 0 Then
+            strWork = Err.Description
+            Call AP_end("異常終了：" & strWork, 1)
+            Exit Sub
+        End If
 
         On Error GoTo StpErr
 
@@ -186,7 +191,7 @@ StpErr:
 
                 NUT_INI.g_SysUserID = NullTrim(sb.ToString())
 
-                If NUT_INI.g_TxtCnt > 0 Or NUT_INI.g_TxtCnt <> "" Then
+                If NUT_INI.g_TxtCnt <> "" AndAlso NUT_INI.g_TxtCnt > 0 Then
                     ' Each description line becomes one row, with its line number stored as
                     ' N9010_SEQ. A TextCount of 0 writes no rows for the entry.
                     For lngTxtCnt = 1 To NUT_INI.g_TxtCnt

@@ -44,4 +44,12 @@ Public Class NTUSUB_VERUPTests
         Assert.Empty(Suite.Query("N_DensoDB", Rows))
     End Sub
 
+    <Fact>
+    Public Sub EntryWithoutTextCountAddsNoLinesAndTheOthersStay()
+        Suite.FreshDb("N_DensoDB")
+        Run("2", "")
+        Assert.False(File.Exists(ErrLog))
+        Assert.Equal({"NAA01.exe", "NAA01.exe"}, Array.ConvertAll(Suite.Query("N_DensoDB", Rows), Function(r) r.Split("|"c)(0)))
+    End Sub
+
 End Class
