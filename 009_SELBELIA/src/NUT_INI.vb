@@ -99,9 +99,9 @@ NullTrimErr:
         intinsp = InStr(1, strBuff, "DBQ=", CompareMethod.Binary)              '---"DBQ="の位置
         strBuff = Mid(strBuff, intinsp + 4, intLenBuff - intinsp + 1)           '---"DBQ="の削除
         intinsp = InStr(1, strBuff, ";", CompareMethod.Binary)                 '---後方の";"の位置
-        ' Keeps the text up to and including the first ';' after DBQ=. Without a ';', or without
+        ' Keeps the text up to and including the first ';' after DBQ=, if there is one. Without
         ' any '\', the final Mid gets a negative length and the handler ends the process.
-        strBuff = Mid(strBuff, 1, intinsp)
+        If intinsp > 0 Then strBuff = Mid(strBuff, 1, intinsp)
 
         intpos = 0
 
