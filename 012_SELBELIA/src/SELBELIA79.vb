@@ -250,7 +250,10 @@ ERR_RTN:
 
         Try
 
-            WritePrivateProfileString("Function Disp", "Disp_1811", "1", strFilePath) '仮
+            If WritePrivateProfileString("Function Disp", "Disp_1811", "1", strFilePath) = 0 Then '仮
+                Call AP_end("異常終了：N_Entry.iniへの書き込みに失敗しました。", 1)
+                End
+            End If
 
         Catch ex As Exception
 
