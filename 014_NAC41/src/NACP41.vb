@@ -75,7 +75,7 @@ Public Module NACP41
                 ByRef strErrMsg As String _
             ) As Boolean
 
-        Dim objStreamReader As StreamReader
+        Dim objStreamReader As StreamReader = Nothing
         Dim strReadData As String
         Dim lngFilelen As Long
         Dim arrData() As String
@@ -87,6 +87,7 @@ Public Module NACP41
         lngFilelen = FileLen(strReadFile)
 
         If lngFilelen = 0 Then
+            objStreamReader.Close()
             strDataSbt = ""              'データ種別
             lngErrCD = Err.Number
             strErrMsg = Err.Description
@@ -102,6 +103,7 @@ Public Module NACP41
         strSiCyo = Trim(arrData(5))
         'データ種別の桁数ｃｈｋ
         If Microsoft.VisualBasic.Len(strDataSbt) < 3 Then
+            objStreamReader.Close()
             strDataSbt = ""              'データ種別
             lngErrCD = -1
             strErrMsg = "データ種別の桁数に誤りがあります。"
@@ -122,6 +124,7 @@ Public Module NACP41
 
         Return True
 NACP01_DataSbt_Get_Err:
+        If objStreamReader IsNot Nothing Then objStreamReader.Close()
         strDataSbt = ""              'データ種別
         lngErrCD = Err.Number
         strErrMsg = Err.Description
@@ -398,6 +401,7 @@ NACP01_GetExsitFolder_Err:
 
         '2016/03/02 SortのテーブルをＩｍｐｏｒｔ後生成  ↓ 
         g_dtSort = New DataTable("NACD41")
+        g_strEnd = Nothing
         '2016/03/02 SortのテーブルをＩｍｐｏｒｔ後生成  ↑
         Dim strSortKey(MAX_HED_BODY) As String
 
@@ -428,6 +432,7 @@ NACP01_GetExsitFolder_Err:
                 Select Case strData(0)
                     Case "1"
                         g_strHead = strBuf
+                        lngSeek = lngSeekIdx + Encoding.GetEncoding("Shift_JIS").GetByteCount(strBuf) + 2
                         strDataSbt = strData(4)
                     Case "2"
                         ' The layout is chosen by field 4 of the header, not of the data line. For
@@ -660,7 +665,7 @@ NACP01_GetExsitFolder_Err:
             lngRunFlg = 11
             lngSize = lngSeekIdx - lngSeek
             ' The last block is closed here and ends before the footer. This row is added even if
-            ' no block start was seen; it then runs from offset 0 and its keys are unset.
+            ' no block start was seen; it then runs from the line after the header and its keys are unset.
             g_dtSort.Rows.Add(strSortKey(0), strSortKey(1), strSortKey(2), strSortKey(3), lngSeek, lngSize)
 
 

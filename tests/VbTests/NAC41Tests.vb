@@ -177,4 +177,12 @@ Public Class NAC41Tests
         Assert.Contains(System.IO.File.ReadAllLines(Path.Combine(printed(0), report), Suite.Sjis), Function(l) l.StartsWith("D1,") AndAlso l.Contains(name))
     End Sub
 
+    ''' <summary>ブロック開始行の無いファイル (E73 のヘッダとトレーラだけ) をソートした作業ファイルは元と同じ行: ヘッダは 1 回だけ</summary>
+    <Fact>
+    Public Sub SortedFileHoldsTheHeaderOnce()
+        Dim folder As String = Prepare("e73_kokuho_ken.csv")
+        Host("PrintScenario", folder & "|1|1,0,0")
+        Assert.Equal(Files("e73_kokuho_ken.csv"), File.ReadAllLines(Path.Combine(Suite.Out, "Files", "Work", "TempSort.csv"), Suite.Sjis))
+    End Sub
+
 End Class
