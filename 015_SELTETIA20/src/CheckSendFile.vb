@@ -269,7 +269,7 @@ Imports System.Globalization
             If Trim(mstrLine) <> "" Then
                 mlngDataCnt = mlngDataCnt + 1
                 If Not mfncMain() Then
-                    Exit Function
+                    GoTo CloseFiles
                 End If
             End If
         Loop
@@ -281,30 +281,31 @@ Imports System.Globalization
         ' list nothing.
         If Not mEndRec.blnFind Then
             If mfncChkCtrlRecFind() = -1 Then
-                Exit Function
+                GoTo CloseFiles
             End If
         End If
 
         If mfncChkDataRecFind() = -1 Then
-            Exit Function
+            GoTo CloseFiles
         End If
 
         If mfncChkEndRecFind() = -1 Then
-            Exit Function
+            GoTo CloseFiles
         End If
 
         If mfncChkRecCnt() = -1 Then
-            Exit Function
+            GoTo CloseFiles
         End If
 
         FileClose(intFileNo)
+        intFileNo = 0
 
         ' Result 9 and the template name are returned only when at least one entry was listed. The
         ' type-2 call flushes the remaining entries and closes the list.
         If mblnOutDataFlg Then
 
             If mfncOutData(mlngLineCnt, "", "", "", "", 2) = False Then
-                Exit Function
+                GoTo CloseFiles
             End If
 
             pstrTemplateFile = TEMPLATEFILE
@@ -325,8 +326,15 @@ Imports System.Globalization
         End If
         Exit Function
 
+CloseFiles:
+        If intFileNo <> 0 Then FileClose(intFileNo)
+        If mintDataFileNo <> 0 Then FileClose(mintDataFileNo)
+        Exit Function
+
 ExitFunction:
         Call gsubErrProc("CheckSendFile", Err.Description, "")
+        If intFileNo <> 0 Then FileClose(intFileNo)
+        If mintDataFileNo <> 0 Then FileClose(mintDataFileNo)
     End Function
     ' -------------------------------------------------------------------------------
     '  機能      : 初期化
@@ -1811,6 +1819,7 @@ ExitFunction:
         ' The file therefore exists only when something was listed.
         If mblnOutDataFlg = False Then
             mblnOutDataFlg = True
+            mListData = New DataTable
             Dim ErrLine As DataColumn = New DataColumn()
             With ErrLine
                 .DataType = Type.GetType("System.Int64")
@@ -1973,6 +1982,7 @@ ExitFunction:
             PrintLine(mintDataFileNo, strLine)
 
             FileClose(mintDataFileNo)
+            mintDataFileNo = 0
             mListData.Dispose()
         End If
 

@@ -96,4 +96,16 @@ Public Class SELTETIA20Tests
         Assert.Equal(-1, New SELTETIA20.CheckSendFile().CheckSendFileStart(chk, app & "\FileS\Work\ERR.csv", template, "A0001123456", "E1F"))
     End Sub
 
+    ''' <summary>同じインスタンスで 2 回目のチェックもエラーリストを書く</summary>
+    <Fact>
+    Public Sub SecondCheckOnTheSameInstanceListsItsErrors()
+        Dim app As String = SELTETIA10Tests.NewApp(), template As String = ""
+        Dim chk As String = SELTETIA10Tests.WriteFile(app & "\MyNumber\IN.csv", "1,1,0,1,E1F,123456,,00,1,202404,", "2,2,E1F1,H000000001,12345,", "3,3")
+        Dim err As String = app & "\MyNumber\ERR.csv"
+        Dim checker As New SELTETIA20.CheckSendFile()
+        Assert.Equal(9, checker.CheckSendFileStart(chk, err, template, "A0001123456", "E1F"))
+        Assert.Equal(9, checker.CheckSendFileStart(chk, err, template, "A0001123456", "E1F"))
+        Assert.Single(SELTETIA10Tests.Errors(err))
+    End Sub
+
 End Class
