@@ -275,7 +275,7 @@ Option Explicit On
                 If mfncMain() = False Then
                     ' False from mfncMain means a processing failure that has already been
                     ' reported, not a check error.
-                    Exit Function
+                    GoTo ExecCheckSendFile_Close
                 End If
             End If
         Loop
@@ -291,7 +291,7 @@ Option Explicit On
             ' was no control record at all, including a file of only blank lines, it reports 007
             ' once.
             If lngRtn = -1 Then
-                Exit Function
+                GoTo ExecCheckSendFile_Close
             End If
         End If
 
@@ -300,19 +300,19 @@ Option Explicit On
         ' At end of file these checks fire only for a final block left open. An end record clears
         ' the control record, and these checks act only while a control record is held.
         If lngRtn = -1 Then
-            Exit Function
+            GoTo ExecCheckSendFile_Close
         End If
 
         '終端レコードが1件もない場合
         lngRtn = mfncChkEndRecFind()
         If lngRtn = -1 Then
-            Exit Function
+            GoTo ExecCheckSendFile_Close
         End If
 
         'レコード件数のチェック
         lngRtn = mfncChkRecCnt()
         If lngRtn = -1 Then
-            Exit Function
+            GoTo ExecCheckSendFile_Close
         End If
         FileClose(lngDataFileNo)
 
@@ -320,7 +320,7 @@ Option Explicit On
         ' group, adds the "E" line and closes the file.
         If mblnOutDataFlg = True Then
             If Not mfncOutData(mlngLineCnt, "", "", "", "", 2) Then
-                Exit Function
+                GoTo ExecCheckSendFile_Close
             End If
             pstrTemplateFile = TEMPLATEFILE
             '戻り値（取込・チェックのステータス）をVBからの戻り値で返す
@@ -343,6 +343,9 @@ Option Explicit On
 
 ExecCheckSendFile_Err:
         Call gsubErrProc("CheckSendFile", Err.Description, "")
+ExecCheckSendFile_Close:
+        If lngDataFileNo <> 0 Then FileClose(lngDataFileNo)
+        If mblnOutDataFlg = True Then FileClose(mintDataFileNo)
     End Function
 
     'データ類初期化
@@ -1824,6 +1827,7 @@ mfncChkEndRec_Err:
         ' writes its "M" line. When the input has no errors, no error list file is created.
         If mblnOutDataFlg = False Then
             mblnOutDataFlg = True
+            mListData = New DataTable
             'テーブルの定義設定
             Dim objDataColumn As New DataColumn()
             'column作成

@@ -162,4 +162,16 @@ Public Class SELTETIA10Tests
         Assert.Equal(-1, New SELTETIA10.CheckSendFile().ExecCheckSendFile(chk, app & "\MyNumber\ERR.csv", template))
     End Sub
 
+    ''' <summary>同じインスタンスで 2 回目のチェックもエラーリストを書く</summary>
+    <Fact>
+    Public Sub SecondCheckOnTheSameInstanceListsItsErrors()
+        Dim app As String = NewApp(), template As String = ""
+        Dim chk As String = WriteFile(app & "\FileS\Work\IN.csv", Ctrl, "2,4,J511,1234567890,1,20240401,3,5,11,10,0", "3,5")
+        Dim err As String = app & "\FileS\Work\ERR.csv"
+        Dim checker As New SELTETIA10.CheckSendFile()
+        Assert.Equal(9, checker.ExecCheckSendFile(chk, err, template))
+        Assert.Equal(9, checker.ExecCheckSendFile(chk, err, template))
+        Assert.Equal(2, Errors(err).Length)
+    End Sub
+
 End Class
