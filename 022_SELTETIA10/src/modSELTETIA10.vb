@@ -569,7 +569,7 @@ Err_P:
             gfncChkSes = True
         Else
             ' 英大文字(除く、I,O)と半角数字のみの文字列
-            objMatch = System.Text.RegularExpressions.Regex.Match(pItem, "^[0-9A-HJ-NPR-Z]+$")
+            objMatch = System.Text.RegularExpressions.Regex.Match(pItem, "^[0-9A-HJ-NP-Z]+$")
 
             If objMatch.Success Then
                 gfncChkSes = True
@@ -799,7 +799,7 @@ Err_P:
         End If
         Do
             '//'１次チェック
-            If gfncMid(pstrBuff, intCnt, 1) = ControlChars.Quote Then
+            Do While gfncMid(pstrBuff, intCnt, 1) = ControlChars.Quote
                 ' Skips to the next quote. Inside a quoted field, a doubled quote just ends one
                 ' skip and starts another, so its commas stay hidden.
                 For intCnt = intCnt + 1 To i
@@ -811,7 +811,7 @@ Err_P:
                     Exit Function
                 End If
                 intCnt = intCnt + 1
-            End If
+            Loop
 
             '//',探し
             If gfncMid(pstrBuff, intCnt, 1) = "," Then
