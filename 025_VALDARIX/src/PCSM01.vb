@@ -73,7 +73,7 @@ Module PCSM01
         ReDim g_strCsvD4(Val(strArr(3)))
         ReDim g_strCsvD5(Val(strArr(4)))
         '出力ファイル配列を設定
-        ReDim g_strInputCsv(Val((strArr(0)) + Val(strArr(1)) + Val(strArr(2)) + Val(strArr(3)) + Val(strArr(4))) * 2)
+        ReDim g_strInputCsv((Val(strArr(0)) + Val(strArr(1)) + Val(strArr(2)) + Val(strArr(3)) + Val(strArr(4))) * 2)
         lngTHCount = 1
         strXmlHead = "XML_ID=" & Chr(34) & "PCSM01" & Chr(34) & " XML_File="
         For i = 0 To UBound(arr)
@@ -330,6 +330,12 @@ L0:
         lngD5Point = 0
         lngCount = 0
         Do
+            g_strNyuRyoku = ""
+            g_strSabu = ""
+            g_strSi = ""
+            g_strSiye = ""
+            g_strSyou = ""
+            g_strNenGatu = ""
             If UBound(g_strInputCsv) < g_lngInpuNW Then
                 ReDim Preserve g_strInputCsv(g_lngInpuNW)
             End If
