@@ -99,7 +99,7 @@ Module PCSM02
         ReDim g_strCsvD5(CInt(Val(ArrMax(4))))
         ' Sized to twice the sum of the five maxima, e.g. "10,20,5,3,2" gives 40 × 2 = 80; the
         ' arrays still grow one slot at a time when this is exceeded.
-        ReDim g_strInputCsv(CInt(Val(CStr(ArrMax(0) + Val(ArrMax(1)) + Val(ArrMax(2)) + Val(ArrMax(3)) + Val(ArrMax(4)))) * 2))
+        ReDim g_strInputCsv(CInt(Val(CStr(Val(ArrMax(0)) + Val(ArrMax(1)) + Val(ArrMax(2)) + Val(ArrMax(3)) + Val(ArrMax(4)))) * 2))
 
         lngTHCount = 1
         '/*------------------------------*/
@@ -521,6 +521,12 @@ Err_Renamed:
                 End If
                 g_strInputCsv(g_lngInpuNW) = "T1"
                 g_lngInpuNW = g_lngInpuNW + 1
+                g_strNyuRyoku = ""
+                g_strSabu = ""
+                g_strSi = ""
+                g_strSiye = ""
+                g_strSyou = ""
+                g_strNenGatu = ""
             End If
 
         Loop

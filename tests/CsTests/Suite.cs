@@ -32,8 +32,8 @@ public static class Suite
         psi.RedirectStandardError = true;
         using (var p = Process.Start(psi))
         {
-            p.StandardOutput.ReadToEnd();
-            p.StandardError.ReadToEnd();
+            p.StandardOutput.ReadToEndAsync();
+            p.StandardError.ReadToEndAsync();
             Wait(p, name);
             return p.ExitCode;
         }

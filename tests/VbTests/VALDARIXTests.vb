@@ -179,6 +179,16 @@ Public Class VALDARIXTests
         Assert.Contains(",PCSM02,一次審査済明細書等情報介護給付費・訓練等給付費等明細書,3ページ出力しました。", File.ReadAllText(LogFile, Suite.Sjis))
     End Sub
 
+    ''' <summary>明細書の中で改頁キー (項目 8) が替わった行は次の頁の先頭になる (頁が終わらず出力が増え続けることはない)</summary>
+    <Fact>
+    Public Sub PcsmTurnsThePageWhereTheKeyChanges()
+        Dim lines As String() = Nothing
+        Assert.Equal(0, Print(WriteCsv({Rec("E751", "J121", "01", "202404", "", 42, "8", "202404"), Rec("E751", "J121", "02", "202404", "", 32),
+                                        Rec("E751", "J121", "02", "202404", "", 32, "8", "XYZ")}), "0", lines))
+        Assert.Equal("XML_ID=""PCSM02"" XML_File=""PCSM02.xml"" H1 D1 D2 T1 H1 D1 D2 T1 E", Kinds(lines))
+        Assert.Contains("XYZ", Rows(lines, "D2")(1))
+    End Sub
+
     ''' <summary>請求書 (PCSR02、K311/K321 の D2): 1 頁 17 行、受給者 (項目 6) が替わると次の頁。入力識別が替わると次の帳票の見出しで
     ''' 頁を 1 から数え、ログは帳票ごと。H1 は帳票名、作成日、頁</summary>
     <Fact>
