@@ -87,7 +87,7 @@ Module PCSM03
 		
 		' The buffer is presized to twice the sum of the five counts, e.g. "3,10,2,1,4" gives an
 		' upper bound of 40. Writers still grow it one slot at a time once it is full.
-		ReDim g_strInputCsv(Val(strTermArr(0) + Val(strTermArr(1)) + Val(strTermArr(2)) + Val(strTermArr(3)) + Val(strTermArr(4))) * 2)
+		ReDim g_strInputCsv((Val(strTermArr(0)) + Val(strTermArr(1)) + Val(strTermArr(2)) + Val(strTermArr(3)) + Val(strTermArr(4))) * 2)
 		lngTHCount = 1
 		strSaredat = "XML_ID=""PCSM03"" XML_File="
 		
@@ -409,6 +409,14 @@ FuncPCSM03_ERR:
 		' 12 D3, 5 D4 and 4 D5 rows. Each section stops early when ChangePage reports a new field
 		' set. Passes repeat until all four sections are used up.
 		Do While True
+			
+			' 各ページの先頭行で基準項目を取り直す
+			g_strNyuRyoku = ""
+			g_strSabu = ""
+			g_strSi = ""
+			g_strSiye = ""
+			g_strSyou = ""
+			g_strNenGatu = ""
 			
 			'見出カウント個数を増やす
 			
