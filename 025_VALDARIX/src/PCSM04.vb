@@ -255,7 +255,7 @@ ErrCatch:
     ''' <summary>
     ''' Paginates the current claim (rows BG to NW-1 of each buffer). Each page gets the H1 header,
     ''' every D1 row, then at most 4 D2, 12 D3, 5 D4 and 4 D5 rows. A row whose key fields differ
-    ''' from the claim's seeded key ends that section for the page.
+    ''' from the key seeded by the page's first tested row ends that section for the page.
     ''' </summary>
     Private Sub PCSM04_F_D02()
         Dim i, intD As Integer
@@ -267,6 +267,12 @@ ErrCatch:
         intD5Count = 0
         intPageCount1 = 0
         Do
+            g_strNyuRyoku = ""
+            g_strSabu = ""
+            g_strSi = ""
+            g_strSiye = ""
+            g_strSyou = ""
+            g_strNenGatu = ""
             If UBound(g_strInputCsv) < g_lngInpuNW Then ReDim Preserve g_strInputCsv(g_lngInpuNW)
             g_strInputCsv(g_lngInpuNW) = g_strHead
             g_lngInpuNW = g_lngInpuNW + 1
