@@ -99,6 +99,11 @@ Module PCSR02
                                 PrintLogPage("PCSR02", PCSR02NM, CStr(lngJ))
                                 strColumn6 = CCA_Split(strData, 5)
                                 g_strHead = GetHeadInfo(strColumn1, strColumn3, strColumn6)
+                                If IsNothing(g_strHead) = True Or g_strHead = "" Then
+                                    g_strInputCsv = Nothing
+                                    FuncPCSR02 = False                           '存在しないとき処理を抜ける
+                                    Exit Function
+                                End If
                                 lngJ = 1
                                 g_strColum3 = strColumn3
                                 If g_strColumn7 <> strColumn7 Then g_strColumn7 = strColumn7
