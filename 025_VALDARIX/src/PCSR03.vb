@@ -100,6 +100,12 @@ Module PCSR03
                     Dim strKekkaNaisyoKbn As String
                     strKekkaNaisyoKbn = CCA_Split(strLine, 5)
                     g_strHead = GetHeadInfo(strPCSR03_F_H01, strPCSR03_F_H02, strKekkaNaisyoKbn)
+                    If IsNothing(g_strHead) Or g_strHead = "" Then
+                        FuncPCSR03 = False
+
+                        Erase g_strInputCsv
+                        Exit Function
+                    End If
                     intPageCount = 1
                     g_strColum3 = strPCSR03_F_H02
                     If g_strColumn7 <> strColumn Then
@@ -154,7 +160,7 @@ Err_Renamed:
         PrintLogEndErr("ＣＳＶファイルへインポート処理", "NEL10E9999", Err.Description)
     End Function
     ''' <summary>
-    ''' Returns Nothing when the lookup is empty; the caller checks this only on the first record.
+    ''' Returns Nothing when the lookup is empty; the caller checks this after every lookup.
     ''' </summary>
     Private Function GetHeadInfo(ByVal strKOKANSIKIBETU As String, ByVal strNYURYOKUSIKIBETU As String, ByVal strTEKIYO As String) As String
         Dim f_strDATE(4) As String
