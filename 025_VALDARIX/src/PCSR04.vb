@@ -144,6 +144,11 @@ Module PCSR04
                     Call PrintLogPage("PCSR04", PCSR04NM, intNum)
                     ' 帳票の制御情報を取得する
                     g_strHead = GetHeadInfo(strData_F_D00, strS_F_D10, strPCSR_F_D04)
+                    'ヘッダー情報が存在されない場合にエラー
+                    If IsNothing(g_strHead) Or g_strHead = "" Then
+                        g_strInputCsv = Nothing
+                        Return False
+                    End If
                     intNum = 1
                 Else
                     intNum = intNum + 1
