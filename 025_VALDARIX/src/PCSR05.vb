@@ -155,6 +155,10 @@ Module PCSR05
                     Call PrintLogPage("PCSR05", PCSR05NM, intNum)
                     ' 帳票の制御情報を取得する
                     g_strHead = GetHeadInfo(strData_F_D00, strS_F_D10, strPCSR05_F_D04)
+                    If IsNothing(g_strHead) Or g_strHead = "" Then
+                        g_strInputCsv = Nothing
+                        Return False
+                    End If
                     intNum = 1
                 Else
                     intNum = intNum + 1
