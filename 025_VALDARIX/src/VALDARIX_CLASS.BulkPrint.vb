@@ -31,11 +31,13 @@ Partial Public Class VALDARIX_CLASS
 
         'コードチェック（情報チェック）
         If VALDARIX_COMFUNC.CCA_CodeChange_Information() = False Then
+            VALDARIX_DATABASE.CloseDB()
             Return -1
         End If
 
         'DB検索キー設定
         If VALDARIX_COMFUNC.CCA_SetSearchkey() = False Then
+            VALDARIX_DATABASE.CloseDB()
             Return -1
         End If
 
@@ -354,6 +356,7 @@ ERR_DeleteFile:
                     ' while a failed query returns "-1" without a message of its own.
                     If strReportId = "-1" Then
                         ReadFile = False
+                        VALDARIX_DATABASE.CloseDB()
                         FileClose(FNum_R)
                         Exit Function
                     End If
