@@ -70,7 +70,7 @@ Partial Public Class VALDARIX_CLASS
         VALDARIX_LOG.PrintLogEnd("明細書印刷処理システムP")
 
         intPDcount = 0
-        arrPXmlFile = Nothing
+        arrPXmlFile.Clear()
         arrFileName = Nothing
         arrFileName = Nothing
 
@@ -690,14 +690,14 @@ ERR_DeleteTempFileP:
 
         ' intPDcount counts distinct templates: it adds this chunk's slots and subtracts one for
         ' each template already listed. Chunk one with A and B gives 2, and chunk two with B and C
-        ' gives 2 + 2 - 1 = 3 for A, B, C. A slot with an empty template name is still counted.
+        ' gives 2 + 2 - 1 = 3 for A, B, C. A slot with an empty template name is not counted.
         intPDcount = intPDcount + lngIdCount
 
         Dim i As Integer
         For i = 0 To lngIdCount - 1
             If arr_ID(i).VALDARIX_02_XMLFILE <> "" And Not arrPXmlFile.Contains(arr_ID(i).VALDARIX_02_XMLFILE) Then
                 arrPXmlFile.Add(arr_ID(i).VALDARIX_02_XMLFILE)
-            ElseIf arr_ID(i).VALDARIX_02_XMLFILE <> "" Then
+            Else
                 intPDcount = intPDcount - 1
             End If
         Next
