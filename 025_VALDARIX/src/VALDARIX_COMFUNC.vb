@@ -1190,7 +1190,7 @@ L0:
 		strNewRecord = strRecord
 		keyVal = strRecord & strFormat & strSYM
 		
-		If Left(LTrim(strFormat), 1) = "1" Then
+		If Left(LTrim(strFormat), 2) = "1," Then
 			' The cache key joins value, edit code and year-month, so equal inputs reuse the
 			' earlier result, including Nothing. CCA_RecordChanage clears the cache when it
 			' finishes.

@@ -146,20 +146,20 @@ Public Class VALDARIXTests
         Assert.Equal("XML_ID=""" & report & """ XML_File=""" & report & ".xml""", lines(0))
     End Sub
 
-    ''' <summary>SETINFO の編集区分 (列 10+項目): 2 は 0 を空欄、3 は時刻、4・5・6 は小数、9 は数値、91 は 999 で頭打ち、
+    ''' <summary>SETINFO の編集区分 (列 10+項目): 2 は 0 を空欄、3 は時刻、4・5・6 は小数、9 は数値、91 は 999 で頭打ち、1 はそのまま、
     ''' "1,コード番号" は年月で有効なコード変換 (無ければ空)</summary>
     <Fact>
     Public Sub EditCodesFormatTheFields()
         Dim lines As String() = Nothing
-        Dim edit As String() = {"20", "2", "21", "3", "22", "4", "23", "5", "24", "6", "25", "9", "26", "91", "27", "91", "28", "1,SV", "29", "1,SV"}
+        Dim edit As String() = {"20", "2", "21", "3", "22", "4", "23", "5", "24", "6", "25", "9", "26", "91", "27", "91", "28", "1,SV", "29", "1,SV", "30", "1"}
         Dim sets As String = String.Join(", ", Enumerable.Range(0, edit.Length \ 2).Select(Function(i) "VALDARIX_02_HENSYU0" & edit(2 * i) & " = '" & edit(2 * i + 1) & "'"))
         Assert.Equal(0, Print(WriteCsv({Rec("E751", "J611", "01", "202404", "0101", 147),
                                         Rec("E751", "J611", "02", "202404", "0101", 91, "21", "0", "22", "930", "23", "12345", "24", "123", "25", "5",
-                                            "26", "007", "27", "998", "28", "999", "29", "24", "30", "99")}), "0", lines,
+                                            "26", "007", "27", "998", "28", "999", "29", "24", "30", "99", "31", "99")}), "0", lines,
                               "UPDATE VALDARIX_02_SETINFO SET " & sets & " WHERE VALDARIX_02_REPORTID = 'PCST01' AND VALDARIX_02_RECODESYUBETU = '02';"))
         Dim d2 As String() = Array.Find(lines, Function(l) l.StartsWith("D2")).Split(","c)
-        Assert.Equal({"""""", """09:30""", """12.345""", """12.3""", """0.05""", """7""", """99.8""", """999""", """生活介護""", """"""},
-                     d2.Skip(20).Take(10).ToArray())
+        Assert.Equal({"""""", """09:30""", """12.345""", """12.3""", """0.05""", """7""", """99.8""", """999""", """生活介護""", """""", """99"""},
+                     d2.Skip(20).Take(11).ToArray())
     End Sub
 
     ''' <summary>明細書 (PCSM02、J121): 1 頁に D2 は 4 行、D3 は 12 行まで、各頁に D1。レコード 01 で次の明細書になり頁を 1 から数える。
