@@ -125,8 +125,9 @@ Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "BRIRINO.err")
         Dim strInstallPath_Name As String = String.Empty
 
         '"Installer"の"Assemblies"以下を列挙
+        Dim assembliesKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("Installer\Assemblies")
         Dim installfoldersubkey() As String =
-                Registry.ClassesRoot.OpenSubKey("Installer\Assemblies").GetSubKeyNames()
+                If(assembliesKey Is Nothing, New String() {}, assembliesKey.GetSubKeyNames())
         ' The match ignores case and only the first key ending in NAA01.exe is used.
         For Each subKeyName As String In installfoldersubkey
             'それぞれのキーを列挙する
