@@ -182,8 +182,8 @@ ErrorHandler:
     End Sub
 
     ''' <summary>
-    ''' Replaces the A to H message-type records with the rows in the list. The delete is committed
-    ''' first, then each row is inserted in list order.
+    ''' Replaces the A to H message-type records with the rows in the list. The delete runs first,
+    ''' then each row is inserted in list order, and all of it is committed together at the end.
     ''' </summary>
     Private Sub cmdGoRun_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdGoRun.Click
 
@@ -195,6 +195,7 @@ ErrorHandler:
         Dim intUpFlg As Short
         Dim objRecordset As New ADODB.Recordset
         Dim strSQL As String
+        Dim blnInTrans As Boolean
 
         On Error GoTo ErrorHandler
 
@@ -221,9 +222,10 @@ ErrorHandler:
 
         '   トランザクション開始
         g_objADOCn.BeginTrans()
+        blnInTrans = True
 
-        ' All rows whose type code starts with A to H are deleted and committed on their own,
-        ' before any row is inserted, so a row that later fails or is skipped stays deleted.
+        ' All rows whose type code starts with A to H are deleted in the same transaction as the
+        ' inserts, before any row is inserted, so a row that is skipped stays deleted.
         strSQL = "DELETE FROM N1020_DENBSBTTBL" & _
                                  " WHERE (N1020_DENBNSBT LIKE 'A%') OR " & _
                                        "(N1020_DENBNSBT LIKE 'B%') OR " & _
@@ -234,9 +236,6 @@ ErrorHandler:
                                        "(N1020_DENBNSBT LIKE 'G%') OR " & _
                                        "(N1020_DENBNSBT LIKE 'H%');"
         objRecordset = g_objADOCn.Execute(strSQL)
-
-        '   コミット
-        g_objADOCn.CommitTrans()
 
         'N1020_DENBSBTTBLの挿入処理************************************************************
         '   データの更新・挿入
@@ -249,7 +248,7 @@ ErrorHandler:
             DenbnSbtGet(strDenbnsbt_st, strDenbnsbt_K_st, intUpFlg, _
                             lstListView.Items.Item(intRow).SubItems(1).Text)
             ' A row is written only when DenbnSbtGet returns both a type string and a non-zero
-            ' code. Otherwise the loop stops at that row, and the rows before it stay written.
+            ' code. Otherwise the loop stops at that row and the whole update is rolled back.
             If strDenbnsbt_st <> "" And intUpFlg <> 0 Then
 
                 udtPrmDl6003dens.strTblDenbnsbt = strDenbnsbt_st
@@ -288,11 +287,15 @@ ErrorHandler:
                     '   Denstbutb更新
                     If Not DensoTblUpdate(udtPrmDl6003dens, intUpFlg, strDenbnsbt_K_st) Then
                         MsgBox("電文種別情報の更新に失敗しました。", MsgBoxStyle.Critical, Me.Text)
+                        g_objADOCn.RollbackTrans()
+                        blnInTrans = False
                         End
                     End If
                 End If
             Else
                 MsgBox("電文種別ｺｰﾄﾞの取得に失敗しました。", MsgBoxStyle.Critical, Me.Text)
+                g_objADOCn.RollbackTrans()
+                blnInTrans = False
 
                 '画面の操作許可
                 Me.Enabled = True
@@ -303,6 +306,10 @@ ErrorHandler:
                 Exit Sub
             End If
         Next
+
+        '   コミット
+        g_objADOCn.CommitTrans()
+        blnInTrans = False
 
         '   後処理
         '画面の操作許可
@@ -319,6 +326,10 @@ ErrorHandler:
 ' Errors after BeginTrans also come here. The form is enabled again only long enough to show the
 ' message before End.
 ErrorHandler:
+        If blnInTrans Then
+            blnInTrans = False
+            g_objADOCn.RollbackTrans()
+        End If
         '   **********************************************************************
         '   * メインフォームに戻る
         '   **********************************************************************

@@ -404,13 +404,9 @@ DenbnSbtGet_Err:
                     "N1020_RETURNKBN = '" & SqlText(typN1020.strTblReturnkbn) & "'" & _
                     " WHERE N1020_DENBNSBT = '" & SqlText(typN1020.strTblDenbnsbt) & "';"
 
-                    ' Each statement commits on its own. If the downstream statement fails, the
-                    ' upstream change stays in the database and the function returns False.
-                    g_objADOCn.BeginTrans()
-
+                    ' The statements run in the caller's transaction, which commits or rolls back
+                    ' the whole update; on an error the function returns False.
                     g_objADOCn.Execute(sqlstring)
-
-                    g_objADOCn.CommitTrans()
 
                     ' The downstream row is matched by the caller's strDenbnsbt_K. Only its name
                     ' changes, to the upstream name plus "_下り".
@@ -418,11 +414,7 @@ DenbnSbtGet_Err:
                     " N1020_DENBNNM = '" & SqlText(typN1020.strTblDenbnnm) & "_下り'" & _
                     " WHERE N1020_DENBNSBT = '" & SqlText(strDenbnsbt_K) & "';"
 
-                    g_objADOCn.BeginTrans()
-
                     g_objADOCn.Execute(sqlstring)
-
-                    g_objADOCn.CommitTrans()
 
                 Case 2              '新規
                     ' The value list must follow the column list. Note FILETEMPSUU comes before
@@ -468,11 +460,7 @@ DenbnSbtGet_Err:
 
                     ' The dates are concatenated as text, so their form follows the current
                     ' culture's date format.
-                    g_objADOCn.BeginTrans()
-
                     g_objADOCn.Execute(sqlstring)
-
-                    g_objADOCn.CommitTrans()
 
                     '下り電文種別を登録
                     sqlstring = "INSERT INTO N1020_DENBSBTTBL (" _
@@ -508,9 +496,7 @@ DenbnSbtGet_Err:
                     & typN1020.dteTblSysupddate & "','" _
                     & SqlText(typN1020.strTblDummy) & "')"
 
-                    g_objADOCn.BeginTrans()
                     g_objADOCn.Execute(sqlstring)
-                    g_objADOCn.CommitTrans()
             End Select
 
             DensoTblUpdate = True

@@ -112,4 +112,23 @@ Public Class NAF01Tests
         Assert.Equal(expected.ToArray(), codes)
     End Sub
 
+    ''' <summary>FormHost のプロセスで: FORMHOST_ARG のファイルを読み、更新をクリックする</summary>
+    Public Shared Function UpdateScenario() As String
+        Return Update(Environment.GetEnvironmentVariable("FORMHOST_ARG"))
+    End Function
+
+    ''' <summary>途中の行の登録に失敗すると (G の後の I1 が 2 度目に重複する) 更新全体が取り消され、元の行が残る</summary>
+    <Fact>
+    Public Sub FailedRowLeavesTheOldRows()
+        Suite.FreshDb("N_DensoDB")
+        Suite.Query("N_DensoDB", "INSERT INTO N1020_DENBSBTTBL (N1020_DENBNSBT, N1020_DENBNNM) VALUES ('C3', 'x'), ('26', 'y');")
+        Dim before As String() = Rows()
+        Dim sections(141) As String
+        For i As Integer = 0 To 141
+            sections(i) = Section("X" & i, "n" & i)
+        Next
+        Assert.Null(Suite.Host(GetType(NAF01Tests), "UpdateScenario", IniFile(sections)))
+        Assert.Equal(before, Rows())
+    End Sub
+
 End Class
