@@ -159,8 +159,15 @@ Module SELBELIA83
             m_objADOCn.Close()
 
         Catch ex As Exception
-            m_objADOCn.Close()
             WriteErrLog("異常終了：" & ex.Message)
+            Try
+                m_objADOCn.RollbackTrans()
+            Catch
+            End Try
+            Try
+                m_objADOCn.Close()
+            Catch
+            End Try
             Exit Sub
         End Try
 
