@@ -10,8 +10,8 @@ Module UpdateIniFile
             If cmdArgs.Length <> 4 Then End
             If IO.File.Exists(cmdArgs(0)) = False Then End
             If String.IsNullOrEmpty(cmdArgs(3).Trim) Then
-                ' Null key deletes the whole section; whitespace-only values count as blank.
-                WritePrivateProfileString(cmdArgs(1), vbNullString, vbNullString, cmdArgs(0))
+                ' Null value deletes just this key; whitespace-only values count as blank.
+                WritePrivateProfileString(cmdArgs(1), cmdArgs(2), vbNullString, cmdArgs(0))
             Else
                 WritePrivateProfileString(cmdArgs(1), cmdArgs(2), cmdArgs(3), cmdArgs(0))
             End If

@@ -19,10 +19,10 @@ Public Class UpdateIniFileTests
     End Sub
 
     <Fact>
-    Public Sub BlankValueDeletesTheSection()
-        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf)
+    Public Sub BlankValueDeletesTheKey()
+        Dim ini As String = NewIni("[S]" & vbCrLf & "K=1" & vbCrLf & "L=3" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf)
         Assert.Equal(0, Suite.Run("UpdateIniFile", ini, "S", "K", " "))
-        Assert.Equal("[T]" & vbCrLf & "A=2" & vbCrLf, File.ReadAllText(ini))
+        Assert.Equal("[S]" & vbCrLf & "L=3" & vbCrLf & "[T]" & vbCrLf & "A=2" & vbCrLf, File.ReadAllText(ini))
     End Sub
 
     <Fact>
