@@ -621,11 +621,13 @@ ERR_PartFileSyoriP:
 
         'コードチェック（情報チェック）
         If VALDARIX_COMFUNC.CCA_CodeChange_Information() = False Then
+            VALDARIX_DATABASE.CloseDB()
             Return False
         End If
 
         'DB検索キー設定
         If VALDARIX_COMFUNC.CCA_SetSearchkey() = False Then
+            VALDARIX_DATABASE.CloseDB()
             Return False
         End If
 
