@@ -56,7 +56,7 @@ Module PCRK01
         ' This is only the starting capacity, since every later write grows an array by one slot
         ' when it is full. For example, "5,20" gives a D1 upper bound of 5, a D2 upper bound of 20
         ' and an output upper bound of 50.
-        ReDim g_strInputCsv(Val(strD1(0) + Val(strD1(1))) * 2)
+        ReDim g_strInputCsv((Val(strD1(0)) + Val(strD1(1))) * 2)
         strXMLNM = ""
         strValue = "XML_ID=""PCRK01"" XML_File="""
         For i = 0 To UBound(arr)

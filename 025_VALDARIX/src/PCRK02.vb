@@ -71,7 +71,7 @@ Module PCRK02
         ' These are only starting sizes, about twice the D1 + D2 count. Every write grows the
         ' arrays with ReDim Preserve when full. Fewer than two comma fields in strArrMax raises an
         ' error and goes to err_exit.
-        ReDim g_strInputCsv(CInt(Val(CStr(lngArrMax(0) + Val(lngArrMax(1)))) * 2))
+        ReDim g_strInputCsv(CInt(Val(CStr(Val(lngArrMax(0)) + Val(lngArrMax(1)))) * 2))
 
         'ヘッダー
         strNW_XMLNM = "XML_ID=" & """" & REPORTID & """" & " " & _

@@ -43,7 +43,7 @@ Module PCSM04
         ReDim g_strCsvD5(CInt(Val(strSpl(4))))  'ヘッダー型
         ' The output buffer starts at twice the summed record counts, e.g. "3,4,12,5,4" gives
         ' upper bound 56. Writers grow it one slot at a time past that.
-        ReDim g_strInputCsv(CInt(Val(CStr(strSpl(0) + Val(strSpl(1)) + Val(strSpl(2)) + Val(strSpl(3)) + Val(strSpl(4)))) * 2))
+        ReDim g_strInputCsv(CInt(Val(CStr(Val(strSpl(0)) + Val(strSpl(1)) + Val(strSpl(2)) + Val(strSpl(3)) + Val(strSpl(4)))) * 2))
 
         lngTHCount = 1
         strPageHead = "XML_ID=""PCSM04"" XML_File="

@@ -62,7 +62,7 @@ Module PCST02
         strArr = Split(strArrMax, ",")
         ReDim g_strCsvD1(Val(strArr(0)))
         ReDim g_strCsvD2(Val(strArr(1)))
-        ReDim g_strInputCsv(Val(strArr(0) + Val(strArr(1))) * 2)
+        ReDim g_strInputCsv((Val(strArr(0)) + Val(strArr(1))) * 2)
         Dim strXML_ID As String
         lngTHCount = 1
         strXML_ID = "XML_ID=" & Chr(34) & "PCST02" & Chr(34) & " XML_File="

@@ -44,7 +44,7 @@ Module PCST05
         ' grows one slot at a time when a write goes past its end.
         ReDim g_strCsvD1(Val(strArrTmp(0)))
         ReDim g_strCsvD2(Val(strArrTmp(1)))
-        ReDim g_strInputCsv(Val(strArrTmp(0) + Val(strArrTmp(1))) * 2 + 3)
+        ReDim g_strInputCsv((Val(strArrTmp(0)) + Val(strArrTmp(1))) * 2 + 3)
 
         lngTHCount = 1
         strXMLFILE = "XML_ID=""PCST05"" XML_File="

@@ -50,7 +50,7 @@ Module PCST06
 
         ' The starting size is (summary count + detail count) * 2 + 3, for example "3,40" gives an
         ' upper bound of 89. Every write grows the array when it is full.
-        ReDim g_strInputCsv(CInt(Val(strArrVB(0) + Val(strArrVB(1))) * 2 + 3))
+        ReDim g_strInputCsv(CInt((Val(strArrVB(0)) + Val(strArrVB(1))) * 2 + 3))
         lngTHCount = 1
         strXML_File = "XML_ID=""PCST06"" XML_File="
 

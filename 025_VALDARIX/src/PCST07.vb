@@ -48,7 +48,7 @@ Module PCST07
         ' grows one slot at a time when full.
         ReDim g_strCsvD1(Val(strArrMaxSP(0)))
         ReDim g_strCsvD2(Val(strArrMaxSP(1)))
-        ReDim g_strInputCsv(Val(strArrMaxSP(0) + Val(strArrMaxSP(1))) * 2 + 3)
+        ReDim g_strInputCsv((Val(strArrMaxSP(0)) + Val(strArrMaxSP(1))) * 2 + 3)
         strXMLFile = "XML_ID=""PCST07"" XML_File="""
         For lngRow = 0 To UBound(arr)
             strRecord = arr(lngRow)

@@ -52,7 +52,7 @@ Module PCST09
         rowcountmax = Split(strArrMax, ",")
         ReDim g_strCsvD1(Val(rowcountmax(0)))  '1頁に付き、最大行数だけ確保
         ReDim g_strCsvD2(Val(rowcountmax(1)))  '1頁に付き、最大行数だけ確保
-        ReDim g_strInputCsv((Val(rowcountmax(0) + Val(rowcountmax(1))) * 2) + 3)
+        ReDim g_strInputCsv(((Val(rowcountmax(0)) + Val(rowcountmax(1))) * 2) + 3)
 
         strText = XMLID & REPORTID & XMLFILE
         For i = 0 To UBound(arr)

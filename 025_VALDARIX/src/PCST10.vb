@@ -54,7 +54,7 @@ Module PCST10
         ReDim g_strCsvD2(CInt(Val(arrMAX(1))))
         ' This is only a starting capacity. Every write grows the array with ReDim Preserve when
         ' the index passes its bound.
-        ReDim g_strInputCsv(CInt(Val(arrMAX(0) + Val(arrMAX(1))) * 2 + 3))
+        ReDim g_strInputCsv(CInt((Val(arrMAX(0)) + Val(arrMAX(1))) * 2 + 3))
         strXmlID = "XML_ID=""PCST10"" XML_File="""
 
 

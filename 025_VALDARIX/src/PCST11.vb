@@ -40,7 +40,7 @@ Module PCST11
 
         ReDim g_strCsvD1(Val(strArrMaxAll(0)))
         ReDim g_strCsvD2(Val(strArrMaxAll(1)))
-        ReDim g_strInputCsv(Val(strArrMaxAll(0) + Val(strArrMaxAll(1))) * 2)
+        ReDim g_strInputCsv((Val(strArrMaxAll(0)) + Val(strArrMaxAll(1))) * 2)
 
         lngTHCount = 1
 

@@ -57,7 +57,7 @@ Module PCST12
         ReDim g_strCsvD2(Val(arrstrArrMax(1)))
         ' These are starting sizes only, since each array grows by one element when full. For
         ' "3,10" the upper bounds are 3, 10 and 26.
-        ReDim g_strInputCsv(Val(CStr(arrstrArrMax(0) + Val(arrstrArrMax(1))) * 2))
+        ReDim g_strInputCsv(Val(CStr(Val(arrstrArrMax(0)) + Val(arrstrArrMax(1))) * 2))
 
         lngTHCount = 1
 

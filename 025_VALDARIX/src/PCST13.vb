@@ -47,7 +47,7 @@ Module PCST13
         ReDim g_strCsvD1(Val(strValue(0)))
         ReDim g_strCsvD2(Val(strValue(1)))
         '********************* XML_IDを出力する *****
-        ReDim g_strInputCsv(0 To Val(strValue(0) + Val(strValue(1))) * 2)
+        ReDim g_strInputCsv(0 To (Val(strValue(0)) + Val(strValue(1))) * 2)
         lngTHCount = 1
         strXml_IDFStr = "XML_ID=""PCST13"" XML_File="
         Dim intFOR As Integer

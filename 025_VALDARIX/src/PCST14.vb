@@ -52,7 +52,7 @@ Module PCST14
         ' The first number sizes D1 and the second sizes D2; the output holds twice their sum.
         ' "10,20" gives 11, 21 and 61 elements. When an array fills, each later row grows it by
         ' one element.
-        ReDim g_strInputCsv(Val(CStr(arryMaxD(0) + Val(arryMaxD(1)))) * 2)
+        ReDim g_strInputCsv(Val(CStr(Val(arryMaxD(0)) + Val(arryMaxD(1)))) * 2)
         lngTHCount = 1
         strHeader = "XML_ID=""PCST14"" XML_File="
         For lngCount = 0 To UBound(arr)

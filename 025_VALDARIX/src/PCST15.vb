@@ -75,7 +75,7 @@ Module PCST15
         ReDim g_strCsvD2(CInt(Val(aryArr(1))))
         ' Starting capacity is twice the combined count, e.g. "10,20" reserves indices 0 to 60.
         ' Every write still grows the array when needed.
-        ReDim g_strInputCsv((Val(aryArr(0) + Val(aryArr(1))) * 2))
+        ReDim g_strInputCsv(((Val(aryArr(0)) + Val(aryArr(1))) * 2))
 
         '帳票のＸＭＬファイル名を取得する
 

@@ -63,7 +63,7 @@ Module PCST16
         ' The buffers are only presized. Every store below grows its array by ReDim Preserve when
         ' the index passes UBound. If strArrMax has no comma, arrBetu(1) raises an error and
         ' control goes to ErrHandle.
-        ReDim g_strInputCsv(Val(arrBetu(0) + Val(arrBetu(1))) * 2)
+        ReDim g_strInputCsv((Val(arrBetu(0)) + Val(arrBetu(1))) * 2)
         'レコードのカウント
         lngTHCount = 1
         '

@@ -48,7 +48,7 @@ Module PCST17
         ' Preserve when full. For counts 10 and 20 the output gets (10 + 20) * 2 + 1 = 61 slots.
         ReDim g_strCsvD1(Val(strUsingArr(0)))
         ReDim g_strCsvD2(Val(strUsingArr(1)))
-        ReDim g_strInputCsv((Val(strUsingArr(0) + Val(strUsingArr(1))) * 2) + 1)
+        ReDim g_strInputCsv(((Val(strUsingArr(0)) + Val(strUsingArr(1))) * 2) + 1)
 
         lngTHCount = 1
 

@@ -55,7 +55,7 @@ Module PCST18
         '債務一時的に置くアレイ
         ReDim g_strCsvD2(Val(strWk(1)))
         '費用一時的に置くアレイ
-        ReDim g_strInputCsv(Val(strWk(0) + Val(strWk(1))) * 2)
+        ReDim g_strInputCsv((Val(strWk(0)) + Val(strWk(1))) * 2)
         'Csvに定義する
         lngTHCount = 1
         strXML_ID = "XML_ID=""PCST18"" XML_File="

@@ -63,7 +63,7 @@ Module PCST19
         ' one slot at a time once exceeded.
         ReDim g_strCsvD1(CInt(Val(strArrMaxDetail(0))))
         ReDim g_strCsvD2(CInt(Val(strArrMaxDetail(1))))
-        ReDim g_strInputCsv(CInt(Val(strArrMaxDetail(0) + Val(strArrMaxDetail(1))) * 2))
+        ReDim g_strInputCsv(CInt((Val(strArrMaxDetail(0)) + Val(strArrMaxDetail(1))) * 2))
 
         lngTHCount = 1
 

@@ -55,7 +55,7 @@ Module PCST20
         ' strSplt(0) + Val(...) adds numerically under Option Strict Off, so "3,40" gives slots 0
         ' to 86. These sizes are only a start, since writes grow the arrays with ReDim Preserve
         ' when the index passes UBound.
-        ReDim g_strInputCsv((Val(CStr(strSplt(0) + Val(strSplt(1)))) * 2))
+        ReDim g_strInputCsv((Val(CStr(Val(strSplt(0)) + Val(strSplt(1)))) * 2))
 
         lngTHCount = 1
         strKOKANSIKIBETU = "XML_ID=""PCST20"" XML_File="    'XMLファイルの交換識別部品を設定

@@ -59,7 +59,7 @@ Module PCST21
         ' grows by one element when full. For example, "3,10" gives upper bounds of 3, 10 and 26.
         ReDim g_strCsvD1(CInt(Val(Split(strArrMax, ",", -1)(0))))
         ReDim g_strCsvD2(CInt(Val(Split(strArrMax, ",", -1)(1))))
-        ReDim g_strInputCsv(CInt(Val(Split(strArrMax, ",", -1)(0) + Val(Split(strArrMax, ",", -1)(1))) * 2))
+        ReDim g_strInputCsv(CInt((Val(Split(strArrMax, ",", -1)(0)) + Val(Split(strArrMax, ",", -1)(1))) * 2))
         lngTHCount = 1
         strTempNo = "XML_ID=""PCST21"" XML_File="
 

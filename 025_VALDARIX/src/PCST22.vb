@@ -67,7 +67,7 @@ Module PCST22
         ReDim g_strCsvD2(Val(vntSplit(1)))
         ' These are only starting sizes; every write grows its array when full. Example: "5,10"
         ' gives upper bounds 5, 10 and 33.
-        ReDim g_strInputCsv(((Val(vntSplit(0) + Val(vntSplit(1))) * 2) + 3))
+        ReDim g_strInputCsv((((Val(vntSplit(0)) + Val(vntSplit(1))) * 2) + 3))
 
         lngTHCount = 1
         strInputText = "XML_ID=""PCST22"" XML_File="

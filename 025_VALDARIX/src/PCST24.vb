@@ -52,7 +52,7 @@ Module PCST24
         '配列行数の設定
         ReDim g_strCsvD1(Val(strArr(0)))
         ReDim g_strCsvD2(Val(strArr(1)))
-        ReDim g_strInputCsv(Val(strArr(0) + Val(strArr(1))) * 2)
+        ReDim g_strInputCsv((Val(strArr(0)) + Val(strArr(1))) * 2)
 
         lngTHCount = 1 ''帳票位置
         'CSV出力ヘッダー作成

@@ -50,7 +50,7 @@ Module PCST25
 
         ReDim g_strCsvD1(Val(strKikan(0)))
         ReDim g_strCsvD2(Val(strKikan(1)))
-        ReDim g_strInputCsv(Val(strKikan(0) + Val(strKikan(1))) * 2)
+        ReDim g_strInputCsv((Val(strKikan(0)) + Val(strKikan(1))) * 2)
 
         Dim strText As String
         Dim strPCST25_F_D01 As String

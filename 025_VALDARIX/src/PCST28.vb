@@ -70,7 +70,7 @@ Module PCST28
         ReDim g_strCsvD2(Val(strskn(1))) 'D02行用
         ' This is only an initial size. Every write grows the array with ReDim Preserve when the
         ' index passes its bound.
-        ReDim g_strInputCsv(Val(CStr(strskn(0) + Val(strskn(1)))) * 2) '動的配列
+        ReDim g_strInputCsv(Val(CStr(Val(strskn(0)) + Val(strskn(1)))) * 2) '動的配列
         lngTHCount = 1
         strT = "XML_ID=" & Chr(34) & "PCST28" & Chr(34) & " XML_File="
 

@@ -40,7 +40,7 @@ Module PCST29
         ' The starting size is twice the sum of both counts, e.g. "10,20" gives an upper bound of
         ' 60. strArrMax needs at least two items or the index fails and control goes to L0. Every
         ' write grows the array if this is too small.
-        ReDim g_strInputCsv(Val(CStr((strArr(0)) + Val(strArr(1)))) * 2)
+        ReDim g_strInputCsv(Val(CStr(Val(strArr(0)) + Val(strArr(1)))) * 2)
         lngTHCount = 1
         strXMLID = "XML_ID=""PCST29"" XML_File="
 

@@ -54,7 +54,7 @@ Module PCST50
         ReDim g_strCsvD2(Val(arrArrMax(1)))
         ' This is only an initial size; every write grows the array with ReDim Preserve when it is
         ' full.
-        ReDim g_strInputCsv(Val(arrArrMax(0) + Val(arrArrMax(1))) * 2)
+        ReDim g_strInputCsv((Val(arrArrMax(0)) + Val(arrArrMax(1))) * 2)
 
 
         lngTHCount = 1

@@ -42,7 +42,7 @@ Module PCST51
         strArrNum = Split(strArrMax, ",")
         ReDim g_strCsvD1(Val(strArrNum(0)))
         ReDim g_strCsvD2(Val(strArrNum(1)))
-        ReDim g_strInputCsv(Val(strArrNum(0) + Val(strArrNum(1))) * 2)
+        ReDim g_strInputCsv((Val(strArrNum(0)) + Val(strArrNum(1))) * 2)
         lngTHCount = 1
         XMLID = "XML_ID=""PCST51"" XML_File="
 

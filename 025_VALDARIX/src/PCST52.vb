@@ -72,7 +72,7 @@ Module PCST52
         ' because every store grows its array when it is full.
         ReDim g_strCsvD1(Val(arrD(0)))
         ReDim g_strCsvD2(Val(arrD(1)))
-        ReDim g_strInputCsv(Val(arrD(0) + Val(arrD(1))) * 2)
+        ReDim g_strInputCsv((Val(arrD(0)) + Val(arrD(1))) * 2)
 
         '入力年月、作分、旨、枝、条及びヘダー情報の初期化
         lngTHCount = 1

@@ -39,7 +39,7 @@ Module PCST53
         ReDim g_strCsvD1(Val(arrTH(0)))
         ReDim g_strCsvD2(Val(arrTH(1)))
         '各項目を保存する配列の実体の作成
-        ReDim g_strInputCsv(Val(arrTH(0) + Val(arrTH(1))) * 2)
+        ReDim g_strInputCsv((Val(arrTH(0)) + Val(arrTH(1))) * 2)
         '======================================================================
         lngTHCount = 1
         'XMLID取得
