@@ -80,8 +80,8 @@ Partial Public Class VALDARIX_CLASS
         VALDARIX_COMFUNC.save_CodeChange.Clear()
         VALDARIX_COMFUNC.save_SameCode.Clear()
 
-        arr_csv = Nothing '変数クリア
-        arr_ID = Nothing '変数クリア
+        ReDim arr_csv(43) '変数クリア
+        ReDim arr_ID(23) '変数クリア
 
         Return 0
 

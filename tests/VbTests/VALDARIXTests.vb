@@ -231,19 +231,44 @@ Public Class VALDARIXTests
     Public Sub UnknownKeyGivesMinusOneAndItsMessage()
         Suite.FreshDb("PrintCsv")
         File.Delete(LogFile)
-        Dim result As String = Suite.Host(GetType(VALDARIXTests), "UnknownKeyScenario", WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)}))
+        Dim result As String = Suite.Host(GetType(VALDARIXTests), "PrintScenario", WriteCsv({Rec("E751", "J611", "01", "202404", "9999", 147)}))
         Assert.Equal("-1|NEL10E9999:例外。" & vbCrLf & "Err.Number = NEL10E9999" & vbCrLf & "Err.Description = 条件に合至するデータは存在しません。", result)
         Assert.Contains(",-- Error --,DB実行処理,NEL10E9999 条件に合至するデータは存在しません。", File.ReadAllText(LogFile, Suite.Sjis))
     End Sub
 
-    ''' <summary>FormHost のプロセスで: メッセージボックスを記録して閉じながら PrintCsv を呼び、"戻り値|メッセージ" を返す</summary>
-    Public Shared Function UnknownKeyScenario() As String
+    ''' <summary>FormHost のプロセスで: メッセージボックスを記録して閉じながら、一つの VALDARIX_CLASS で FORMHOST_ARG の各ファイル ("|" 区切り) に
+    ''' PrintCsv を呼び、"戻り値|…|メッセージ" を返す</summary>
+    Public Shared Function PrintScenario() As String
         Dim printer As Object = Activator.CreateInstance(Assembly.LoadFrom(Path.Combine(Application.StartupPath, "VALDARIX.dll")).GetType("VALDARIX.VALDARIX_CLASS"))
         Dim messages As New List(Of String)
         Dim closer As Timer = Suite.CloseMessageBoxes(messages)
-        Dim rc As Integer = CInt(printer.PrintCsv(Environment.GetEnvironmentVariable("FORMHOST_ARG"), 0, "VALDARIXTest"))
+        Dim results As New List(Of String)
+        For Each csv As String In Environment.GetEnvironmentVariable("FORMHOST_ARG").Split("|"c)
+            results.Add(CStr(printer.PrintCsv(csv, 0, "VALDARIXTest")))
+        Next
         closer.Dispose()
-        Return rc & "|" & String.Join("|", messages)
+        Return String.Join("|", results) & "|" & String.Join("|", messages)
     End Function
+
+    ''' <summary>一つのインスタンスで 2 回目も印刷する (NAC41 が選んだファイルを順に渡すように): 一括と分割</summary>
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub PrintsAgainOnTheSameInstance(ByVal split As Boolean)
+        Dim records As New List(Of String)
+        For doc As Integer = 1 To 16
+            records.AddRange(Yousiki1("202404", 32, New String("X"c, 2000)))
+        Next
+        Dim ini As String = Path.Combine(Suite.Out, "VALDARIX.ini")
+        Dim shipped As String = File.ReadAllText(ini)
+        Suite.FreshDb("PrintCsv")
+        Try
+            If split Then File.WriteAllText(ini, "[Part Information]" & vbCrLf & "OrgFileSize=1" & vbCrLf & "SingleFileSize=1" & vbCrLf & "ListFileSize=1" & vbCrLf)
+            Dim csv As String = WriteCsv(records)
+            Assert.Equal("0|0|", Suite.Host(GetType(VALDARIXTests), "PrintScenario", csv & "|" & csv))
+        Finally
+            File.WriteAllText(ini, shipped)
+        End Try
+    End Sub
 
 End Class
