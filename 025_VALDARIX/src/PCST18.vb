@@ -186,7 +186,7 @@ ErrTrap:
     ''' </summary>
     Private Sub Change()
 
-        '今回処理の出力phase4
+        '今回処理の出力
         PCST18_F_D02()
 
         '今回のスタートnowのところを更新
