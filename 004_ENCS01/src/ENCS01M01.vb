@@ -5,13 +5,13 @@ Module ENCS01M01
     Private m_objADOCn As ADODB.Connection
 
     Public Function GetADODBPath() As String
-        Dim m_strConnect As String = String.Empty
+        Dim strConnect As String = String.Empty
         Dim strCdName As String = String.Empty
 
-        m_strConnect = "DSN=N_ValderiaDB"
+        strConnect = "DSN=N_ValderiaDB"
 
         m_objADOCn = New ADODB.Connection
-        m_objADOCn.Open(m_strConnect, "", "", -1)
+        m_objADOCn.Open(strConnect, "", "", -1)
         Try
         ' Every occurrence of the DSN name is removed from DefaultDatabase before its folder part
         ' is taken.
