@@ -326,13 +326,9 @@ Imports System.Globalization
         End If
         Exit Function
 
-CloseFiles:
-        If intFileNo <> 0 Then FileClose(intFileNo)
-        If mintDataFileNo <> 0 Then FileClose(mintDataFileNo)
-        Exit Function
-
 ExitFunction:
         Call gsubErrProc("CheckSendFile", Err.Description, "")
+CloseFiles:
         If intFileNo <> 0 Then FileClose(intFileNo)
         If mintDataFileNo <> 0 Then FileClose(mintDataFileNo)
     End Function
