@@ -67,8 +67,8 @@ Partial Public Class VALDARIX_CLASS
         VALDARIX_COMFUNC.save_CodeChange.Clear()
         VALDARIX_COMFUNC.save_SameCode.Clear()
 
-        ReDim arr_csv(43) '変数クリア
-        ReDim arr_ID(23) '変数クリア
+        Array.Clear(arr_csv, 0, arr_csv.Length) '変数クリア
+        Array.Clear(arr_ID, 0, arr_ID.Length) '変数クリア
 
         Return 0
 
