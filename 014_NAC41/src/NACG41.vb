@@ -610,8 +610,8 @@ Form_Load_Error:
                             lstListView.Items.Item(iReturn).SubItems.Insert(SID_結果, New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, RESULT_OK))
                         End If
                     End If
-                    '作業用ファイルの削除
-                    If File.Exists(strWorkFile) Then
+                    '作業用ファイルの削除（取込元のＣＳＶファイルは削除しない）
+                    If File.Exists(strWorkFile) And strWorkFile <> txtCsvFolder.Text & "\" & lstListView.Items.Item(iReturn).SubItems.Item(SID_ファイル名).Text Then
                         File.Delete(strWorkFile)
                     End If
                 End If

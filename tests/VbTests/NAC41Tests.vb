@@ -26,6 +26,7 @@ Public Class NAC41Tests
         {"e73_kokuho_ken.csv", {"1,000001,E731,0000,E73,130001,20240501,00", "3,000002"}},
         {"b7a.csv", {"1,000001,B7A1,0000,B7A,131016,20240501,13", "3,000002"}},
         {"broken.csv", {"1,000001"}},
+        {"a8x.csv", {"1,000001,A8A1,0000,A8A,131016,20240501,13", "2,000002,A8X1,13,202405", "3,000003"}},
         {"e75.csv", {"1,000001,E751,J611,E75,131016,20240501,13", E751("01", 147, 10, "山田太郎"), E751("02", 91, 13, "11"), "3,000004"}}}
 
     ''' <summary>E75 (VALDARIX の様式１ E751/J611/0101) の内容データ: レコード種別、項目数、項目番号と値</summary>
@@ -183,6 +184,14 @@ Public Class NAC41Tests
         Dim folder As String = Prepare("e73_kokuho_ken.csv")
         Host("PrintScenario", folder & "|1|1,0,0")
         Assert.Equal(Files("e73_kokuho_ken.csv"), File.ReadAllLines(Path.Combine(Suite.Out, "Files", "Work", "TempSort.csv"), Suite.Sjis))
+    End Sub
+
+    ''' <summary>レコード変換に失敗したファイル (インタフェース項目数の無い交換識別) は結果欄が ×、取込元のＣＳＶファイルは残る</summary>
+    <Fact>
+    Public Sub FailedFileIsLeftInItsFolder()
+        Dim folder As String = Prepare("a8x.csv")
+        Assert.StartsWith("×" & vbLf & "レコード変換処理時、エラーが発生しました。", Host("PrintScenario", folder & "|1|"))
+        Assert.True(File.Exists(Path.Combine(folder, "a8x.csv")))
     End Sub
 
 End Class
