@@ -176,6 +176,7 @@ Module RecordConverter
                             Exit Sub
                         Case Else
                             ConverterState.ERR_Msg = "無効なレコードがあります。"
+                            PS_Z_CV_FILECLOSE()
                             Exit Sub
                     End Select
 
@@ -206,6 +207,7 @@ Module RecordConverter
                             PS_Z_CV_DATAWRITE()
                         Case Else
                             ConverterState.ERR_Msg = "無効なレコードがあります。"
+                            PS_Z_CV_FILECLOSE()
                             Exit Sub
                     End Select
 
@@ -783,8 +785,8 @@ reced:
             Case "4"
                 If Len(HDATA) < HKETA Then
                     HDATA = HDATA & Space(HKETA - Len(HDATA))
-                    HDATA = StrConv(HDATA, vbWide)
                 End If
+                HDATA = StrConv(HDATA, vbWide)
                 ' The padded value is converted from Shift JIS to JIS, and the result comes back
                 ' through KNJ_DATA.
                 KanjiCodeConverter.pf_z_cvSjisToJis(HDATA, KNJ_DATA)

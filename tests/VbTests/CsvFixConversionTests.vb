@@ -80,6 +80,26 @@ Public Class CsvFixConversionTests
     End Sub
 
     <Fact>
+    Public Sub HalfWidthKanjiItemThatFillsItsWidthIsWidened()
+        WriteSjis("in.csv", CsvRecords(0), "2,00001,""ABCDE"",9001,-1234,""ﾃｽﾄ  """, CsvRecords(3))
+        Dim objConv As New CsvFixConversion.CsvFixConverter()
+        Assert.Equal(0, Conv(objConv, "2", "in.csv", "out.dat"))
+        Assert.Equal(Padded(FixedRecords)(1).Replace(";3ED!!!!!!", "#A#B#C#D#E"), System.IO.File.ReadAllLines(Path.Combine(m_Dir, "out.dat"), Suite.Sjis)(1))
+    End Sub
+
+    <Theory>
+    <InlineData("1", "in.dat", "out.csv")>
+    <InlineData("2", "in.csv", "out.dat")>
+    Public Sub UnknownRecordTypeIsRefusedAndItsFilesAreClosed(ByVal kbun As String, ByVal moto As String, ByVal saki As String)
+        WriteSjis(moto, "4")
+        Dim objConv As New CsvFixConversion.CsvFixConverter()
+        Assert.Equal(-1, Conv(objConv, kbun, moto, saki))
+        Assert.Equal("無効なレコードがあります。", objConv.Conv_Msg)
+        WriteSjis(moto, If(kbun = "1", Padded(FixedRecords), CsvRecords))
+        Assert.Equal(0, Conv(objConv, kbun, moto, saki))
+    End Sub
+
+    <Fact>
     Public Sub WrongExtensionMissingInputOrDefinitionIsRefused()
         WriteSjis("in.csv", CsvRecords)
         Dim objConv As New CsvFixConversion.CsvFixConverter()
