@@ -989,11 +989,11 @@ namespace CALNONOR
                     OutPut = ERROR_DIREXISTS_E;
                     return lngReturnValue;
                 }
-                // An empty response file named after the archive is written into the work folder.
-                // It is then passed to the DLL with "@" as its list-file argument, and it is
-                // deleted at the end.
+                // An empty response file named after the archive, with .tmp added so that it is
+                // never the archive itself, is written into the work folder. It is then passed to
+                // the DLL with "@" as its list-file argument, and it is deleted at the end.
                 intTmpFile = FileSystem.FreeFile();
-                strTmpFile = strWorkDir + GetFileName(strArchiveFile);
+                strTmpFile = strWorkDir + GetFileName(strArchiveFile) + ".tmp";
                 FileSystem.FileOpen(intTmpFile, strTmpFile, OpenMode.Output, OpenAccess.Default, OpenShare.LockReadWrite, -1);
                 strTemp = null;
                 FileSystem.PrintLine(intTmpFile, new object[] { strTemp });
@@ -1109,7 +1109,7 @@ namespace CALNONOR
                     return lngReturnValue;
                 }
                 intTmpFile = (short)FileSystem.FreeFile();
-                strTmpFile = strWorkDir + GetFileName(strArcFile);
+                strTmpFile = strWorkDir + GetFileName(strArcFile) + ".tmp";
                 FileSystem.FileOpen(intTmpFile, strTmpFile, OpenMode.Output, OpenAccess.Default, OpenShare.LockReadWrite, -1);
                 strTemp = null;
                 FileSystem.PrintLine(intTmpFile, new object[] { strTemp });
@@ -1266,9 +1266,9 @@ namespace CALNONOR
                             fileEntry.strRatio = Strings.Format(lpSubInfo.wRatio / 10.0, "0.0") + "%";
                             // Bits 9–15 of wDate hold years since 1980, bits 5–8 the month and
                             // bits 0–4 the day, in the packed DOS date layout. For example, 9386 =
-                            // 18*512 + 5*32 + 10 gives "98/05/10". Each field is masked before
-                            // dividing, so the division leaves no fraction.
-                            fileEntry.strDate = Conversions.ToString((lpSubInfo.wDate & 65024) / 512.0 + 80.0) + "/" + Strings.Format((lpSubInfo.wDate & 480) / 32.0, "00") + "/" + Strings.Format(lpSubInfo.wDate & 31, "00");
+                            // 18*512 + 5*32 + 10 gives "98/05/10", and 2024 gives "24". Each field
+                            // is masked before dividing, so the division leaves no fraction.
+                            fileEntry.strDate = Strings.Format(((lpSubInfo.wDate & 65024) / 512.0 + 80.0) % 100, "00") + "/" + Strings.Format((lpSubInfo.wDate & 480) / 32.0, "00") + "/" + Strings.Format(lpSubInfo.wDate & 31, "00");
                             // Bits 11–15 of wTime hold the hour, bits 5–10 the minute and bits 0–4
                             // the seconds halved. For example, 29642 = 14*2048 + 30*32 + 10 gives
                             // "14:30:20". The seconds are doubled back, so they are always even.
@@ -1344,9 +1344,10 @@ namespace CALNONOR
                     lngReturnValue = -1;
                     return lngReturnValue;
                 }
-                // The archive is copied into the work folder and extracted from that copy. The
-                // copy is removed afterwards.
-                strChkFile = AddDirSep(ref strWorkDir) + GetFileName(strExtractFile);
+                // The archive is copied into the work folder, with .tmp added so that the copy is
+                // never the archive itself, and extracted from that copy. The copy is removed
+                // afterwards.
+                strChkFile = AddDirSep(ref strWorkDir) + GetFileName(strExtractFile) + ".tmp";
                 FileSystem.FileCopy(strExtractFile, strChkFile);
                 //***処理開始***
                 //Zipﾌｧｲﾙを解凍
@@ -1482,7 +1483,7 @@ namespace CALNONOR
                     return lngReturnValue;
                 }
 
-                strChkFile = AddDirSep(ref strWorkDir) + GetFileName(strExtractFile);
+                strChkFile = AddDirSep(ref strWorkDir) + GetFileName(strExtractFile) + ".tmp";
                 FileSystem.FileCopy(strExtractFile, strChkFile);
 
                 //***処理開始***

@@ -43,12 +43,16 @@ public class NDLC020Tests
         Assert.Equal("1,500", lib.get_FileOriginal(0));
         Assert.True(int.Parse(lib.get_FilePacked(0)) < 100);
         Assert.EndsWith("%", lib.get_FileRatio(0));
-        Assert.EndsWith("/04/05", lib.get_FileDate(0));
+        Assert.Equal("23/04/05", lib.get_FileDate(0));
         Assert.Equal("06:07:08", lib.get_FileTime(0));
         Assert.Equal("-lh5-", lib.get_FileType(0));
         Assert.Matches("^[0-9A-F]{4}$", lib.get_FileCRC(0));
         Assert.Equal(0, lib.ExtractFiles(Path.Combine(d, "one.lzh"), Path.Combine(d, "out"), work, 0, 0));
         Assert.Equal(File.ReadAllBytes(Path.Combine(src, Jp)), File.ReadAllBytes(Path.Combine(d, "out", Jp)));
+        // 作業フォルダが書庫のフォルダでも、書庫はそのまま残る
+        Assert.Equal(0, lib.ExtractAll(Path.Combine(d, "one.lzh"), Path.Combine(d, "out2"), d, 0, 0));
+        Assert.Equal(0, lib.SearchArcFile(Path.Combine(d, "one.lzh"), ref count));
+        Assert.Equal(1, count);
     }
 
     [Fact]
@@ -83,6 +87,9 @@ public class NDLC020Tests
         Assert.Equal("bbb", File.ReadAllText(Path.Combine(d, "all", "sub", "b.txt")));
         Assert.Equal(0, lib.ExtractFileZip(Path.Combine(d, "dir.zip"), Path.Combine(d, "flat"), work, 0));
         Assert.Equal(new[] { "b.txt", Jp }, Directory.GetFiles(Path.Combine(d, "flat")).Select(Path.GetFileName).OrderBy(s => s));
+        // 作業フォルダが書庫のフォルダでも、書庫はそのまま残る
+        Assert.Equal(0, lib.ExtractFileZip(Path.Combine(d, "dir.zip"), Path.Combine(d, "flat2"), d, 0));
+        Assert.Equal(0, lib.SearchArcFileZip(Path.Combine(d, "dir.zip"), ref count));
         Assert.Equal(0, lib.ArchivePackFilesZip(Path.Combine(src, "sub", "b.txt"), Path.Combine(d, "one.zip"), work, 0));
         Assert.Equal(0, lib.SearchArcFileZip(Path.Combine(d, "one.zip"), ref count));
         Assert.Equal(new[] { @"\b.txt" }, List(lib, count));
