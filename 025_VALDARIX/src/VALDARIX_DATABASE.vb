@@ -98,7 +98,7 @@ OPENDB_ERR:
         On Error GoTo REQUESTQUERY_ERR
 
         If m_bleOpenFlag = False Then
-            Return True
+            Return False
         End If
 
         sys_Adapter.SelectCommand = New Odbc.OdbcCommand
