@@ -1678,7 +1678,7 @@ ExitFunction:
         If strSvcData <> "" And mCheck.strCompareChk <> "" Then
             ' The value must not be below any field listed in CompareChk, and an empty compared
             ' field counts as 0. Example: value 500 against a field holding 600 is listed.
-            ' Long.Parse throws on a non-integer, which ends the run through the error handler.
+            ' Val reads a non-numeric value as 0; that field's own attribute check reports it.
             intColCnt = gfncGetCsvColCnt(mCheck.strCompareChk)
             If intColCnt = 0 Then intColCnt = 1
 
@@ -1693,7 +1693,7 @@ ExitFunction:
                     strData2 = "0"
                 End If
 
-                If Long.Parse(strSvcData) < Long.Parse(strData2) Then
+                If Val(strSvcData) < Val(strData2) Then
                     If Not mfncOutData(mlngLineCnt, strData, Trim(mCheck.strItemNm), "016", mstrLine) Then
                         Exit Function
                     End If

@@ -1713,8 +1713,7 @@ mfncChkDataRec_Err:
         '比較
         If strDataChk <> "" And mCheck.strCompareChk <> "" Then
             ' The item must not be less than any of the listed fields, and an empty field counts
-            ' as 0. Int64.Parse throws on a non-numeric value, which goes to the handler and
-            ' returns -1, ending the run.
+            ' as 0. Val reads a non-numeric value as 0; that field's own attribute check reports it.
             intCntColum = gfncGetCsvColCnt(mCheck.strCompareChk)
             If intCntColum = 0 Then
                 intCntColum = 1
@@ -1729,7 +1728,7 @@ mfncChkDataRec_Err:
                     strDataSrc = "0"
                 End If
 
-                If Int64.Parse(strDataChk) < Int64.Parse(strDataSrc) Then
+                If Val(strDataChk) < Val(strDataSrc) Then
                     'ほかのデータ未満
                     If mfncOutData(mlngLineCnt, strData, Trim(mCheck.strItemNm), "016", mstrLine) = False Then
                         Exit Function
